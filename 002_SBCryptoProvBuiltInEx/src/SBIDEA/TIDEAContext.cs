@@ -1,0 +1,39 @@
+using System;
+using System.Runtime.InteropServices;
+
+namespace SBIDEA
+{
+	[StructLayout(LayoutKind.Sequential)]
+	public struct TIDEAContext
+	{
+		public ushort[] ExpandedKey;
+		public byte[] Vector;
+		public byte[] Tail;
+		public uint TailLen;
+		public Int32 BytesLeft;
+
+		public void Initialize()
+		{
+		  	// The expanded key holds 52 16-bit subkeys: 6 for each of 8 rounds plus 4 for the
+		  	// output transform. Vector and Tail each hold one 8-byte block.
+		  	ExpandedKey = new ushort[52];
+		  	Vector = new byte[8];
+		  	Tail = new byte[8];
+		}
+	}
+
+	internal static class TIDEABuffer
+	{
+		public static byte[] d;
+	}
+
+	internal static class TIDEAExpandedKey
+	{
+		public static ushort[] e;
+	}
+
+	internal static class TIDEAKey
+	{
+		public static byte[] f;
+	}
+}

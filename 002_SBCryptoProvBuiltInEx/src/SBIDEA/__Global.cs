@@ -1,0 +1,723 @@
+using System;
+using SBUtils;
+
+namespace SBIDEA
+{
+	public class __Global
+	{
+		public const int TIDEABufferSize = 8;
+
+		public const int TIDEAExpandedKeyLength = 52;
+
+		public const int TIDEAExpandedKeySize = 104;
+
+		public static bool IdeaEnabled = true;
+
+		/// <summary>
+		/// Key must hold at least 16 bytes, read big-endian into eight 16-bit words; the remaining
+		/// 44 words come from rotating the 128-bit key left by 25 bits per group of eight.
+		/// </summary>
+		public static void ExpandKeyForEncryption(byte[] Key, out ushort[] ExpandedKey)
+		{
+			ExpandedKey = new ushort[TIDEAExpandedKeyLength];
+			for (int i = 0; i <= 7; i++)
+			{
+				ExpandedKey[i] = (ushort)((Key[i * 2] << 8) | Key[i * 2 + 1]);
+			}
+			for (int i = 0; i <= 39; i++)
+			{
+				// Each derived word takes the low 7 bits of one word and the high 9 bits of the
+				// next within the previous group of eight, wrapping with "& 7"; i=0 combines words
+				// 1 and 2 into word 8.
+				ExpandedKey[i + 8] = (ushort)((ExpandedKey[(i & 0xFFF8) | ((i + 1) & 7)] << 9) | (ExpandedKey[(i & 0xFFF8) | ((i + 2) & 7)] >> 7));
+			}
+			// Words 48..51 come from a different index pattern because the loop above leaves its
+			// last group incomplete; the order of these two loops matters since each reads words
+			// the other wrote.
+			for (int i = 41; i <= 44; i++)
+			{
+				ExpandedKey[i + 7] = (ushort)((ExpandedKey[i] << 9) | (ExpandedKey[i + 1] >> 7));
+			}
+		}
+
+		/// <summary>
+		/// Takes an encryption schedule and yields the decryption one in reverse round order:
+		/// multiplicative keys are inverted modulo 65537 and additive keys negated modulo 65536.
+		/// </summary>
+		public static void ExpandKeyForDecryption(ushort[] CipherKey, out ushort[] DecipherKey)
+		{
+			DecipherKey = new ushort[TIDEAExpandedKeyLength];
+			ushort num = Invert(CipherKey[0]);
+			// Subtracting from 0x10000 and truncating gives the additive inverse; 0 maps to 0 and
+			// 5 maps to 65531.
+			ushort num2 = (ushort)(0x10000 - CipherKey[1]);
+			ushort num3 = (ushort)(0x10000 - CipherKey[2]);
+			DecipherKey[51] = Invert(CipherKey[3]);
+			DecipherKey[50] = num3;
+			DecipherKey[49] = num2;
+			DecipherKey[48] = num;
+			int num4 = 4;
+			// Walks the output from the last round toward the first, six words per round, while
+			// num4 walks the input forward.
+			for (int i = 42; i >= 0; i -= 6)
+			{
+				num = CipherKey[num4];
+				DecipherKey[i + 5] = CipherKey[num4 + 1];
+				DecipherKey[i + 4] = num;
+				num = Invert(CipherKey[num4 + 2]);
+				num2 = (ushort)(0x10000 - CipherKey[num4 + 3]);
+				num3 = (ushort)(0x10000 - CipherKey[num4 + 4]);
+				DecipherKey[i + 3] = Invert(CipherKey[num4 + 5]);
+				DecipherKey[i + 2] = num2;
+				DecipherKey[i + 1] = num3;
+				DecipherKey[i] = num;
+				num4 += 6;
+			}
+			// The two additive keys of the first output round are swapped back, because the loop
+			// stored every round's pair swapped to match the middle-round word exchange.
+			num = DecipherKey[2];
+			DecipherKey[2] = DecipherKey[1];
+			DecipherKey[1] = num;
+		}
+
+		/// <summary>
+		/// Input must hold at least 8 bytes and Key 52 words; the words are read big-endian and
+		/// output is written big-endian.
+		/// </summary>
+		public static void Encrypt(byte[] Input, ushort[] Key, out byte[] Output)
+		{
+			Output = new byte[8];
+			ushort num = (ushort)((Input[0] << 8) | Input[1]);
+			ushort num2 = (ushort)((Input[2] << 8) | Input[3]);
+			ushort num3 = (ushort)((Input[4] << 8) | Input[5]);
+			ushort num4 = (ushort)((Input[6] << 8) | Input[7]);
+			uint num5 = 0u;
+			for (int i = 0; i <= 7; i++)
+			{
+				// Eight rounds of six keys each use words 0..47; the final half-round after the
+				// loop uses 48..51.
+				num = Multiply(num, Key[num5]);
+				num2 = (ushort)(num2 + Key[num5 + 1]);
+				num3 = (ushort)(num3 + Key[num5 + 2]);
+				num4 = Multiply(num4, Key[num5 + 3]);
+				ushort num6 = num3;
+				num3 = Multiply((ushort)(num3 ^ num), Key[num5 + 4]);
+				ushort num7 = num2;
+				num2 = Multiply((ushort)((num2 ^ num4) + num3), Key[num5 + 5]);
+				// These xors undo the round's middle swap only partly; the output half-round swaps
+				// num2 and num3 again.
+				num3 += num2;
+				num ^= num2;
+				num4 ^= num3;
+				num2 ^= num6;
+				num3 ^= num7;
+				num5 += 6u;
+			}
+			num = Multiply(num, Key[num5]);
+			// num3 and num2 take the keys crosswise so that the last round's swap cancels out.
+			num3 += Key[num5 + 1];
+			num2 += Key[num5 + 2];
+			num4 = Multiply(num4, Key[num5 + 3]);
+			Output[0] = (byte)(num >> 8);
+			Output[1] = (byte)(num & 0xFFu);
+			Output[2] = (byte)(num3 >> 8);
+			Output[3] = (byte)(num3 & 0xFFu);
+			Output[4] = (byte)(num2 >> 8);
+			Output[5] = (byte)(num2 & 0xFFu);
+			Output[6] = (byte)(num4 >> 8);
+			Output[7] = (byte)(num4 & 0xFFu);
+		}
+
+		/// <summary>
+		/// Decryption is the same transform and differs only in the key schedule, so Key must come
+		/// from ExpandKeyForDecryption.
+		/// </summary>
+		public static void Decrypt(byte[] Input, ushort[] Key, out byte[] Output)
+		{
+			Output = new byte[8];
+			Encrypt(Input, Key, out Output);
+		}
+
+		public static void EncryptBlock(byte[] Input, ushort[] Key, out byte[] Output)
+		{
+			byte[] result;
+			Encrypt(Input, Key, out result);
+			Output = result;
+		}
+
+		public static void DecryptBlock(byte[] Input, ushort[] Key, out byte[] Output)
+		{
+			byte[] result;
+			Decrypt(Input, Key, out result);
+			Output = result;
+		}
+
+		/// <summary>
+		/// Resizes the context buffers only when they are absent or the wrong length, then reloads
+		/// key and vector and drops any held partial block.
+		/// </summary>
+		public static void InitializeEncryptionCBC(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
+		{
+			if (Context.ExpandedKey == null || ((Array)Context.ExpandedKey).Length != TIDEAExpandedKeyLength)
+			{
+				Context.ExpandedKey = new ushort[TIDEAExpandedKeyLength];
+			}
+			if (Context.Vector == null || ((Array)Context.Vector).Length != 8)
+			{
+				Context.Vector = new byte[8];
+			}
+			if (Context.Tail == null || ((Array)Context.Tail).Length != 8)
+			{
+				Context.Tail = new byte[8];
+			}
+			ExpandKeyForEncryption(Key, out Context.ExpandedKey);
+			Buffer.BlockCopy(InitVector, 0, Context.Vector, 0, 8);
+			Context.TailLen = 0u;
+		}
+
+		public static void InitializeDecryptionCBC(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
+		{
+			if (Context.ExpandedKey == null || ((Array)Context.ExpandedKey).Length != TIDEAExpandedKeyLength)
+			{
+				Context.ExpandedKey = new ushort[TIDEAExpandedKeyLength];
+			}
+			if (Context.Vector == null || ((Array)Context.Vector).Length != 8)
+			{
+				Context.Vector = new byte[8];
+			}
+			if (Context.Tail == null || ((Array)Context.Tail).Length != 8)
+			{
+				Context.Tail = new byte[8];
+			}
+			// The decryption schedule is derived from the encryption one, so both expansions must
+			// run, in this order.
+			ExpandKeyForEncryption(Key, out var ExpandedKey);
+			ExpandKeyForDecryption(ExpandedKey, out Context.ExpandedKey);
+			Buffer.BlockCopy(InitVector, 0, Context.Vector, 0, 8);
+			Context.TailLen = 0u;
+		}
+
+		/// <summary>
+		/// OutSize is a capacity on entry: when it is too small, it receives the needed size and
+		/// false is returned with no state changed.
+		/// </summary>
+		public static bool EncryptCBC(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
+		{
+			byte[] array = new byte[8];
+			byte[] array2 = new byte[8];
+			uint num = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			if (num == 0)
+			{
+				OutSize = 0u;
+				return true;
+			}
+			// Only whole blocks produce output; the rest stays in Tail. TailLen 3 plus 10 new
+			// bytes gives 13, so 8 bytes out and 5 held.
+			uint num2 = (Context.TailLen + num) / 8u * 8u;
+			if (num2 > OutSize)
+			{
+				OutSize = num2;
+				return false;
+			}
+			int num3 = 0;
+			int num4 = 0;
+			if ((OutBuf != null) ? true : false)
+			{
+				if (((Array)OutBuf).Length != num2)
+				{
+					OutBuf = new byte[num2];
+				}
+			}
+			else
+			{
+				OutBuf = new byte[num2];
+			}
+			if (Context.TailLen > 0)
+			{
+				uint num5 = 8u - Context.TailLen;
+				// When the new bytes still do not fill Tail they are only appended, and no output
+				// is produced.
+				if (num5 > num)
+				{
+					SBUtils.__Global.Move(Chunk, num3, Context.Tail, (int)Context.TailLen, (int)num);
+					Context.TailLen += num;
+					num = 0u;
+				}
+				else
+				{
+					SBUtils.__Global.Move(Chunk, num3, Context.Tail, (int)Context.TailLen, (int)num5);
+					num -= num5;
+					for (int i = 0; i <= 7; i++)
+					{
+						array[i] = (byte)(Context.Tail[i] ^ Context.Vector[i]);
+					}
+					Encrypt(array, Context.ExpandedKey, out array2);
+					// Each ciphertext block becomes the vector chained into the next block.
+					Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
+					SBUtils.__Global.Move(array2, 0, OutBuf, num4, 8);
+					num4 += 8;
+					num3 += (int)num5;
+					Context.TailLen = 0u;
+				}
+			}
+			while (num >= 8)
+			{
+				for (int j = 0; j <= 7; j++)
+				{
+					array[j] = (byte)(Chunk[num3 + j] ^ Context.Vector[j]);
+				}
+				num3 += 4;
+				num3 += 4;
+				Encrypt(array, Context.ExpandedKey, out array2);
+				Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
+				SBUtils.__Global.Move(array2, 0, OutBuf, num4, 8);
+				num4 += 8;
+				num -= 8;
+			}
+			if (num > 0)
+			{
+				SBUtils.__Global.Move(Chunk, num3, Context.Tail, 0, (int)num);
+				Context.TailLen = num;
+			}
+			OutSize = num2;
+			return true;
+		}
+
+		/// <summary>
+		/// Unlike the array overload, OutBuf is used as given and must already hold at least the
+		/// computed size.
+		/// </summary>
+		public static bool EncryptCBC(ref TIDEAContext Context, byte[] Chunk, uint InSize, ref byte[] OutBuf, ref uint OutSize)
+		{
+			byte[] array = new byte[8];
+			byte[] array2 = new byte[8];
+			uint inSize = InSize;
+			if (InSize == 0)
+			{
+				OutSize = 0u;
+				return true;
+			}
+			uint num = (Context.TailLen + inSize) / 8u * 8u;
+			if (num > OutSize)
+			{
+				OutSize = num;
+				return false;
+			}
+			int num2 = 0;
+			int num3 = 0;
+			if (Context.TailLen > 0)
+			{
+				uint num4 = 8u - Context.TailLen;
+				if (num4 > inSize)
+				{
+					SBUtils.__Global.Move(Chunk, num2, Context.Tail, (int)Context.TailLen, (int)inSize);
+					Context.TailLen += inSize;
+					inSize = 0u;
+				}
+				else
+				{
+					SBUtils.__Global.Move(Chunk, num2, Context.Tail, (int)Context.TailLen, (int)num4);
+					inSize -= num4;
+					for (int i = 0; i <= 7; i++)
+					{
+						array[i] = (byte)(Context.Tail[i] ^ Context.Vector[i]);
+					}
+					Encrypt(array, Context.ExpandedKey, out array2);
+					Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
+					SBUtils.__Global.Move(array2, 0, OutBuf, num3, 8);
+					num3 += 8;
+					num2 += (int)num4;
+					Context.TailLen = 0u;
+				}
+			}
+			while (inSize >= 8)
+			{
+				for (int j = 0; j <= 7; j++)
+				{
+					array[j] = (byte)(Chunk[num2 + j] ^ Context.Vector[j]);
+				}
+				num2 += 4;
+				num2 += 4;
+				Encrypt(array, Context.ExpandedKey, out array2);
+				Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
+				SBUtils.__Global.Move(array2, 0, OutBuf, num3, 8);
+				num3 += 8;
+				inSize -= 8u;
+			}
+			if (inSize > 0)
+			{
+				SBUtils.__Global.Move(Chunk, num2, Context.Tail, 0, (int)inSize);
+				Context.TailLen = inSize;
+			}
+			OutSize = num;
+			return true;
+		}
+
+		public static bool DecryptCBC(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
+		{
+			byte[] array = new byte[8];
+			int num = 0;
+			int num2 = 0;
+			uint num3 = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			byte[] array2 = new byte[8];
+			if (num3 == 0)
+			{
+				OutSize = 0u;
+				return true;
+			}
+			uint num4 = (Context.TailLen + num3) / 8u * 8u;
+			if (num4 > OutSize)
+			{
+				OutSize = num4;
+				return false;
+			}
+			if ((OutBuf != null) ? true : false)
+			{
+				if (((Array)OutBuf).Length != num4)
+				{
+					OutBuf = new byte[num4];
+				}
+			}
+			else
+			{
+				OutBuf = new byte[num4];
+			}
+			if (Context.TailLen > 0)
+			{
+				uint num5 = 8u - Context.TailLen;
+				if (num5 > num3)
+				{
+					SBUtils.__Global.Move(Chunk, num, Context.Tail, (int)Context.TailLen, (int)num3);
+					Context.TailLen += num3;
+					num3 = 0u;
+				}
+				else
+				{
+					SBUtils.__Global.Move(Chunk, num, Context.Tail, (int)Context.TailLen, (int)num5);
+					num += (int)num5;
+					num3 -= num5;
+					// The ciphertext is saved before decrypting, because the next block chains
+					// with this ciphertext rather than with the plaintext.
+					Buffer.BlockCopy(Context.Tail, 0, array, 0, 8);
+					Decrypt(Context.Tail, Context.ExpandedKey, out array2);
+					for (int i = 0; i <= 7; i++)
+					{
+						OutBuf[num2 + i] = (byte)(array2[i] ^ Context.Vector[i]);
+					}
+					num2 += 8;
+					Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+					Context.TailLen = 0u;
+				}
+			}
+			while (num3 >= 8)
+			{
+				SBUtils.__Global.Move(Chunk, num, array, 0, 8);
+				Decrypt(array, Context.ExpandedKey, out array2);
+				for (int j = 0; j <= 7; j++)
+				{
+					OutBuf[j + num2] = (byte)(array2[j] ^ Context.Vector[j]);
+				}
+				num2 += 8;
+				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+				num += 8;
+				num3 -= 8;
+			}
+			if (num3 > 0)
+			{
+				SBUtils.__Global.Move(Chunk, num, Context.Tail, 0, (int)num3);
+				Context.TailLen = num3;
+			}
+			OutSize = num4;
+			return true;
+		}
+
+		public static bool DecryptCBC(ref TIDEAContext Context, byte[] Chunk, uint InSize, ref byte[] OutBuf, ref uint OutSize)
+		{
+			byte[] array = new byte[8];
+			int num = 0;
+			int num2 = 0;
+			uint inSize = InSize;
+			byte[] array2 = new byte[8];
+			if (InSize == 0)
+			{
+				OutSize = 0u;
+				return true;
+			}
+			uint num3 = (Context.TailLen + inSize) / 8u * 8u;
+			if (num3 > OutSize)
+			{
+				OutSize = num3;
+				return false;
+			}
+			if (Context.TailLen > 0)
+			{
+				uint num4 = 8u - Context.TailLen;
+				if (num4 > inSize)
+				{
+					SBUtils.__Global.Move(Chunk, num, Context.Tail, (int)Context.TailLen, (int)inSize);
+					Context.TailLen += inSize;
+					inSize = 0u;
+				}
+				else
+				{
+					SBUtils.__Global.Move(Chunk, num, Context.Tail, (int)Context.TailLen, (int)num4);
+					num += (int)num4;
+					inSize -= num4;
+					Buffer.BlockCopy(Context.Tail, 0, array, 0, 8);
+					Decrypt(Context.Tail, Context.ExpandedKey, out array2);
+					for (int i = 0; i <= 7; i++)
+					{
+						OutBuf[num2 + i] = (byte)(array2[i] ^ Context.Vector[i]);
+					}
+					num2 += 8;
+					Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+					Context.TailLen = 0u;
+				}
+			}
+			while (inSize >= 8)
+			{
+				SBUtils.__Global.Move(Chunk, num, array, 0, 8);
+				Decrypt(array, Context.ExpandedKey, out array2);
+				for (int j = 0; j <= 7; j++)
+				{
+					OutBuf[j + num2] = (byte)(array2[j] ^ Context.Vector[j]);
+				}
+				num2 += 8;
+				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+				num += 8;
+				inSize -= 8u;
+			}
+			if (inSize > 0)
+			{
+				SBUtils.__Global.Move(Chunk, num, Context.Tail, 0, (int)inSize);
+				Context.TailLen = inSize;
+			}
+			OutSize = num3;
+			return true;
+		}
+
+		/// <summary>
+		/// This mode runs the cipher forward in both directions, so the encryption schedule is
+		/// loaded and the vector is pre-encrypted once.
+		/// </summary>
+		public static void InitializeEncryptionCFB(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
+		{
+			InitializeEncryptionCBC(ref Context, Key, InitVector);
+			Encrypt(InitVector, Context.ExpandedKey, out Context.Vector);
+		}
+
+		public static void InitializeDecryptionCFB(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
+		{
+			InitializeEncryptionCBC(ref Context, Key, InitVector);
+			Encrypt(InitVector, Context.ExpandedKey, out Context.Vector);
+		}
+
+		/// <summary>
+		/// Takes whole blocks only: a length that is not a multiple of 8 or a short capacity sets
+		/// OutSize to 0 and returns false.
+		/// </summary>
+		public static bool EncryptCFB(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
+		{
+			uint n = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			if (n % 8 != 0 || OutSize < n)
+			{
+				OutSize = 0u;
+				return false;
+			}
+			bool result = true;
+			for (uint num = 0u; num < n; num += 8)
+			{
+				// BitConverter uses machine byte order for both reading and writing, so the xor is
+				// bytewise and no layout issue arises.
+				long value = BitConverter.ToInt64(Chunk, (int)num);
+				long value2 = value ^ BitConverter.ToInt64(Context.Vector, 0);
+				Context.Vector = BitConverter.GetBytes(value2);
+				SBUtils.__Global.Move(Context.Vector, 0, OutBuf, (int)num, 8);
+				// The ciphertext block is encrypted to form the keystream for the next block.
+				Encrypt(Context.Vector, Context.ExpandedKey, out Context.Vector);
+			}
+			OutSize = n;
+			return result;
+		}
+
+		public static bool DecryptCFB(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
+		{
+			byte[] array = new byte[8];
+			uint n = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			if (n % 8 != 0 || OutSize < n)
+			{
+				OutSize = 0u;
+				return false;
+			}
+			uint num = 0u;
+			bool result = true;
+			while (num < n)
+			{
+				long value = BitConverter.ToInt64(Chunk, (int)num);
+				long value2 = value ^ BitConverter.ToInt64(Context.Vector, 0);
+				SBUtils.__Global.Move(BitConverter.GetBytes(value2), 0, OutBuf, (int)num, 8);
+				// The next keystream comes from the received ciphertext, so it is kept before the
+				// vector is overwritten.
+				Context.Vector = BitConverter.GetBytes(value);
+				Encrypt(Context.Vector, Context.ExpandedKey, out array);
+				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+				num += 8;
+			}
+			OutSize = n;
+			return result;
+		}
+
+		public static void InitializeEncryptionCFB8(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
+		{
+			InitializeEncryptionCFB(ref Context, Key, InitVector);
+			Context.BytesLeft = 8;
+		}
+
+		public static void InitializeDecryptionCFB8(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
+		{
+			InitializeDecryptionCFB(ref Context, Key, InitVector);
+			Context.BytesLeft = 8;
+		}
+
+		/// <summary>
+		/// One byte at a time: the vector shifts left, the ciphertext byte enters at position 7,
+		/// and after every eighth byte the vector is re-encrypted. BytesLeft carries this count
+		/// across calls.
+		/// </summary>
+		public static bool EncryptCFB8(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
+		{
+			byte[] array = new byte[8];
+			uint num = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			if (OutSize < num)
+			{
+				OutSize = 0u;
+				return false;
+			}
+			bool result = true;
+			for (uint num2 = 0u; num2 < num; num2++)
+			{
+				OutBuf[num2] = (byte)(Chunk[num2] ^ Context.Vector[0]);
+				for (int i = 0; i <= 6; i++)
+				{
+					Context.Vector[i] = Context.Vector[i + 1];
+				}
+				Context.Vector[7] = OutBuf[num2];
+				Context.BytesLeft--;
+				if (Context.BytesLeft != 0)
+				{
+					continue;
+				}
+				Encrypt(Context.Vector, Context.ExpandedKey, out array);
+				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+				Context.BytesLeft = 8;
+			}
+			OutSize = num;
+			return result;
+		}
+
+		public static bool DecryptCFB8(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
+		{
+			byte[] array = new byte[8];
+			uint num = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			if (OutSize < num)
+			{
+				OutSize = 0u;
+				return false;
+			}
+			bool result = true;
+			for (uint num2 = 0u; num2 < num; num2++)
+			{
+				OutBuf[num2] = (byte)(Chunk[num2] ^ Context.Vector[0]);
+				for (int i = 0; i <= 6; i++)
+				{
+					Context.Vector[i] = Context.Vector[i + 1];
+				}
+				// Decryption feeds back the incoming ciphertext byte, which keeps its vector in
+				// step with the encrypting side.
+				Context.Vector[7] = Chunk[num2];
+				Context.BytesLeft--;
+				if (Context.BytesLeft != 0)
+				{
+					continue;
+				}
+				Encrypt(Context.Vector, Context.ExpandedKey, out array);
+				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+				Context.BytesLeft = 8;
+			}
+			OutSize = num;
+			return result;
+		}
+
+		/// <summary>
+		/// There is no buffered data to flush in this mode.
+		/// </summary>
+		public static bool FinalizeEncryptionCFB8(ref TIDEAContext Context)
+		{
+			return true;
+		}
+
+		public static bool FinalizeDecryptionCFB8(ref TIDEAContext Context)
+		{
+			return true;
+		}
+
+		/// <summary>
+		/// Multiplication modulo 65537 with 0 standing for 65536. The uint product of two nonzero
+		/// operands is at most 65535*65535, so it fits.
+		/// </summary>
+		internal static ushort Multiply(ushort X, ushort Y)
+		{
+			uint num = (uint)(X * Y);
+			if (num == 0)
+			{
+				// A zero product means one operand is 0, which stands for 65536, so the result is
+				// 1 minus the other operand modulo 65537.
+				return (ushort)(65537 - X - Y);
+			}
+			ushort num2 = (ushort)(num >> 16);
+			ushort num3 = (ushort)((num << 16) >> 16);
+			// Uses 2^16 ≡ -1 modulo 65537: low minus high, plus 1 when the subtraction wrapped.
+			num2 = (ushort)(num3 - num2);
+			if (num3 < num2)
+			{
+				num2++;
+			}
+			return num2;
+		}
+
+		/// <summary>
+		/// Multiplicative inverse modulo 65537 by the extended Euclidean algorithm; 0 and 1 are
+		/// their own inverses.
+		/// </summary>
+		internal static ushort Invert(ushort X)
+		{
+			ushort result;
+			if (X <= 1)
+			{
+				result = X;
+			}
+			else
+			{
+				ushort num = 1;
+				ushort num2 = (ushort)(65537 / X);
+				ushort num3 = (ushort)(65537 % X);
+				while (num3 != 1)
+				{
+					ushort num4 = (ushort)(X / num3);
+					X = (ushort)(X % num3);
+					num = (ushort)(num + num2 * num4);
+					if (X == 1)
+					{
+						return num;
+					}
+					num4 = (ushort)(num3 / X);
+					num3 = (ushort)(num3 % X);
+					num2 = (ushort)(num2 + num * num4);
+				}
+				// Returns the negated coefficient, reduced modulo 65536.
+				result = (ushort)(1 - num2);
+			}
+			return result;
+		}
+	}
+}

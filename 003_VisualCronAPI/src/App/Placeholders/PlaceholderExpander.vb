@@ -1,0 +1,56 @@
+Imports Microsoft.VisualBasic
+Imports System
+Imports System.Linq
+Imports System.Text.RegularExpressions
+Imports VisualCron
+
+Namespace App.Placeholders
+	Friend Partial Class PlaceholderExpander
+		Private Const VariablePattern As String = ":\w{1,}:"
+		Private Const FunctionCallPattern As String = "\{([^\{\}\[\]\(]+)\(([^\{\}\[\]\(]*)\)\}"
+		Friend _server As VisualCronAPI.Server
+		Public _job As JobClass = Nothing
+		Public _task As TaskClass = Nothing
+		Friend _taskRunId As String = String.Empty
+		Private _variableRegex As Regex
+		Private _functionCallRegex As Regex
+		Public Sub New(ByVal s As VisualCronAPI.Server, ByVal j As JobClass, ByVal t As TaskClass, ByVal trid As String)
+			Me._server = s
+			Me._job = j
+			Me._task = t
+			Me._taskRunId = trid
+			Me._variableRegex = New Regex(StringDecoder.v(""))
+			Me._functionCallRegex = New Regex(StringDecoder.v(""))
+		End Sub
+
+		Public Sub New()
+			Me._variableRegex = New Regex(StringDecoder.v(""))
+			Me._functionCallRegex = New Regex(StringDecoder.v(""))
+		End Sub
+
+		Private _nestingLimit As Integer = 3
+		Private Function ExtractVariableName(ByVal c As String) As String
+			Dim i As String = c
+			Dim start As Integer = i.IndexOf(StringDecoder.v("KAA="))
+			Return c.Substring(start + 1, c.Length - start - 3)
+		End Function
+
+		Private Function SplitFunctionArguments(ByVal c As String) As String()
+			Dim separator As String = StringDecoder.v("LAA=")
+			Dim r As String = c
+
+			If r.Contains(StringDecoder.v("fAA=")) Then
+				separator = StringDecoder.v("fAA=")
+			End If
+
+			Dim arg As String = Me.ExtractVariableName(c)
+
+			If arg = "" Then
+				Return Nothing
+			End If
+
+			Return arg.Split(separator.ToCharArray())
+		End Function
+
+	End Class
+End Namespace

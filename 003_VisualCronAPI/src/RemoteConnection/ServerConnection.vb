@@ -1,0 +1,330 @@
+Imports System.Timers
+Imports System.Threading
+Imports System.Net.Sockets
+Imports System.IO
+Imports System.Net.Security
+Imports System.Security.Cryptography.X509Certificates
+Imports System.Security.Authentication
+
+Namespace RemoteConnection
+Partial Friend Class ServerConnection
+
+   Friend Server As VisualCronAPI.Server = Nothing
+   Friend Client As VisualCronAPI.Client = Nothing
+   Private Shared Cache As New Hashtable
+
+   Public IsRunning As Boolean = True
+   Public Tcp As TcpClient '< Client object
+#If Not PocketPC Then
+
+   Public SecureStream As SslStream '< Network stream
+
+#End If
+   Public Attempts As Integer
+   Public ServerName As String
+
+#If Not PocketPC Then
+   ''' <summary>
+   ''' Validate remote peer certificate
+   ''' </summary>
+   Public Shared Function ValidateServerCertificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal policyErrors As SslPolicyErrors) As Boolean
+
+      If (policyErrors = SslPolicyErrors.None) Then
+         Return True
+      End If
+
+      Console.WriteLine(StringDecoder.v("QwBlAHIAdABpAGYAaQBjAGEAdABlACAAZQByAHIAbwByADoAIAB7ADAAfQA="), policyErrors)
+      Return False
+
+   End Function
+
+#End If
+
+#Region "Events"
+
+   ''' <summary>
+   ''' Connected to server
+   ''' </summary>
+   Private Sub OnConnected(ByVal Sender As ServerConnection)
+
+      Server.SetBusy(True)
+
+      VisualCronAPI.LogAPI.WriteLogEntry(VisualCronAPI.LogAPI.LogEventType.Information, StringDecoder.v("UwBvAGMAawBlAHQAIABjAG8AbgBuAGUAYwB0AGUAZAAuAA=="))
+      PingTimer.Interval = 60000
+      PingTimer.Start()
+
+      VisualCronAPI.Client.RaiseOnConnected(Client, Server)
+
+   End Sub
+
+   ''' <summary>
+   ''' Socket exception
+   ''' </summary>
+   Private Sub OnSocketError(ByVal Sender As ServerConnection, ByVal ex As SocketException)
+
+      IsRunning = False
+
+      VisualCronAPI.LogAPI.WriteLogEntry(VisualCronAPI.LogAPI.LogEventType.Warning, StringDecoder.v("UwBvAGMAawBlAHQAIABlAHIAcgBvAHIALAAgAGUAcgByADoAIAA=") & ex.Message & StringDecoder.v("LAAgAG4AdQBtAGIAZQByADoAIAA=") & ex.ErrorCode.ToString())
+
+      Select Case ex.ErrorCode
+
+         Case 0
+            If Not Tcp.Connected Then
+               RaiseEvent Disconnected(Me)
+            End If
+
+         ' Host not found
+         Case 11001
+            VisualCronAPI.ExceptionHandler.RaiseException(ex)
+
+         ' Connection refused
+         Case 10061
+            VisualCronAPI.ExceptionHandler.RaiseException(ex)
+
+         Case Else
+            VisualCronAPI.ExceptionHandler.RaiseException(ex)
+
+      End Select
+
+   End Sub
+
+   Friend Function MarkDisconnected() As Boolean
+
+      IsRunning = False
+      Return False
+
+   End Function
+
+   ''' <summary>
+   ''' Disconnect
+   ''' </summary>
+   Friend Sub Disconnect(ByVal Sender As ServerConnection)
+
+      Server.SetBusy(False)
+
+      IsRunning = False
+      PingTimer.Stop()
+
+      VisualCronAPI.LogAPI.WriteLogEntry(VisualCronAPI.LogAPI.LogEventType.Information, StringDecoder.v("UwBvAGMAawBlAHQAIABkAGkAcwBjAG8AbgBuAGUAYwB0AGUAZAA="))
+      ak()
+
+      Try
+
+         If Not Tcp Is Nothing Then
+            Tcp.Close()
+            Tcp = Nothing
+         End If
+
+         If Not Sender Is Nothing Then
+            If Not Sender.Tcp Is Nothing Then
+               Sender.Tcp.Close()
+               Sender.Tcp = Nothing
+            End If
+            Sender = Nothing
+         End If
+
+         If Not ReadThread Is Nothing Then
+            ReadThread = Nothing
+         End If
+
+         If Not SendQueue Is Nothing Then
+            SendQueue.Clear()
+         End If
+
+      Catch ex As Exception
+         VisualCronAPI.LogAPI.WriteLogEntry(VisualCronAPI.LogAPI.LogEventType.Warning, StringDecoder.v("TwBuAEQAaQBzAGMAbwBuAG4AZQBjAHQAIABlAHIAcgBvAHIAOgAgAA==") & ex.Message)
+         RaiseEvent ErrorOccurred(Me, New SocketException)
+      Finally
+         VisualCronAPI.Client.rlyPHusgC(Client, Server)
+         RaiseEvent Disconnected(Me)
+      End Try
+
+   End Sub
+
+#End Region
+
+#Region "Thread"
+
+#Region "readstream"
+
+   Private WithEvents PingTimer As New System.Timers.Timer
+
+   Private ReadThread As Thread = Nothing
+   Private SendQueue As New Queue(Of Byte())
+   ''' <summary>
+   ''' Read thread
+   ''' </summary>
+   Private Sub ReadLoop()
+
+      Dim receiveBuffer As Byte() = New Byte(8192) {}
+      Dim sendBuffer As Byte() = New Byte(8192) {}
+      Dim terminator As Byte = &H0
+      Dim message As Byte() = Nothing
+      Dim temp As Byte() = Nothing
+      Dim hasData As Boolean = False
+      Dim bytesRead As Integer = -1
+
+      Dim parts As List(Of Byte()) = New List(Of Byte())
+
+      Dim offset As Integer
+      Dim totalLength As Integer
+
+      Try
+
+         While Tcp.Connected And IsRunning
+
+            If Tcp.Available > 0 Then
+               Do
+                  bytesRead = SecureStream.Read(receiveBuffer, 0, receiveBuffer.Length)
+                  If receiveBuffer(bytesRead - 1) = terminator Then
+                     Dim byte_messsage As Byte() = New Byte(bytesRead - 2) {}
+                     Array.Copy(receiveBuffer, byte_messsage, bytesRead - 1)
+
+                     parts.Add(byte_messsage)
+
+                     If parts.Count = 1 Then
+                        Array.Resize(message, parts(parts.Count - 1).Length - 1)
+                        message = parts(0)
+                     Else
+                        totalLength = 0
+                        For Each part As Byte() In parts
+                           totalLength += part.Length
+                        Next
+                        Array.Resize(message, totalLength)
+                        offset = 0
+                        For Each part As Byte() In parts
+                           Array.ConstrainedCopy(part, 0, message, offset, part.Length)
+                           offset += part.Length
+                        Next
+                     End If
+
+                     parts.Clear()
+
+                     Dim bytes As Byte() = CType(message.Clone(), Byte())
+                     rHX51QJ6B(bytes)
+                     Exit Do
+
+                  Else
+                     Dim byte_messsage As Byte() = New Byte(bytesRead - 1) {}
+                     Array.Copy(receiveBuffer, byte_messsage, byte_messsage.Length)
+                     parts.Add(byte_messsage)
+                  End If
+               Loop While bytesRead <> 0
+            End If
+
+            If hasData Then
+               SecureStream.Write(sendBuffer)
+               hasData = False
+            Else
+               SyncLock SendLock
+                  If SendQueue.Count > 0 Then
+                     sendBuffer = SendQueue.Dequeue()
+                     hasData = True
+                  End If
+               End SyncLock
+            End If
+
+            Thread.Sleep(7)
+         End While
+
+      Catch ex As System.IO.IOException
+         Disconnect(Me)
+      Catch ex As System.NullReferenceException
+         Disconnect(Me)
+      Catch ex As SocketException
+         RaiseEvent ErrorOccurred(Me, ex)
+         Exit Sub
+      Catch ex As Exception
+         VisualCronAPI.LogAPI.WriteLogEntry(VisualCronAPI.LogAPI.LogEventType.Warning, StringDecoder.v("UwBvAGMAawBlAHQAbABvAG8AcAAgAGUAcgByAG8AcgA6ACAA") & ex.ToString())
+
+         If Me.Tcp.Connected Then
+            VisualCronAPI.LogAPI.WriteLogEntry(VisualCronAPI.LogAPI.LogEventType.Warning, StringDecoder.v("") & ex.ToString())
+         End If
+         Exit Sub
+      End Try
+
+      RaiseEvent Disconnected(Me)
+
+      VisualCronAPI.LogAPI.WriteLogEntry(VisualCronAPI.LogAPI.LogEventType.Information, StringDecoder.v("UwBvAGMAawBlAHQAIABlAHgAaQB0AGUAZAAhAA=="))
+
+   End Sub
+
+#End Region
+
+#Region "send"
+
+   Private SendLock As New Object
+   ''' <summary>
+   ''' Send data
+   ''' </summary>
+   Friend Sub SendMessage(ByVal data As Object, Optional ByVal Compress As Boolean = False)
+
+      Dim bytes As Byte() = Compression2.Compressor.Csbm9hMq0(data)
+      If Server.ConnectionHandler.UseCompression = True And Compress = False Then bytes = App.Compression.StringCodec.Compress(bytes)
+
+      If ReadThread Is Nothing Then
+         RaiseEvent Disconnected(Me)
+         Exit Sub
+      End If
+
+      If Not ReadThread.IsAlive And IsSocketConnected() Then
+         RaiseEvent Disconnected(Me)
+         Exit Sub
+      End If
+
+      If Not IsSocketConnected() Then
+         RaiseEvent ErrorOccurred(Me, New SocketException())
+         Exit Sub
+      End If
+
+      SyncLock SendLock
+         Array.Resize(bytes, bytes.Length + 1)
+         bytes(bytes.Length - 1) = 0
+         SendQueue.Enqueue(bytes)
+      End SyncLock
+
+   End Sub
+
+#End Region
+
+#Region "connected"
+
+   Public Function IsSocketConnected() As Boolean
+      If Tcp Is Nothing Then Return False
+
+      Return Tcp.Connected
+
+   End Function
+
+#End Region
+
+#Region "ping"
+
+   ''' <summary>
+   ''' Ping timer
+   ''' </summary>
+   Private Sub PingTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles PingTimer.Elapsed
+      Dim message As New VisualCron.MessageClass, obj_ping As New VisualCron.PingClass
+      message.MessageType = VisualCron.MessageClass.MType.Ping
+      message.Ping = obj_ping
+      SendMessage(message, False)
+   End Sub
+
+#End Region
+
+   Friend Class ConnectionEvents
+      Public Delegate Sub ConnectingHandler(ByVal s As ServerConnection)
+      Public Delegate Sub DisconnectedHandler(ByVal s As ServerConnection)
+      Public Delegate Sub ErrorHandler(ByVal s As ServerConnection, ByVal ex As SocketException)
+      Public Delegate Sub MessageHandler(ByVal s As ServerConnection, ByVal data As Object)
+   End Class
+
+   Public Event Connecting As ConnectionEvents.ConnectingHandler
+   Public Event Disconnected As ConnectionEvents.DisconnectedHandler
+   Public Event ErrorOccurred As ConnectionEvents.ErrorHandler
+   Public Event MessageReceived As ConnectionEvents.MessageHandler
+
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,449 @@
+#Region "Imports"
+Imports System.Security.Cryptography
+Imports System.Security.Cryptography.X509Certificates
+Imports System.Threading
+
+Imports System.Runtime.InteropServices
+
+Imports System.Net.Sockets
+Imports System.Net.Security
+
+Imports System.IO.Compression
+
+Imports Definitions
+
+#End Region
+
+Namespace VisualCronService
+Public Class Handlers
+
+
+#Region "Fields"
+
+#End Region
+
+#Region "Properties"
+
+    Public Delegate Sub SendToAllDelegate(ByVal row As Byte(), ByVal hashcode As Integer)
+    Public Delegate Sub SendPrivateDelegate(ByVal row As Byte(), ByVal hashcode As Integer)
+
+    Public Shared Event SendToAllEvent As SendToAllDelegate
+    Public Shared Event SendPrivateEvent As SendPrivateDelegate
+
+    Shared _Handlers As New ArrayList
+
+#End Region
+
+#Region "Methods"
+
+
+#End Region
+
+End Class
+
+Public Class ConnectionAPI
+
+#Region "Fields"
+
+#End Region
+
+#Region "Properties"
+
+    Public Shared Connections As New Hashtable
+    Shared _connect As New Object
+
+    Public Shared SSC As SocketServerClass
+
+#End Region
+
+#Region "Methods"
+
+#End Region
+
+#Region "Sub-Classes"
+
+#End Region
+
+End Class
+
+
+Public Class SocketServerClass
+
+#Region "Fields"
+
+    Private iAddress As System.Net.IPAddress
+    Private iPort As Integer
+    Private server As TcpListener
+#End Region
+
+#Region "Properties"
+
+    Public Shared serverCertificate As X509Certificate = Nothing
+    Public Active As Boolean
+#End Region
+
+#Region "Methods"
+
+#End Region
+
+End Class
+
+Public Class ClientThreadClass
+
+#Region "Fields"
+
+    Dim client As System.Net.Sockets.TcpClient
+    Dim SslStream As SslStream
+
+
+#End Region
+
+#Region "Properties"
+
+    Private SSRows As Queue(Of Byte())
+    Dim syncObject As New Object
+
+
+    Public Active As Boolean
+
+    Private activationcounter As Integer
+
+
+    Private UseSSL As Boolean
+
+    Property LoggedIn As Boolean
+    Public UseCompression As Boolean
+
+    Dim dirOUT As String
+
+#End Region
+
+#Region "Methods"
+
+#End Region
+
+End Class
+
+Public Class TaskFoundationClass
+
+#Region "Fields"
+
+    Shared TaskProcessList As New ArrayList
+
+#End Region
+
+#Region "Properties"
+
+    Public Result As Integer
+
+
+#End Region
+
+#Region "Methods"
+
+
+#End Region
+
+End Class
+
+Public Class FunctionsAPI
+
+#Region "Enums"
+
+    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" _
+                      (ByVal hProcess As IntPtr, _
+                       ByVal dwMinimumWorkingSetSize As Int32, _
+                       ByVal dwMaximumWorkingSetSize As Int32) As Integer
+
+#End Region
+
+#Region "Fields"
+
+    Shared randomTimer As New System.Timers.Timer
+    Shared SortNextRunTimer As New System.Timers.Timer
+    Shared MemoryLock As New Object
+
+#End Region
+
+#Region "Properties"
+#End Region
+
+#Region "Methods"
+#End Region
+
+End Class
+
+Public Class clsTimePutter
+    Inherits Queue
+
+
+#Region "Fields"
+    Private isRunning As Boolean
+#End Region
+
+#Region "Properties"
+
+    Private LastCheck As DateTime
+    Public Property Alive As Boolean
+    Private CountDown As Boolean
+    Private Zero As Integer
+#End Region
+
+#Region "Methods"
+
+#End Region
+
+End Class
+
+Public Class clsTimePicker
+
+#Region "Fields"
+
+#End Region
+
+#Region "Properties"
+    Public Property Alive As Boolean
+    Private ZeroCount As Boolean
+
+    Private lastTick As DateTime
+    Private TimeTickProcessed As TimeTick
+    Private zero As Integer
+    Private Tasks_StartsAt As New Hashtable
+
+    Private Decending As Boolean
+    Shared Lock As New Object
+    Shared TickLock As New Object
+
+#End Region
+
+#Region "Methods"
+
+#End Region
+
+End Class
+
+Public Class MessageAPI
+
+#Region "Fields"
+
+#End Region
+
+#Region "Properties"
+
+
+#End Region
+
+#Region "Methods"
+
+#End Region
+
+#Region "Classes, Enums"
+
+
+#End Region
+
+End Class
+
+Public Class TriggerAPI
+
+#Region "Fields"
+
+#End Region
+
+#Region "Properties"
+    Shared _triggerevents As New ArrayList
+    Shared Triggers As New Dictionary(Of String, EventFoundationClass)
+
+#End Region
+
+#Region "Methods"
+
+
+#End Region
+
+End Class
+
+Public Class TimeAPI
+
+#Region "Fields"
+
+#End Region
+
+#Region "Properties"
+
+#End Region
+
+#Region "Methods"
+
+
+#End Region
+
+End Class
+
+Public Class TimeTick
+    Private _DateTime As System.DateTime
+    Private _Year, _Month, _Day, _WeekDay, _Hour, _Minute, _Second As Integer
+
+    Public Property DateTime As System.DateTime
+        Get
+            Return _DateTime
+        End Get
+        Set(ByVal value As System.DateTime)
+            _DateTime = value
+        End Set
+    End Property
+
+    Public Property Year As Integer
+        Get
+            Return _Year
+        End Get
+        Set(ByVal value As Integer)
+            _Year = value
+        End Set
+    End Property
+
+    Public Property Month As Integer
+        Get
+            Return _Month
+        End Get
+        Set(ByVal value As Integer)
+            _Month = value
+        End Set
+    End Property
+
+    Public Property Day As Integer
+        Get
+            Return _Day
+        End Get
+        Set(ByVal value As Integer)
+            _Day = value
+        End Set
+    End Property
+
+    Public Property WeekDay As Integer
+        Get
+            Return _WeekDay
+        End Get
+        Set(ByVal value As Integer)
+            _WeekDay = value
+        End Set
+    End Property
+
+    Public Property Hour As Integer
+        Get
+            Return _Hour
+        End Get
+        Set(ByVal value As Integer)
+            _Hour = value
+        End Set
+    End Property
+
+    Public Property Minute As Integer
+        Get
+            Return _Minute
+        End Get
+        Set(ByVal value As Integer)
+            _Minute = value
+        End Set
+    End Property
+
+    Public Property Second As Integer
+        Get
+            Return _Second
+        End Get
+        Set(ByVal value As Integer)
+            _Second = value
+        End Set
+    End Property
+End Class
+
+Public Class TimeExceptionsAPI
+
+#Region "Fields"
+
+#End Region
+
+#Region "Properties"
+
+    Shared ExceptionEvents As New ArrayList
+    Public Shared TimeExceptionSet As New Hashtable
+    Public Delegate Sub DelegateAddTimeException(ByVal tec As TimeExceptionClass)
+    Public Delegate Sub DelegateUpdateTimeException(ByVal tec As TimeExceptionClass)
+    Public Delegate Sub DelegateRemoveTimeException(ByVal tec As TimeExceptionClass)
+    Public Shared Event EventAddTimeException As DelegateAddTimeException
+    Public Shared Event EventUpdateTimeException As DelegateUpdateTimeException
+    Public Shared Event EventRemoveTimeException As DelegateRemoveTimeException
+    Public Shared ExceptionLock As New Object
+
+#End Region
+
+#Region "Methods"
+
+
+#End Region
+
+End Class
+
+Partial Public Class JobProcessClass
+    Implements IDisposable
+
+#Region "Fields"
+
+    Shared JobProcessesList As New ArrayList
+
+#End Region
+
+#Region "Properties"
+
+    Public Active As Boolean
+
+    Private Jobrunning As Integer
+
+
+    Private InitLock As Object
+    Private CompletionLock As Object
+    Private TimeOutNext As Boolean
+
+    Private JobTimer As System.Threading.Timer
+    Private TimeOutCallBack As System.Threading.TimerCallback
+    Private _timeout As System.TimeSpan
+    Private stpWatch As System.Diagnostics.Stopwatch
+    Private JobProcessLog_Disposed As Boolean
+
+#End Region
+
+#Region "Methods"
+
+
+#End Region
+
+End Class
+
+Public Class ProcessAPI
+
+#Region "Fields"
+
+    Public Shared ProcessSleepTime As Integer = 500
+    Shared JobProcessLock As New Object
+    Shared TaskExecuteLock As New Object
+    Shared TaskProcessIncrement As Integer = 0
+    Public Shared TaskProcesses As New Dictionary(Of Integer, TaskProcessClass)
+#End Region
+
+#Region "Properties"
+
+    Public Shared JobProcesses As New Dictionary(Of Integer, JobProcessClass)
+
+    Shared JobProcessesLock As New Object
+    Shared AccessProcessesLock As New Object
+    Shared JobProcessIncrement As Integer = 0
+
+#End Region
+
+#Region "Methods"
+
+#End Region
+
+End Class
+
+End Namespace

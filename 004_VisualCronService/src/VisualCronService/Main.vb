@@ -1,0 +1,273 @@
+Imports Babel
+Imports System.Threading
+Imports System.IO
+Namespace VisualCronService
+Partial Module Main
+    Public Delegate Sub StartupDelegate()
+
+    Public B As New Babel.Functions
+    Public TimePutter As New clsTimePutter()
+    Public ThreadTimePicker As Thread
+    Public ThreadTimePutter As Thread
+    Public TimePicker As New clsTimePicker
+    ''' <summary>
+    ''' MONTHS holds 12 months, STATUS holds 3 codes, and InitDays fills only DAYS indexes 0–6.
+    ''' </summary>
+    Public MONTHS(11) As MonthClass
+    Public DAYS(30) As DayClass
+    Public STATUS(2) As StatusCodeClass
+    Public ERROR_FILE_NOT_FOUND As Integer = 2
+    Public ERROR_ACCESS_DENIED As Integer = 5
+    Private ssc As New SocketServerClass
+
+    Public Sub main()
+        StartService()
+    End Sub
+
+    ''' <summary>
+    ''' Startup finishes before the socket listener starts, so clients connect only after jobs and
+    ''' next run times are ready.
+    ''' </summary>
+    Public Sub StartService()
+        Startup()
+        ssc.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Slots run Monday first with Sunday last, which matches DayOK's weekday indexing. Each Id
+    ''' follows .NET DayOfWeek, where Sunday is 0.
+    ''' </summary>
+    Public Sub InitDays()
+        Dim d As New DayClass
+        d.Id = 1
+        d.Name = B.GetWord("DTE_MONDAY", 65535)
+        DAYS(0) = d
+        Dim d2 As New DayClass
+        d2.Id = 2
+        d2.Name = B.GetWord("DTE_TUESDAY", 65535)
+        DAYS(1) = d2
+        Dim d3 As New DayClass
+        d3.Id = 3
+        d3.Name = B.GetWord("DTE_WEDNESDAY", 65535)
+        DAYS(2) = d3
+        Dim d4 As New DayClass
+        d4.Id = 4
+        d4.Name = B.GetWord("DTE_THURSDAY", 65535)
+        DAYS(3) = d4
+        Dim d5 As New DayClass
+        d5.Id = 5
+        d5.Name = B.GetWord("DTE_FRIDAY", 65535)
+        DAYS(4) = d5
+        Dim d6 As New DayClass
+        d6.Id = 6
+        d6.Name = B.GetWord("DTE_SATURDAY", 65535)
+        DAYS(5) = d6
+        Dim d0 As New DayClass
+        d0.Id = 0
+        d0.Name = B.GetWord("DTE_SUNDAY", 65535)
+        DAYS(6) = d0
+    End Sub
+
+    Public Sub InitMonths()
+        Dim m1 As New MonthClass
+        m1.Id = 1
+        m1.Name = B.GetWord("DTE_JANUARY", 65535)
+        m1.ShortName = B.GetWord("DTE_JANUARY_SHORT", 65535)
+        MONTHS(0) = m1
+        Dim m2 As New MonthClass
+        m2.Id = 2
+        m2.Name = B.GetWord("DTE_FEBRUARY", 65535)
+        m2.ShortName = B.GetWord("DTE_FEBRUARY_SHORT", 65535)
+        MONTHS(1) = m2
+        Dim m3 As New MonthClass
+        m3.Id = 3
+        m3.Name = B.GetWord("DTE_MARS", 65535)
+        m3.ShortName = B.GetWord("DTE_MARS_SHORT", 65535)
+        MONTHS(2) = m3
+        Dim m4 As New MonthClass
+        m4.Id = 4
+        m4.Name = B.GetWord("DTE_APRIL", 65535)
+        m4.ShortName = B.GetWord("DTE_APRIL_SHORT", 65535)
+        MONTHS(3) = m4
+        Dim m5 As New MonthClass
+        m5.Id = 5
+        m5.Name = B.GetWord("DTE_MAY", 65535)
+        m5.ShortName = B.GetWord("DTE_MAY_SHORT", 65535)
+        MONTHS(4) = m5
+        Dim m6 As New MonthClass
+        m6.Id = 6
+        m6.Name = B.GetWord("DTE_JUNE", 65535)
+        m6.ShortName = B.GetWord("DTE_JUNE_SHORT", 65535)
+        MONTHS(5) = m6
+        Dim m7 As New MonthClass
+        m7.Id = 7
+        m7.Name = B.GetWord("DTE_JULY", 65535)
+        m7.ShortName = B.GetWord("DTE_JULY_SHORT", 65535)
+        MONTHS(6) = m7
+        Dim m8 As New MonthClass
+        m8.Id = 8
+        m8.Name = B.GetWord("DTE_AUGUST", 65535)
+        m8.ShortName = B.GetWord("DTE_AUGUST_SHORT", 65535)
+        MONTHS(7) = m8
+        Dim m9 As New MonthClass
+        m9.Id = 9
+        m9.Name = B.GetWord("DTE_SEPTEMBER", 65535)
+        m9.ShortName = B.GetWord("DTE_SEPTEMBER_SHORT", 65535)
+        MONTHS(8) = m9
+        Dim m10 As New MonthClass
+        m10.Id = 10
+        m10.Name = B.GetWord("DTE_OCTOBER", 65535)
+        m10.ShortName = B.GetWord("DTE_OCTOBER_SHORT", 65535)
+        MONTHS(9) = m10
+        Dim m11 As New MonthClass
+        m11.Id = 11
+        m11.Name = B.GetWord("DTE_NOVEMBER", 65535)
+        m11.ShortName = B.GetWord("DTE_NOVEMBER_SHORT", 65535)
+        MONTHS(10) = m11
+        Dim m12 As New MonthClass
+        m12.Id = 12
+        m12.Name = B.GetWord("DTE_DECEMBER", 65535)
+        m12.ShortName = B.GetWord("DTE_DECEMBER_SHORT", 65535)
+        MONTHS(11) = m12
+    End Sub 'InitMonths
+
+    ''' <summary>
+    ''' Only logs the exception and its inner exception.
+    ''' </summary>
+    Public Sub ThreadException(ByVal sender As [Object], ByVal e As UnhandledExceptionEventArgs)
+        Dim exoc As Exception = CType(e.ExceptionObject, Exception)
+        LogAPI.Log(LogAPI.EventType.Err, "Global threadexception: " & exoc.ToString & ", source: " & exoc.Source.ToString & ", inner exception: " & If(exoc.InnerException Is Nothing, "", exoc.InnerException.ToString) & ", sender: " & sender.GetType.ToString, Nothing)
+    End Sub
+
+    Public Sub Startup()
+        LogAPI.LogStart(LogAPI.EventType.Debug, "Startup function called")
+        LogAPI.InitLogFile()
+        LogAPI.LogStart(LogAPI.EventType.Debug, "Trying to load settings")
+        SettingsAPI.Load()
+        LogAPI.Log(LogAPI.EventType.Info, "VisualCron - Server: " & SettingsAPI.ServerVersion & " - build: " & SettingsAPI.Build & " - protocol: " & SettingsAPI.ProtocolVersion, Nothing)
+        SettingsAPI.GetComputerName()
+        ActivationAPI.SetHDSerial()
+        ActivationAPI.VerifyLicense()
+        LogAPI.Log(LogAPI.EventType.Info, "License status: " & SettingsAPI.LicenseStatus.ToString, Nothing)
+        If SettingsAPI.LicenseStatus = ActivationAPI.LicStatus.Trial Then
+            ' Whole days until trial end, floored at 0. For example, 2.5 days left logs 2, and an
+            ' expired trial logs 0.
+            Dim tspDifference As TimeSpan = SettingsAPI.TrialEndTime.Subtract(Now)
+            Dim ndays As Integer = tspDifference.Days
+            If ndays < 0 Then
+                ndays = 0
+            End If
+            LogAPI.Log(LogAPI.EventType.Info, "Days left for trial: " & ndays.ToString & " (" & SettingsAPI.TrialEndTime.ToString("yyyy-MM-dd HH:mm:ss") & ")", Nothing)
+        End If
+
+        'Init ra
+        LogAPI.Log(LogAPI.EventType.Debug, "Init RA", Nothing)
+        RunAs.Init("<RUNAS_LICENSE_KEY>")
+
+
+        AddStatusCodes()
+
+        'Load language
+        InitMonths()
+        InitDays()
+        Dim p As New Babel.Project
+
+        ' A language load failure is only logged, and startup continues.
+        Try
+            B.StartupPath = AppDomain.CurrentDomain.BaseDirectory.ToString
+            p = B.LoadProject("vc_lang.xml")
+        Catch ex As Exception
+            LogAPI.Log(LogAPI.EventType.Err, "Could not load language project file: " & ex.ToString, Nothing)
+        End Try
+
+        LogAPI.Log(LogAPI.EventType.Debug, "Loading language", Nothing)
+
+        Try
+            B.LoadLanguages(SettingsAPI.ServerLanguageId)
+        Catch ex As Exception
+            LogAPI.Log(LogAPI.EventType.Err, "Could not load languagefile: " & ex.ToString, Nothing)
+        End Try
+
+
+        Try
+            ' The time exceptions file is optional; when it is missing, the set stays empty.
+            If File.Exists(AppDomain.CurrentDomain.BaseDirectory.ToString & "\settings\timeexceptions.xml") Then
+                XML.LoadTimeExceptions()
+            End If
+        Catch ex As Exception
+            LogAPI.Log(LogAPI.EventType.Err, "Error loading timeexceptions: " & ex.ToString, Nothing)
+        End Try
+
+
+        Try
+            SettingsAPI.LoadNetworkCredentials()
+        Catch ex As Exception
+            LogAPI.Log(LogAPI.EventType.Err, "Error loading networkcredentials: " & ex.ToString, Nothing)
+        End Try
+
+        Try
+            ' When jobs.xml is missing, it is first written from the current job set, so LoadJobs
+            ' has a file to read.
+            If Not File.Exists(AppDomain.CurrentDomain.BaseDirectory.ToString & "\jobs.xml") Then
+                XML.SaveJobs()
+            End If
+            XML.LoadJobs()
+
+        Catch ex As FileNotFoundException
+            LogAPI.Log(LogAPI.EventType.Err, "Could not load jobs (no jobfile defined?): " & ex.ToString, Nothing)
+        Catch ex As Exception
+            LogAPI.Log(LogAPI.EventType.Err, "Could not load jobs: " & ex.ToString, Nothing)
+        End Try
+
+        ' Runs after jobs are loaded and before RunMissed and the worker threads. A job with no
+        ' time found gets Date.MinValue.
+        For Each de As DictionaryEntry In JobAPI.Jobs
+            Dim j As Job = CType(de.Value, Job)
+            j.DateNextExecution = CalcNextExecution(Now, j)
+        Next
+        JobAPI.RunMissed()
+
+        StartTimePickerThread()
+        StartTimePutterThread()
+
+        FunctionsAPI.FlushMemory()
+        FunctionsAPI.Init()
+
+        LogAPI.Log(LogAPI.EventType.Debug, "Startup finished", Nothing)
+    End Sub
+
+    Private Sub AddStatusCodes()
+        ' STATUS order decides meaning: 0 is inactive, 1 is active and 2 is executing, whatever
+        ' the variable names.
+        Dim s1 As New StatusCodeClass
+        Dim s2 As New StatusCodeClass
+        Dim s3 As New StatusCodeClass
+        s1.Status = B.GetWord("STS_INACTIVE", 65535)
+        STATUS(0) = s1
+        s3.Status = B.GetWord("STS_ACTIVE", 65535)
+        STATUS(1) = s3
+        s2.Status = B.GetWord("STS_EXECUTING", 65535)
+        STATUS(2) = s2
+    End Sub
+
+End Module
+End Namespace
+
+Namespace VisualCronService
+''' <summary>
+''' Holds one localized status text; its position in STATUS identifies it.
+''' </summary>
+Friend Class StatusCodeClass
+    Private strStatus As String
+
+    Public Property Status() As String
+        Get
+            Return strStatus
+        End Get
+        Set(Value As String)
+            strStatus = Value
+        End Set
+    End Property
+
+End Class
+End Namespace

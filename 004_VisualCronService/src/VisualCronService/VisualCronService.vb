@@ -1,0 +1,36 @@
+Imports Babel
+Imports System.ComponentModel.Design
+Imports System.Net.Mail
+Imports Microsoft.Win32
+Imports System.Security
+Imports System.Security.Permissions
+Imports System.Windows.Forms
+Imports System.Net.Sockets
+Imports System.Data.Odbc
+Imports System.Data.OleDb
+Imports System.Data.Sql
+Imports System.Data.SqlClient
+Imports System.Data.SqlTypes
+Imports System.ComponentModel
+Imports System.ComponentModel.Design.Serialization
+Imports System.ServiceProcess
+Imports System.Web.Mail
+Imports Definitions
+
+
+Namespace VisualCronService
+''' <summary>
+''' Runs under the Service Control Manager through ServiceBase.
+''' </summary>
+Public Class VisualCronService
+	Inherits ServiceBase
+	''' <summary>
+	''' One list for the whole process; ArrayList is unsynchronized, so concurrent access needs a
+	''' lock.
+	''' </summary>
+	Private Shared handlerList As ArrayList = New ArrayList()
+	Private components As System.ComponentModel.IContainer
+	Private Event EventStartup()
+
+End Class 'VisualCronService
+End Namespace

@@ -1,0 +1,26 @@
+Namespace Workers
+Friend Class ResourceWorker
+    Inherits q.ResourceBase
+    Implements IDisposable
+
+    Private disposed As Boolean
+
+    Public Sub Initialize()
+
+    End Sub
+    ''' <summary>
+    ''' A helper for writing values into CSV output.
+    ''' </summary>
+    Private Function EscapeCSVValue(ByVal value As String) As String
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' The disposing flag tells an explicit Dispose call apart from finalization.
+    ''' </summary>
+    Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
+    End Sub
+    Public Overloads Sub Dispose() Implements IDisposable.Dispose
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,65 @@
+Imports Microsoft.Win32
+
+Namespace d0cdUGg8qnd5KIE8gdM
+    ''' <summary>
+    ''' Reads and writes the application's settings in the registry.
+    ''' </summary>
+    Class RegistrySettings
+        ''' <summary>
+        ''' Writes the value to the registry.
+        ''' </summary>
+        ''' <param name="key">
+        ''' Key.
+        ''' </param>
+        ''' <param name="value">
+        ''' Value.
+        ''' </param>
+        Public Sub WriteRegistryValue(ByVal key As String, ByVal value As Object)
+            Try
+                Dim MpKey As RegistryKey = Registry.LocalMachine
+                ' OpenSubKey returns Nothing when the subkey does not exist, so it is created
+                ' before the value is written.
+                Dim settingsKey As RegistryKey = MpKey.OpenSubKey("Software\V-C", True)
+                If IsNothing(settingsKey) Then
+                    settingsKey = Registry.LocalMachine.CreateSubKey("Software\V-C")
+                    settingsKey.SetValue(key, value)
+                Else
+                    settingsKey.SetValue(key, value)
+                End If
+                settingsKey.Close()
+            Catch ex As Exception
+                ' Errors are logged and swallowed, so callers get no sign that the write failed.
+                AppLogger.EventLogger.FcublkLxT(False, VisualCron.LogClass.EventT.Error, "Error at WriteRegistry: " + ex.ToString(), Nothing, Nothing)
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' Reads the value from the registry.
+        ''' </summary>
+        ''' <param name="Key">
+        ''' Key.
+        ''' </param>
+        ''' <param name="RegValue">
+        ''' Default value.
+        ''' </param>
+        ''' <returns>
+        ''' Value.
+        ''' </returns>
+        Public Function ReadRegistryValue(ByVal Key As String, ByVal RegValue As Object) As Object
+            Try
+                Dim MpKey As RegistryKey = Registry.LocalMachine
+                Dim settingsKey As RegistryKey = MpKey.OpenSubKey("Software\V-C", True)
+                If Not IsNothing(settingsKey) Then
+                    ' GetValue returns RegValue only when the subkey exists but the named value is
+                    ' missing.
+                    Return settingsKey.GetValue(Key, RegValue)
+                End If
+            Catch ex As Exception
+                AppLogger.EventLogger.FcublkLxT(False, VisualCron.LogClass.EventT.Error, "Error at ReadRegistry: " + ex.ToString(), Nothing, Nothing)
+            End Try
+            ' Reached when the subkey is missing or reading failed, so callers get Nothing instead
+            ' of their default in those cases.
+            Return Nothing
+        End Function
+    End Class
+End Namespace
