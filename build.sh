@@ -1,0 +1,22 @@
+#!/bin/bash
+# Builds every part and runs every test under Mono (see README.md).
+set -e
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+if [ -z "$DISPLAY" ]; then
+  Xvfb :99 >/dev/null 2>&1 &
+  XVFB=$!
+  trap 'kill $XVFB 2>/dev/null' EXIT
+  export DISPLAY=:99
+fi
+projects=$(git ls-files '*.vbproj' '*.csproj' | sort)
+for p in $projects; do
+  dotnet build -c Release -nologo -v q "$p"
+done
+runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
+status=0
+for p in $(git ls-files '*/tests/*.vbproj' '*/tests/*.csproj'); do
+  dir=$(dirname "$p"); name=$(basename "${p%.*}")
+  mono "$runner" "$dir/bin/Release/net48/$name.dll" || status=1
+done
+exit $status
