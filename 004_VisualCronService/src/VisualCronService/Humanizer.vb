@@ -45,10 +45,7 @@ Public Class ActivationAPI
         FileNotExist
     End Enum
 
-    Public Enum LicStatus
-        Activated = 0
-        Trial = 1
-    End Enum
+
 
 #End Region
 
@@ -114,7 +111,7 @@ Partial Public Class SettingsAPI
     Public Shared ServerId As String
     Public Shared ServerName As String
     Public Shared ActivationCode As String
-    Public Shared LicenseStatus As ActivationAPI.LicStatus = ActivationAPI.LicStatus.Trial
+    Public Shared LicenseStatus As LicenseClass.LicStatus = LicenseClass.LicStatus.Trial
     Public Shared ServerStarted As DateTime = Now
 
 #End Region

@@ -149,7 +149,7 @@ Partial Module Main
         ActivationAPI.SetHDSerial()
         ActivationAPI.VerifyLicense()
         LogAPI.Log(LogAPI.EventType.Info, "License status: " & SettingsAPI.LicenseStatus.ToString, Nothing)
-        If SettingsAPI.LicenseStatus = ActivationAPI.LicStatus.Trial Then
+        If SettingsAPI.LicenseStatus = LicenseClass.LicStatus.Trial Then
             ' Whole days until trial end, floored at 0. For example, 2.5 days left logs 2, and an
             ' expired trial logs 0.
             Dim tspDifference As TimeSpan = SettingsAPI.TrialEndTime.Subtract(Now)
