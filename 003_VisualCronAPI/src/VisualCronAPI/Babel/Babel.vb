@@ -10,6 +10,25 @@ Namespace VisualCronAPI.Babel
 		Private encBabel As System.Text.Encoding
 		Private encDefault As System.Text.Encoding = System.Text.Encoding.Unicode
 		Private _LeftToRight As Boolean
+		Private _StartupPath As String
+
+		''' <summary>
+		''' The folder the language files are read from. When it is not set, the files are read
+		''' from the application's base folder.
+		''' </summary>
+		Public Property StartupPath() As String
+			Get
+				Return _StartupPath
+			End Get
+			Set(ByVal Value As String)
+				_StartupPath = Value
+			End Set
+		End Property
+
+		Private Function GetBasePath() As String
+			If _StartupPath Is Nothing Then Return System.AppDomain.CurrentDomain.BaseDirectory()
+			Return _StartupPath
+		End Function
 
 		Private Property CurrentProject() As VisualCronAPI.Babel.Project
 			Get
@@ -52,7 +71,7 @@ Namespace VisualCronAPI.Babel
 		''' </summary>
 		Public Function LoadProject(ByVal strFileName As String) As VisualCronAPI.Babel.Project
 
-			Dim strPath As String = System.AppDomain.CurrentDomain.BaseDirectory()
+			Dim strPath As String = GetBasePath()
 
 			strPath = strPath.ToString
 
@@ -100,7 +119,7 @@ Namespace VisualCronAPI.Babel
 		Private Sub LoadSingleLanguage(ByVal objLang As Babel.Lang)
 			LanguageSystem.Words.Clear()
 
-			Dim strPath As String = System.AppDomain.CurrentDomain.BaseDirectory()
+			Dim strPath As String = GetBasePath()
 
 			strPath = strPath.ToString
 
@@ -136,7 +155,7 @@ Namespace VisualCronAPI.Babel
 			'** Read xml configuration file
 			'**
 			LanguageTemp.Words.Clear()
-			Dim strPath As String = System.AppDomain.CurrentDomain.BaseDirectory()
+			Dim strPath As String = GetBasePath()
 
 			Dim sr As System.IO.StreamReader = New System.IO.StreamReader((strPath & StringDecoder.v("XABsAGEAbgBnAFwA") & objLang.FileName))
 

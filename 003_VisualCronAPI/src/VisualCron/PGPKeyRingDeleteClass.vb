@@ -1,0 +1,21 @@
+Namespace VisualCron
+
+<Serializable()>
+Public Class PGPKeyRingDeleteClass
+
+    Dim strId As String
+
+    Public Property Id() As String
+        Get
+            Return Me.strId
+        End Get
+        Set(ByVal Value As String)
+            Me.strId = Value
+        End Set
+    End Property
+    Public Sub New()
+        MyBase.New()
+    End Sub
+End Class
+
+End Namespace

@@ -1,0 +1,16 @@
+Namespace VisualCron
+
+<Serializable()>
+Public Class SecSettingClass
+
+    Public Enum SecSettingT
+        None
+        Read
+    End Enum
+
+    Public Sub New()
+        MyBase.New()
+    End Sub
+End Class
+
+End Namespace
