@@ -75,7 +75,7 @@ Public Class frmInstaller
             EventLog.WriteEntry("Error in StopVisualCron3Service, err: ", ex.ToString)
             MsgBox("An error occured while trying to stop the VisualCron 3 service. Please try to do this manually before pressing OK.", , "Error")
         End Try
-        ' The progress bar moves 20 per step, so the five steps reach 100.
+        ' The progress bar moves after each step and reaches 100 after the last.
         progMove.Value = 20
 
         Try
@@ -108,6 +108,16 @@ Public Class frmInstaller
         End Try
 
         progMove.Value = 80
+
+        Try
+            If (CheckBox1.Checked) Then
+                UninstallVisualCron3()
+            End If
+        Catch ex As Exception
+            EventLog.WriteEntry("Error in UninstallVisualCron3, err: ", ex.ToString)
+            MsgBox("An error occured while trying to uninstall VisualCron 3. Please try to do this manually before pressing OK.", , "Error")
+        End Try
+        progMove.Value = 90
 
         Try
             If (chkStartVC4Service.Checked) Then
