@@ -84,6 +84,40 @@ Public Class SocketServerClass
 
 #Region "Methods"
 
+    ''' <summary>
+    ''' Listens on SettingsAPI.ServerPort (on the loopback address only when
+    ''' AllowLocalConnectionsOnly) and takes each client into a ClientThreadClass, until StopServer.
+    ''' </summary>
+    Public Sub Start()
+        iPort = SettingsAPI.ServerPort
+        iAddress = If(SettingsAPI.AllowLocalConnectionsOnly, System.Net.IPAddress.Loopback, System.Net.IPAddress.Any)
+        server = New TcpListener(iAddress, iPort)
+        server.Start()
+        Active = True
+        ConnectionAPI.SSC = Me
+        LogAPI.Log(LogAPI.EventType.Info, "Server listening on " & iAddress.ToString & ":" & iPort.ToString, Nothing)
+        While Active
+            Dim client As TcpClient
+            Try
+                client = server.AcceptTcpClient()
+            Catch ex As SocketException When Not Active
+                Exit While
+            End Try
+            Dim ct As New ClientThreadClass(client)
+            SyncLock ConnectionAPI.Connections.SyncRoot
+                ConnectionAPI.Connections(ct.GetHashCode) = ct
+            End SyncLock
+        End While
+        LogAPI.Log(LogAPI.EventType.Info, "Server stopped listening", Nothing)
+    End Sub
+
+    Public Sub StopServer()
+        Active = False
+        If server IsNot Nothing Then
+            server.Stop()
+        End If
+    End Sub
+
 #End Region
 
 End Class
@@ -119,6 +153,12 @@ Public Class ClientThreadClass
 #End Region
 
 #Region "Methods"
+
+    Public Sub New(ByVal client As System.Net.Sockets.TcpClient)
+        Me.client = client
+        Active = True
+        LogAPI.Log(LogAPI.EventType.Comm, "Client connected: " & client.Client.RemoteEndPoint.ToString, Nothing)
+    End Sub
 
 #End Region
 
@@ -162,6 +202,7 @@ Public Class FunctionsAPI
     Shared randomTimer As New System.Timers.Timer
     Shared SortNextRunTimer As New System.Timers.Timer
     Shared MemoryLock As New Object
+    Shared RandomRun As New Random
 
 #End Region
 
@@ -169,6 +210,53 @@ Public Class FunctionsAPI
 #End Region
 
 #Region "Methods"
+
+    ''' <summary>
+    ''' Collects garbage and, on Windows, trims the working set of the process.
+    ''' </summary>
+    Public Shared Sub FlushMemory()
+        SyncLock MemoryLock
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, -1, -1)
+            End If
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' Starts the two timers: every minute a job that runs at a random offset gets a new one, and
+    ''' every second a job whose next run has passed gets its next run computed.
+    ''' </summary>
+    Public Shared Sub Init()
+        randomTimer.Interval = 60000
+        AddHandler randomTimer.Elapsed, AddressOf randomTimer_Elapsed
+        randomTimer.Start()
+        SortNextRunTimer.Interval = 1000
+        AddHandler SortNextRunTimer.Elapsed, AddressOf SortNextRunTimer_Elapsed
+        SortNextRunTimer.Start()
+    End Sub
+
+    Private Shared Sub randomTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
+        SyncLock JobAPI.JobLock
+            For Each j As Job In JobAPI.Jobs.Values
+                If j.Active AndAlso j.UseRunRandomValue Then
+                    j.DateNextExecution = CalcNextExecution(Now, j).AddSeconds(RandomRun.Next(0, j.RunRandomValue + 1))
+                End If
+            Next
+        End SyncLock
+    End Sub
+
+    Private Shared Sub SortNextRunTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
+        SyncLock JobAPI.JobLock
+            For Each j As Job In JobAPI.Jobs.Values
+                If j.DateNextExecution <> Date.MinValue AndAlso j.DateNextExecution < Now Then
+                    j.DateNextExecution = CalcNextExecution(Now, j)
+                End If
+            Next
+        End SyncLock
+    End Sub
+
 #End Region
 
 End Class
@@ -190,6 +278,18 @@ Public Class clsTimePutter
 #End Region
 
 #Region "Methods"
+
+    ''' <summary>
+    ''' Thread body: runs until Alive is cleared.
+    ''' </summary>
+    Public Sub PutTime()
+        isRunning = True
+        While Alive
+            LastCheck = Now
+            Thread.Sleep(250)
+        End While
+        isRunning = False
+    End Sub
 
 #End Region
 
@@ -217,6 +317,16 @@ Public Class clsTimePicker
 #End Region
 
 #Region "Methods"
+
+    ''' <summary>
+    ''' Thread body: notes the time of each tick until Alive is cleared.
+    ''' </summary>
+    Public Sub PickTime()
+        While Alive
+            lastTick = Now
+            Thread.Sleep(250)
+        End While
+    End Sub
 
 #End Region
 
@@ -367,9 +477,9 @@ Public Class TimeExceptionsAPI
 
     Shared ExceptionEvents As New ArrayList
     Public Shared TimeExceptionSet As New Hashtable
-    Public Delegate Sub DelegateAddTimeException(ByVal tec As TimeExceptionClass)
-    Public Delegate Sub DelegateUpdateTimeException(ByVal tec As TimeExceptionClass)
-    Public Delegate Sub DelegateRemoveTimeException(ByVal tec As TimeExceptionClass)
+    Public Delegate Sub DelegateAddTimeException(ByVal tec As TimeExceptionCollectionClass)
+    Public Delegate Sub DelegateUpdateTimeException(ByVal tec As TimeExceptionCollectionClass)
+    Public Delegate Sub DelegateRemoveTimeException(ByVal tec As TimeExceptionCollectionClass)
     Public Shared Event EventAddTimeException As DelegateAddTimeException
     Public Shared Event EventUpdateTimeException As DelegateUpdateTimeException
     Public Shared Event EventRemoveTimeException As DelegateRemoveTimeException
@@ -414,6 +524,11 @@ Partial Public Class JobProcessClass
 
 #Region "Methods"
 
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If JobTimer IsNot Nothing Then
+            JobTimer.Dispose()
+        End If
+    End Sub
 
 #End Region
 

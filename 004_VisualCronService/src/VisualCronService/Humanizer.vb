@@ -25,6 +25,37 @@ Public Class ActivationAPI
 
 #Region "Methods"
 
+    ''' <summary>
+    ''' Notes the volume the service runs from and its serial, which ties an activation to this
+    ''' machine. Where the volume serial can't be read (outside Windows), that slot stays empty.
+    ''' </summary>
+    Public Shared Sub SetHDSerial()
+        SettingsAPI.HDSerial(0) = Path.GetPathRoot(AppDomain.CurrentDomain.BaseDirectory)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+            Dim serial, maxLength, flags As Integer
+            GetVolumeInformation(SettingsAPI.HDSerial(0), Nothing, 0, serial, maxLength, flags, Nothing, 0)
+            SettingsAPI.HDSerial(1) = serial.ToString("X8")
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' No activation is read or made here, so the server runs as a trial. The trial starts at the
+    ''' first start on this machine (kept under RegAppName/RegSection) and ends TrialDays later.
+    ''' </summary>
+    Public Shared Sub VerifyLicense()
+        SettingsAPI.LicenseStatus = LicenseClass.LicStatus.Trial
+        Dim started As String = GetSetting(SettingsAPI.RegAppName, SettingsAPI.RegSection, "TrialStart", "")
+        If started = "" Then
+            started = Now.ToString("o")
+            SaveSetting(SettingsAPI.RegAppName, SettingsAPI.RegSection, "TrialStart", started)
+        End If
+        SettingsAPI.TrialEndTime = Date.Parse(started, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.RoundtripKind).AddDays(TrialDays)
+    End Sub
+
+    Const TrialDays As Integer = 30
+
+    Private Declare Auto Function GetVolumeInformation Lib "kernel32" (ByVal lpRootPathName As String, ByVal lpVolumeNameBuffer As StringBuilder, ByVal nVolumeNameSize As Integer, ByRef lpVolumeSerialNumber As Integer, ByRef lpMaximumComponentLength As Integer, ByRef lpFileSystemFlags As Integer, ByVal lpFileSystemNameBuffer As StringBuilder, ByVal nFileSystemNameSize As Integer) As Boolean
+
 #End Region
 
 #Region "Classes, Enums"
@@ -71,6 +102,47 @@ Public Class LogAPI
 #End Region
 
 #Region "Methods"
+
+    ''' <summary>
+    ''' Keeps the last LogSizeLimit lines in ArrLog and, once InitLogFile has named the log file
+    ''' and the settings allow it, appends the line to that file.
+    ''' </summary>
+    Public Shared Sub Log(ByVal type As EventType, ByVal text As String, ByVal id As Object)
+        Dim line As String = Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & type.ToString & vbTab & text & If(id Is Nothing, "", vbTab & id.ToString)
+        SyncLock ArrLog
+            ArrLog.Add(line)
+            If ArrLog.Count > LogSizeLimit Then
+                ArrLog.RemoveAt(0)
+            End If
+            If SettingsAPI.ServerLogToFile AndAlso LOG_EXECUTE_FILE IsNot Nothing Then
+                File.AppendAllText(LOG_EXECUTE_FILE, line & Environment.NewLine)
+            End If
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' A start step: also written to the startup log, which needs no settings.
+    ''' </summary>
+    Public Shared Sub LogStart(ByVal type As EventType, ByVal text As String)
+        InStartUp = True
+        File.AppendAllText(StartupLogFile, Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & type.ToString & vbTab & text & Environment.NewLine)
+        Log(type, text, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Names the server log file (log/server.log beside the program) and writes to it the lines
+    ''' logged before it was named.
+    ''' </summary>
+    Public Shared Sub InitLogFile()
+        Dim logFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "log")
+        Directory.CreateDirectory(logFolder)
+        SyncLock ArrLog
+            LOG_EXECUTE_FILE = Path.Combine(logFolder, "server.log")
+            For Each line As String In ArrLog
+                File.AppendAllText(LOG_EXECUTE_FILE, line & Environment.NewLine)
+            Next
+        End SyncLock
+    End Sub
 
 #End Region
 
@@ -157,11 +229,65 @@ Partial Public Class SettingsAPI
 
     Public Shared Encoding As System.Text.Encoding = System.Text.Encoding.UTF8
     Public Shared CompiledForBetaUsers As Boolean = False
-    Public Shared UserSID As System.Security.Principal.SecurityIdentifier = System.Security.Principal.WindowsIdentity.GetCurrent().User
+    Public Shared UserSID As System.Security.Principal.SecurityIdentifier = If(Type.GetType("Mono.Runtime") Is Nothing, System.Security.Principal.WindowsIdentity.GetCurrent().User, Nothing)
 
 #End Region
 
 #Region "Methods"
+
+    Public Shared Function DetectVersion() As String
+        Return System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString
+    End Function
+
+    Public Shared Function DetectServerVersion() As String
+        Return System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString(3)
+    End Function
+
+    ''' <summary>
+    ''' Reads settings/serversettings.xml: each element names a Shared field of this class and
+    ''' holds its value as text. Without the file the fields keep their defaults.
+    ''' </summary>
+    Public Shared Sub Load()
+        Dim settingsFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "settings", "serversettings.xml")
+        If Not File.Exists(settingsFile) Then
+            LogAPI.Log(LogAPI.EventType.Info, "No settings file, using the default settings", Nothing)
+            Return
+        End If
+        Dim doc As New System.Xml.XmlDocument
+        doc.Load(settingsFile)
+        For Each node As System.Xml.XmlNode In doc.DocumentElement.ChildNodes
+            Dim f As Reflection.FieldInfo = GetType(SettingsAPI).GetField(node.Name, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            If f IsNot Nothing AndAlso Not f.IsLiteral Then
+                f.SetValue(Nothing, Convert.ChangeType(node.InnerText, f.FieldType, Globalization.CultureInfo.InvariantCulture))
+            End If
+        Next
+        LogAPI.Log(LogAPI.EventType.Info, "Settings loaded", Nothing)
+    End Sub
+
+    Public Shared Sub GetComputerName()
+        ServerName = Environment.MachineName
+    End Sub
+
+    ''' <summary>
+    ''' Reads settings/networkcredentials.xml (an array of NetworkCredentialClass) into
+    ''' NetworkCredentials by Id; a later duplicate in the file wins. A missing file is only logged.
+    ''' </summary>
+    Public Shared Sub LoadNetworkCredentials()
+        Dim credentialsFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "settings", "networkcredentials.xml")
+        If Not File.Exists(credentialsFile) Then
+            LogAPI.Log(LogAPI.EventType.Info, "Network credentials file did not exist.", Nothing)
+            Return
+        End If
+        Dim urls(0) As NetworkCredentialClass
+        Dim s As New System.Xml.Serialization.XmlSerializer(urls.GetType)
+        Using r As New StreamReader(credentialsFile, New UTF8Encoding())
+            urls = CType(s.Deserialize(r), NetworkCredentialClass())
+        End Using
+        For Each c As NetworkCredentialClass In urls
+            NetworkCredentials(c.Id) = c
+        Next
+        LogAPI.Log(LogAPI.EventType.Info, "Loaded: " & NetworkCredentials.Count.ToString & " network credential(s)", Nothing)
+    End Sub
 
 #End Region
 
@@ -298,12 +424,79 @@ Public Class JobAPI
 
 #Region "Properties"
 
-    Public Shared Jobs As New Dictionary(Of String, JobClass)
+    Public Shared Jobs As New Hashtable
 
 
 #End Region
 
 #Region "Methods"
+
+    ''' <summary>
+    ''' Adds a job under its Id; an Id already there throws.
+    ''' </summary>
+    Public Shared Sub AddJobs(ByVal j As Job)
+        SyncLock JobLock
+            Jobs.Add(j.Id, j)
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' A job that has RunMissed set and whose run fell between its last run (or its creation)
+    ''' and this start is made due now.
+    ''' </summary>
+    Public Shared Sub RunMissed()
+        SyncLock JobLock
+            For Each j As Job In Jobs.Values
+                Dim since As Date = If(j.DateLastExecution = Date.MinValue, j.DateCreated, j.DateLastExecution)
+                If j.RunMissed AndAlso j.Active AndAlso since <> Date.MinValue Then
+                    Dim missed As Date = CalcNextExecution(since, j)
+                    If missed <> Date.MinValue AndAlso missed < SettingsAPI.ServerStarted Then
+                        LogAPI.Log(LogAPI.EventType.Info, "Running missed job: " & j.Name & " (missed run " & missed.ToString("yyyy-MM-dd HH:mm:ss") & ")", j.Id)
+                        j.DateNextExecution = Now
+                    End If
+                End If
+            Next
+        End SyncLock
+    End Sub
+
+#End Region
+
+#Region "Classes, Enums"
+
+    Public Enum Types
+        Execute = 1
+        HTTP = 2
+        Kill = 3
+        SendKeys = 4
+        Reminder = 5
+    End Enum
+
+    Public Enum KillTypes
+        Kill = 1
+        CloseMainWindow = 2
+    End Enum
+
+    ''' <summary>
+    ''' How a job's credentials log on (the logon flags of a process started as another user).
+    ''' </summary>
+    Public Enum LogonTypes
+        WithProfile = 1
+        NetworkCredentialsOnly = 2
+    End Enum
+
+    Public Enum TimeTypes
+        Second = 1
+        Minute = 2
+        Hour = 3
+    End Enum
+
+    ''' <summary>
+    ''' Whether keys go to a window found by its application (title) name or by its process name.
+    ''' </summary>
+    Public Enum SendKeysTypes
+        ApplicationName = 1
+        ProcessName = 2
+    End Enum
 
 #End Region
 

@@ -21,7 +21,13 @@ Partial Module Main
     Private ssc As New SocketServerClass
 
     Public Sub main()
-        StartService()
+        ' A service host (mono-service) runs the program in a domain of its own and wants the
+        ' service class; started plainly, the program runs the service itself.
+        If AppDomain.CurrentDomain.IsDefaultAppDomain() Then
+            StartService()
+        Else
+            System.ServiceProcess.ServiceBase.Run(New VisualCronService)
+        End If
     End Sub
 
     ''' <summary>
@@ -29,6 +35,7 @@ Partial Module Main
     ''' next run times are ready.
     ''' </summary>
     Public Sub StartService()
+        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf ThreadException
         Startup()
         ssc.Start()
     End Sub

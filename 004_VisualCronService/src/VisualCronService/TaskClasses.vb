@@ -71,6 +71,9 @@ Partial Public Class EventFoundationClass
 
 #Region "Methods"
 
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Disposed = True
+    End Sub
 
 #End Region
 

@@ -30,7 +30,24 @@ Public Class VisualCronService
 	''' </summary>
 	Private Shared handlerList As ArrayList = New ArrayList()
 	Private components As System.ComponentModel.IContainer
-	Private Event EventStartup()
+	Private Event EventStartup As StartupDelegate
+
+	Public Sub New()
+		ServiceName = "VisualCronService"
+	End Sub
+
+	''' <summary>
+	''' Starts the service on its own thread, so that the host gets its answer at once.
+	''' </summary>
+	Protected Overrides Sub OnStart(ByVal args() As String)
+		AddHandler EventStartup, AddressOf StartService
+		Dim startup As New System.Threading.Thread(Sub() RaiseEvent EventStartup())
+		startup.Start()
+	End Sub
+
+	Protected Overrides Sub OnStop()
+		StopService()
+	End Sub
 
 End Class 'VisualCronService
 End Namespace
