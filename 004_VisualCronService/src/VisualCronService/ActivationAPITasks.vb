@@ -225,11 +225,12 @@ Public Class FunctionsAPI
     End Sub
 
     ''' <summary>
-    ''' Starts the two timers: every minute a job that runs at a random offset gets a new one, and
-    ''' every second a job whose next run has passed gets its next run computed.
+    ''' Starts the two timers. Each gives a job whose next run went by more than a minute ago
+    ''' (a run left to pass) its next run: the random timer those that run at a random offset,
+    ''' the other timer the rest.
     ''' </summary>
     Public Shared Sub Init()
-        randomTimer.Interval = 60000
+        randomTimer.Interval = 1000
         AddHandler randomTimer.Elapsed, AddressOf randomTimer_Elapsed
         randomTimer.Start()
         SortNextRunTimer.Interval = 1000
@@ -240,7 +241,7 @@ Public Class FunctionsAPI
     Private Shared Sub randomTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
         SyncLock JobAPI.JobLock
             For Each j As Job In JobAPI.Jobs.Values
-                If j.Active AndAlso j.UseRunRandomValue Then
+                If j.UseRunRandomValue AndAlso j.DateNextExecution <> Date.MinValue AndAlso j.DateNextExecution < Now.AddMinutes(-1) Then
                     j.DateNextExecution = CalcNextExecution(Now, j).AddSeconds(RandomRun.Next(0, j.RunRandomValue + 1))
                 End If
             Next
@@ -250,7 +251,7 @@ Public Class FunctionsAPI
     Private Shared Sub SortNextRunTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
         SyncLock JobAPI.JobLock
             For Each j As Job In JobAPI.Jobs.Values
-                If j.DateNextExecution <> Date.MinValue AndAlso j.DateNextExecution < Now Then
+                If Not j.UseRunRandomValue AndAlso j.DateNextExecution <> Date.MinValue AndAlso j.DateNextExecution < Now.AddMinutes(-1) Then
                     j.DateNextExecution = CalcNextExecution(Now, j)
                 End If
             Next

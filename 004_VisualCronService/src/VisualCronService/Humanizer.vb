@@ -97,7 +97,7 @@ Public Class LogAPI
     Public Shared ArrLog As New ArrayList
     Public Shared LogSizeLimit As Integer = 1000
     Public Shared InStartUp As Boolean
-    Public Shared StartupLogFile As String = Application.StartupPath & Humanizer("ȵȺǰ̚˿̞͛ɨʖʼΚվԭοԱ̂ʯϣ")
+    Public Shared StartupLogFile As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c) & Humanizer("ȵȺǰ̚˿̞͛ɨʖʼΚվԭοԱ̂ʯϣ")
 
 #End Region
 

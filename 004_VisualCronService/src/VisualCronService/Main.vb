@@ -181,7 +181,7 @@ Partial Module Main
 
         ' A language load failure is only logged, and startup continues.
         Try
-            B.StartupPath = AppDomain.CurrentDomain.BaseDirectory.ToString
+            B.StartupPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c) & IO.Path.DirectorySeparatorChar
             p = B.LoadProject("vc_lang.xml")
         Catch ex As Exception
             LogAPI.Log(LogAPI.EventType.Err, "Could not load language project file: " & ex.ToString, Nothing)
