@@ -135,7 +135,7 @@ Partial Friend Class ServerConnection
          VisualCronAPI.LogAPI.WriteLogEntry(VisualCronAPI.LogAPI.LogEventType.Warning, StringDecoder.v("TwBuAEQAaQBzAGMAbwBuAG4AZQBjAHQAIABlAHIAcgBvAHIAOgAgAA==") & ex.Message)
          RaiseEvent ErrorOccurred(Me, New SocketException)
       Finally
-         VisualCronAPI.Client.rlyPHusgC(Client, Server)
+         VisualCronAPI.Client.RaiseOnDisconnect(Client, Server)
          RaiseEvent Disconnected(Me)
       End Try
 

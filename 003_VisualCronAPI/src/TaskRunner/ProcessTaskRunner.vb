@@ -173,7 +173,7 @@ Namespace TaskRunner
         ''' Does nothing if no process was started. A failed Kill, for example on a process that has
         ''' already exited, is logged and not rethrown.
         ''' </summary>
-        Sub EndProcess()
+        Sub EndProcess() Implements VisualCron.IForegroundTaskProcess.EndProcess
             If Me._process IsNot Nothing Then
                 Try
                     Me._process.Kill()

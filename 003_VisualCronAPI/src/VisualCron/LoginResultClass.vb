@@ -4,8 +4,8 @@ Namespace VisualCron
 Public Class LoginResultClass
 
     Public Enum ResultT
-        Success
-        Failed
+        Failed = 0
+        Success = 1
     End Enum
 
     Public Sub New()

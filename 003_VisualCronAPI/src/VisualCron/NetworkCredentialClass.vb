@@ -3,10 +3,19 @@ Namespace VisualCron
 <Serializable()>
 Public Class NetworkCredentialClass
 
+    Dim strId As String
     Dim bytUserName As Byte()
     Dim bytPassWord As Byte()
     Dim bytDomain As Byte()
 
+    Public Property Id() As String
+        Get
+            Return Me.strId
+        End Get
+        Set(ByVal Value As String)
+            Me.strId = Value
+        End Set
+    End Property
     Public Property UserName() As Byte()
         Get
             Return Me.bytUserName

@@ -10,6 +10,10 @@ Public Class TaskExecuteClass
 
     Dim bolUseCredentials As Boolean
     Dim bolUseShellExecute As Boolean
+    Dim strCmdLine As String
+    Dim strArguments As String
+    Dim strWorkingDirectory As String
+    Dim strCredential As String
 
     Public Property UseCredentials() As Boolean
         Get
@@ -25,6 +29,38 @@ Public Class TaskExecuteClass
         End Get
         Set(ByVal Value As Boolean)
             Me.bolUseShellExecute = Value
+        End Set
+    End Property
+    Public Property CmdLine() As String
+        Get
+            Return Me.strCmdLine
+        End Get
+        Set(ByVal Value As String)
+            Me.strCmdLine = Value
+        End Set
+    End Property
+    Public Property Arguments() As String
+        Get
+            Return Me.strArguments
+        End Get
+        Set(ByVal Value As String)
+            Me.strArguments = Value
+        End Set
+    End Property
+    Public Property WorkingDirectory() As String
+        Get
+            Return Me.strWorkingDirectory
+        End Get
+        Set(ByVal Value As String)
+            Me.strWorkingDirectory = Value
+        End Set
+    End Property
+    Public Property Credential() As String
+        Get
+            Return Me.strCredential
+        End Get
+        Set(ByVal Value As String)
+            Me.strCredential = Value
         End Set
     End Property
     Public Sub New()

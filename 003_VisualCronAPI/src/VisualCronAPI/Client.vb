@@ -160,11 +160,11 @@ Partial Public Class Client
     ''' Sets the server's Connected flag from the authentication result.
     ''' </summary>
     Private Sub ConnectionAuthenticated(ByVal c As Client, ByVal s As Server)
-        s.Connected = True
+        s.SetConnected(True)
     End Sub
 
     Private Sub ConnectionNotAuthenticated(ByVal c As Client, ByVal s As Server)
-        s.Connected = False
+        s.SetConnected(False)
     End Sub
 
     Private Function GetBuild() As String

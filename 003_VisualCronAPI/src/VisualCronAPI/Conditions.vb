@@ -94,6 +94,18 @@ Partial Public Class Conditions
     Next
   End Sub
 
+  Friend Sub Trigger_OnConditionSetAdded(ByVal cs As VisualCron.ConditionSetClass)
+    SyncLock _syncRoot
+      If GetConditionSets().ContainsKey(cs.Id) Then
+        GetConditionSets()(cs.Id) = cs
+        RaiseEvent EventOnConditionSetUpdated(cs)
+      Else
+        GetConditionSets().Add(cs.Id, cs)
+        RaiseEvent EventOnConditionSetAdded(cs)
+      End If
+    End SyncLock
+  End Sub
+
   Friend Function Trigger_OnConditionRemoved(ByVal c As VisualCron.ConditionDeleteClass) As Boolean
     SyncLock _syncRoot
       If GetConditionSets().ContainsKey(c.ConditionSetId) Then
@@ -154,7 +166,7 @@ Partial Public Class Conditions
     Dim rcs As VisualCron.ConditionSetClass
     If _server.Send(m) Then
       Try
-        rcs = DirectCast(_server.TicbPdURM(id), VisualCron.ConditionSetClass)
+        rcs = DirectCast(_server.WaitForReply(id), VisualCron.ConditionSetClass)
       Catch ex As Server.ReplyTimeoutException
         rcs = Nothing
       End Try
@@ -206,7 +218,7 @@ Partial Public Class Conditions
     Dim r As Boolean
     If _server.Send(m) Then
       Try
-        r = DirectCast(_server.TicbPdURM(id), Boolean)
+        r = DirectCast(_server.WaitForReply(id), Boolean)
       Catch ex As Server.ReplyTimeoutException
         r = False
       End Try

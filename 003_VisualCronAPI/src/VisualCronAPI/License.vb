@@ -4,8 +4,7 @@ Namespace VisualCronAPI
 ''' <summary>
 ''' ComClass needs a public parameterless constructor, which the explicit Sub New provides.
 ''' </summary>
-<ComClass(), _
-System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
+<ComClass()> _
 Public Class License
     Sub New()
         MyBase.New()

@@ -103,6 +103,9 @@ Public Class LogAPI
         Critical = 3
         Info = 4
         Err = 5
+        Information = Info
+        [Error] = Err
+        Notice = 6
     End Enum
 
     Public Enum LogLevelType

@@ -98,7 +98,7 @@ Namespace VisualCronAPI
             Dim strMsgId As String = m.SetId
             If ServerConnection.Send(m) Then
                 Try
-                    ret = ServerConnection.WaitFor(strMsgId)
+                    ret = ServerConnection.WaitForReply(strMsgId)
                 Catch ex As Server.ReplyTimeoutException
                     ret = Nothing
                 End Try
@@ -148,7 +148,7 @@ Namespace VisualCronAPI
             Dim strMsgId As String = m.SetId
             If ServerConnection.Send(m) Then
                 Try
-                    ret = ServerConnection.WaitFor(strMsgId)
+                    ret = ServerConnection.WaitForReply(strMsgId)
                 Catch ex As Server.ReplyTimeoutException
                     ret = False
                 End Try

@@ -32,7 +32,7 @@ Namespace VisualCronAPI
                     Try
                         ' A reply timeout is turned into Nothing, so Nothing can mean refused,
                         ' unsent or timed out.
-                        _su = CType(_server.GetReply(iD), VisualCron.SecUserClass)
+                        _su = CType(_server.WaitForReply(iD), VisualCron.SecUserClass)
                     Catch ex As Server.ReplyTimeoutException
                         _su = Nothing
                         Exit Try
@@ -143,7 +143,7 @@ Namespace VisualCronAPI
                     Try
                         ' A timeout gives False, the same as a refused permission or a failed
                         ' send, so False alone doesn't say which happened.
-                        _b = DirectCast(_server.GetReply(iD), Boolean)
+                        _b = DirectCast(_server.WaitForReply(iD), Boolean)
                     Catch ex As Server.ReplyTimeoutException
                         _b = False
                         Exit Try

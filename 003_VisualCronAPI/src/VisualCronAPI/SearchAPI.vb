@@ -1,5 +1,4 @@
 Imports System.IO
-Imports Wildcards
 
 Namespace VisualCronAPI
 Public Class SearchAPI
@@ -23,7 +22,7 @@ Public Class SearchAPI
                     GoTo nextfile
                 End If
             ElseIf ff.CaseSensitive = True Then
-                If WildcardMatcher.MatchWildcard(StringDecoder.v("KgA="), strFile, ff.CaseSensitive) = True Then
+                If FunctionsAPI.Match(StringDecoder.v("KgA="), strFile, ff.CaseSensitive) = True Then
                     lst.Add(strFile)
                 Else
                     GoTo nextfile
@@ -43,7 +42,7 @@ Public Class SearchAPI
                         GoTo nextfile
                     End If
                 Else
-                    If WildcardMatcher.MatchWildcard(ff.ExcludeFileMask, strFile, ff.CaseSensitive) = True Then
+                    If FunctionsAPI.Match(ff.ExcludeFileMask, strFile, ff.CaseSensitive) = True Then
                         lst.Remove(strFile)
                         GoTo nextfile
                     End If

@@ -82,6 +82,18 @@ Namespace VisualCronAPI
             Next
         End Sub
 
+        Friend Sub AddUpdateTimeExceptionCollection(ByVal tecc As VisualCron.TimeExceptionCollectionClass)
+            SyncLock (_syncRoot)
+                If GetCollections().ContainsKey(tecc.Id) Then
+                    GetCollections()(tecc.Id) = tecc
+                    RaiseEvent EventOnTimeExceptionCollectionUpdated(tecc)
+                Else
+                    GetCollections().Add(tecc.Id, tecc)
+                    RaiseEvent EventOnTimeExceptionCollectionAdded(tecc)
+                End If
+            End SyncLock
+        End Sub
+
         Friend Function DeleteException(ByVal c As VisualCron.TimeExceptionClass) As Boolean
             SyncLock (_syncRoot)
                 If GetCollections().ContainsKey(c.CollectionId) Then
@@ -208,6 +220,17 @@ Namespace VisualCronAPI
             End If
             Return Nothing
         End Function
+        Public Function [Get](ByVal id As String, ByVal collectionId As String) As VisualCron.TimeExceptionClass
+            SyncLock (_syncRoot)
+                If GetCollections().ContainsKey(collectionId) Then
+                    For Each te As VisualCron.TimeExceptionClass In GetCollections()(collectionId).TimeExceptions
+                        If te.Id = id Then Return te
+                    Next
+                End If
+            End SyncLock
+            Return Nothing
+        End Function
+
 #End Region
 
         Public Function RemoveException(ByVal tec As VisualCron.TimeExceptionClass) As Boolean

@@ -19,16 +19,32 @@ Namespace App.Placeholders
 			Me._job = j
 			Me._task = t
 			Me._taskRunId = trid
-			Me._variableRegex = New Regex(StringDecoder.v(""))
-			Me._functionCallRegex = New Regex(StringDecoder.v(""))
+			Me._variableRegex = New Regex(VariablePattern)
+			Me._functionCallRegex = New Regex(FunctionCallPattern)
 		End Sub
 
 		Public Sub New()
-			Me._variableRegex = New Regex(StringDecoder.v(""))
-			Me._functionCallRegex = New Regex(StringDecoder.v(""))
+			Me._variableRegex = New Regex(VariablePattern)
+			Me._functionCallRegex = New Regex(FunctionCallPattern)
 		End Sub
 
 		Private _nestingLimit As Integer = 3
+		''' <summary>
+		''' Replaces each :TOKEN: in the text by its value. With nested set, the result is expanded
+		''' again, up to the nesting limit, while values still hold tokens. {Func(args)} calls are
+		''' left as they are.
+		''' </summary>
+		Friend Function Expand(ByVal text As String, ByVal nested As Boolean) As String
+			If text Is Nothing Then Return text
+			Dim result As String = Me._variableRegex.Replace(text, AddressOf ExpandToken)
+			Dim depth As Integer = 1
+			While nested AndAlso depth < _nestingLimit AndAlso Me._variableRegex.IsMatch(result)
+				result = Me._variableRegex.Replace(result, AddressOf ExpandToken)
+				depth += 1
+			End While
+			Return result
+		End Function
+
 		Private Function ExtractVariableName(ByVal c As String) As String
 			Dim i As String = c
 			Dim start As Integer = i.IndexOf(StringDecoder.v("KAA="))

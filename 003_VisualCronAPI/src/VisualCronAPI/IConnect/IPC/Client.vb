@@ -73,7 +73,7 @@ Namespace VisualCronAPI.IConnect.IPC
         End Sub
         Friend Function Disconnect() As Boolean
             Try
-                Global.VisualCronAPI.Client.RaiseDisconnected(PeerClient, OwnerServer)
+                Global.VisualCronAPI.Client.RaiseOnDisconnect(PeerClient, OwnerServer)
             Catch ex As Exception
                 LogAPI.WriteLogEntry(LogAPI.LogEventType.Err, StringDecoder.Decode("RQByAHIAbwByACAAaQBuACAAUgBhAGkAcwBlAEUAdgBlAG4AdABPAG4ARABpAHMAYwBvAG4AbgBlAGMAdAAsACAAZQByAHIAOgAgAA==") & ex.ToString())
             End Try

@@ -1,0 +1,46 @@
+Imports VisualCron
+
+Namespace VisualCronAPI
+Partial Public Class Client
+
+    ''' <summary>
+    ''' Opens the connection the settings describe (Local: IPC to the service on this machine,
+    ''' Remote: TCP with SSL), logs in, and synchronizes the server objects when asked. The server
+    ''' is kept in Servers.
+    ''' </summary>
+    Private Function ConnectConnection(ByVal conn As Connection, ByVal sync As Boolean) As Server
+        Dim s As New Server
+        s.ConnectionHandler = conn
+        RaiseOnConnect()
+        s.SetStatus(Server.StatusT.Connecting)
+
+        Select Case conn.ConnectionType
+            Case Connection.ConnectionT.Local
+                conn.IpcClient = New VisualCronAPI.IConnect.IPC.Client(s)
+                conn.IpcClient.PeerClient = Me
+                conn.IsLocallyConnected = True
+                s.SetBusy(True)
+                RaiseOnConnected(Me, s)
+            Case Connection.ConnectionT.Remote
+                conn.ChannelHandle = New RemoteConnection.ServerConnection
+                conn.ChannelHandle.Server = s
+                conn.ChannelHandle.Client = Me
+                conn.ChannelHandle.Connect()
+        End Select
+
+        If s.Login() = LoginResultClass.ResultT.Success Then
+            s.Authenticated = True
+            ConnectionAuthenticated(Me, s)
+            s.SetStatus(Server.StatusT.Connected)
+            If sync Then s.InSync = (s.Sync() = SyncClass.SyncT.All)
+        Else
+            ConnectionNotAuthenticated(Me, s)
+            s.SetStatus(Server.StatusT.Disconnected)
+        End If
+
+        If Servers Is Nothing Then Servers = New Dictionary(Of String, Server)
+        Servers(conn.Address & ":" & conn.Port.ToString) = s
+        Return s
+    End Function
+End Class
+End Namespace
