@@ -9,8 +9,10 @@ Public Class ServiceTests
     Shared ReadOnly JobsFile As String = Base & "\jobs.xml"
     Shared ReadOnly TimeExceptionsFile As String = Base & "\settings\timeexceptions.xml"
 
-    ' A clean folder: no jobs, no time exceptions, a settings file with a free loopback port.
+    ' A clean folder: no jobs, no time exceptions, a settings file with a free loopback port; and a
+    ' fresh language table, as in a new process (Babel can't load the same words twice).
     Private Shared Function CleanFolder() As Integer
+        Main.B = New VisualCronAPI.Babel.Functions
         JobAPI.Jobs.Clear()
         TimeExceptionsAPI.TimeExceptionSet.Clear()
         File.Delete(JobsFile)
@@ -63,6 +65,7 @@ Public Class ServiceTests
         Try
             Assert.True(File.Exists(JobsFile))
             Assert.Contains("0 job(s) were loaded", NewLogLines(from))
+            Assert.Equal("N/A", Main.B.GetWord("LBL_NOTAVAILABLE"))
             Assert.Contains("Startup finished", NewLogLines(from))
             Assert.Contains("Server listening on 127.0.0.1:" & port, File.ReadAllText(LogAPI.LOG_EXECUTE_FILE))
             Using c As New TcpClient()
@@ -78,7 +81,7 @@ Public Class ServiceTests
     <Fact>
     Public Sub JobsAndTimeExceptionsRoundTripButTestJobsAreNotSaved()
         CleanFolder()
-        Dim j As New Job With {.Name = "nightly"}
+        Dim j As New Job With {.Name = "nightly", .RemoveAfterExecution = True}
         j.Hours(3) = True
         JobAPI.AddJobs(j)
         JobAPI.AddJobs(New Job With {.Name = "trial run", .Test = True})
@@ -96,6 +99,7 @@ Public Class ServiceTests
         Dim loaded As Job = CType(JobAPI.Jobs(j.Id), Job)
         Assert.Equal("nightly", loaded.Name)
         Assert.True(loaded.Hours(3))
+        Assert.True(loaded.RemoveAfterExecution)
         Assert.Equal("holidays", CType(TimeExceptionsAPI.TimeExceptionSet("holidays"), TimeExceptionCollectionClass).Id)
     End Sub
 

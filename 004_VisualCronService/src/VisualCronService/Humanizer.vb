@@ -464,38 +464,39 @@ Public Class JobAPI
 #Region "Classes, Enums"
 
     Public Enum Types
-        Execute = 1
-        HTTP = 2
-        Kill = 3
-        SendKeys = 4
-        Reminder = 5
+        Execute
+        HTTP
+        Kill
+        SendKeys
+        Reminder
     End Enum
 
     Public Enum KillTypes
-        Kill = 1
-        CloseMainWindow = 2
+        Kill
+        CloseMainWindow
     End Enum
 
     ''' <summary>
-    ''' How a job's credentials log on (the logon flags of a process started as another user).
+    ''' How a job's credentials log on: with the user's profile, or for network access only.
     ''' </summary>
     Public Enum LogonTypes
-        WithProfile = 1
-        NetworkCredentialsOnly = 2
+        WithProfile
+        NetworkCredentialsOnly
     End Enum
 
     Public Enum TimeTypes
-        Second = 1
-        Minute = 2
-        Hour = 3
+        Second
+        Minute
+        Hour
     End Enum
 
     ''' <summary>
     ''' Whether keys go to a window found by its application (title) name or by its process name.
+    ''' A new job holds the first (0), since Job's constructor sets none.
     ''' </summary>
     Public Enum SendKeysTypes
-        ApplicationName = 1
-        ProcessName = 2
+        ApplicationName
+        ProcessName
     End Enum
 
 #End Region
