@@ -1,6 +1,6 @@
 #!/bin/bash
 # Builds every part and runs every test under Mono (see README.md).
-set -e
+set -e -o pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 if [ -z "$DISPLAY" ]; then
@@ -15,8 +15,12 @@ for p in $projects; do
 done
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 status=0
+log=$(mktemp)
 for p in $(git ls-files '*/tests/*.vbproj' '*/tests/*.csproj'); do
   dir=$(dirname "$p"); name=$(basename "${p%.*}")
-  mono "$runner" "$dir/bin/Release/net48/$name.dll" || status=1
+  mono "$runner" "$dir/bin/Release/net48/$name.dll" | tee -a "$log" || status=1
 done
+awk '/Total: [0-9]+, Errors/ { gsub(",", ""); t += $3; e += $5; f += $7; s += $9 }
+     END { printf "tests: %d passed, %d failed, %d skipped\n", t - e - f - s, e + f, s }' "$log"
+rm -f "$log"
 exit $status
