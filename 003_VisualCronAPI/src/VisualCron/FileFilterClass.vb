@@ -26,6 +26,8 @@ Public Class FileFilterClass
     Dim bolUseOlderThanExpression As Boolean
     Dim bolUseLargerThanSize As Boolean
     Dim bolUseSmallerThanSize As Boolean
+    Dim lngLargerThanSize As Long
+    Dim lngSmallerThanSize As Long
     Dim bolCheckContent As Boolean
     Dim bolContentIsRegEx As Boolean
     Dim bolIncludeAllAttributes As Boolean
@@ -154,6 +156,22 @@ Public Class FileFilterClass
         End Get
         Set(ByVal Value As Boolean)
             Me.bolUseSmallerThanSize = Value
+        End Set
+    End Property
+    Public Property LargerThanSize() As Long
+        Get
+            Return Me.lngLargerThanSize
+        End Get
+        Set(ByVal Value As Long)
+            Me.lngLargerThanSize = Value
+        End Set
+    End Property
+    Public Property SmallerThanSize() As Long
+        Get
+            Return Me.lngSmallerThanSize
+        End Get
+        Set(ByVal Value As Long)
+            Me.lngSmallerThanSize = Value
         End Set
     End Property
     Public Property CheckContent() As Boolean

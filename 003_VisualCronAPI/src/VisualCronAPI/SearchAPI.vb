@@ -22,7 +22,7 @@ Public Class SearchAPI
                     GoTo nextfile
                 End If
             ElseIf ff.CaseSensitive = True Then
-                If FunctionsAPI.Match(StringDecoder.v("KgA="), strFile, ff.CaseSensitive) = True Then
+                If FunctionsAPI.Match(strIncludeFiles, strFile, ff.CaseSensitive) = True Then
                     lst.Add(strFile)
                 Else
                     GoTo nextfile
@@ -53,7 +53,7 @@ Public Class SearchAPI
 
             If ff.UseNewerThan = True Then
                 If ff.UseNewerThanExpression = False Then
-                    If ff.NewerThanDate <= fi.LastWriteTime Then
+                    If fi.LastWriteTime <= ff.NewerThanDate Then
                         lst.Remove(strFile)
                         GoTo nextfile
                     End If
@@ -62,7 +62,7 @@ Public Class SearchAPI
 
             If ff.UseOlderThan = True Then
                 If ff.UseOlderThanExpression = False Then
-                    If ff.OlderThanDate >= fi.LastWriteTime Then
+                    If fi.LastWriteTime >= ff.OlderThanDate Then
                         lst.Remove(strFile)
                         GoTo nextfile
                     End If
@@ -70,16 +70,16 @@ Public Class SearchAPI
             End If
 
             If ff.UseLargerThanSize = True Then
-                Dim bLargerThan As Long
+                Dim bLargerThan As Long = ff.LargerThanSize
                 ChangeSizeTypes(bLargerThan, ff.LargerThanSizeType)
-                If bLargerThan <= fi.Length Then
+                If fi.Length <= bLargerThan Then
                     lst.Remove(strFile)
                     GoTo nextfile
                 End If
             End If
 
             If ff.UseSmallerThanSize = True Then
-                Dim bSmallerThan As Long
+                Dim bSmallerThan As Long = ff.SmallerThanSize
                 ChangeSizeTypes(bSmallerThan, ff.SmallerThanSizeType)
                 If bSmallerThan <= fi.Length Then
                     lst.Remove(strFile)
@@ -173,6 +173,7 @@ nextfile:
                 ' An empty old string makes String.Replace throw.
                 File.WriteAllText(strFile, strContent.Replace(strOldStringReplace, strNewStringReplace))
             End If
+            lst.Add(strFile)
         Next
 
         Return lst

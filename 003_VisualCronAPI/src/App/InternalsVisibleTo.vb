@@ -1,0 +1,2 @@
+' The library's tests reach its Friend helpers (StringCodec, UniqueNameGenerator).
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("VisualCronAPI.Tests")>
