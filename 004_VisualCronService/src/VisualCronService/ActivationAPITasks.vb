@@ -175,12 +175,32 @@ Public Class TaskFoundationClass
 #Region "Properties"
 
     Public Result As Integer
+    ''' <summary>
+    ''' The job the task runs for, and the text the task gave back (its output or answer).
+    ''' </summary>
+    Public CurrentJob As Job
+    Public Output As String = ""
 
 
 #End Region
 
 #Region "Methods"
 
+    ''' <summary>
+    ''' Runs the task of CurrentJob to its end on the calling thread; each task class gives its own.
+    ''' </summary>
+    Public Overridable Sub Run()
+    End Sub
+
+    ''' <summary>
+    ''' A stored user name, password or domain as text (the bytes of the model are UTF-16).
+    ''' </summary>
+    Protected Shared Function ByteText(ByVal b As Byte()) As String
+        If b Is Nothing Then
+            Return ""
+        End If
+        Return System.Text.Encoding.Unicode.GetString(b)
+    End Function
 
 #End Region
 
@@ -281,13 +301,27 @@ Public Class clsTimePutter
 #Region "Methods"
 
     ''' <summary>
-    ''' Thread body: runs until Alive is cleared.
+    ''' Thread body: takes each job the picker queued and runs it on a thread of its own, until Alive
+    ''' is cleared. A job with CheckIfRunning whose last run still goes on is skipped.
     ''' </summary>
     Public Sub PutTime()
         isRunning = True
         While Alive
             LastCheck = Now
-            Thread.Sleep(250)
+            Dim j As Job = Nothing
+            SyncLock SyncRoot
+                If Count > 0 Then
+                    j = CType(Dequeue(), Job)
+                End If
+            End SyncLock
+            If j Is Nothing Then
+                Thread.Sleep(250)
+            ElseIf j.CheckIfRunning AndAlso ProcessAPI.IsRunning(j) Then
+                ' The job's last run still goes on: this run is left out.
+                LogAPI.Log(LogAPI.EventType.Info, "Job still running, run skipped: " & j.Name, j.Id)
+            Else
+                ProcessAPI.StartJob(j)
+            End If
         End While
         isRunning = False
     End Sub
@@ -320,13 +354,35 @@ Public Class clsTimePicker
 #Region "Methods"
 
     ''' <summary>
-    ''' Thread body: notes the time of each tick until Alive is cleared.
+    ''' Thread body: once each second (each new TimeTick), queues on the time putter every active job
+    ''' whose next run has come and gives it its next run, until Alive is cleared.
     ''' </summary>
     Public Sub PickTime()
         While Alive
             lastTick = Now
+            Dim t As New TimeTick
+            t.DateTime = lastTick.AddMilliseconds(-lastTick.Millisecond)
+            If TimeTickProcessed Is Nothing OrElse t.DateTime <> TimeTickProcessed.DateTime Then
+                SyncLock TickLock
+                    PickJobs(t)
+                    TimeTickProcessed = t
+                End SyncLock
+            End If
             Thread.Sleep(250)
         End While
+    End Sub
+
+    Private Sub PickJobs(ByVal t As TimeTick)
+        SyncLock JobAPI.JobLock
+            For Each j As Job In JobAPI.Jobs.Values
+                If j.Active AndAlso j.DateNextExecution <> Date.MinValue AndAlso j.DateNextExecution <= lastTick Then
+                    j.DateNextExecution = CalcNextExecution(t.DateTime, j)
+                    SyncLock Main.TimePutter.SyncRoot
+                        Main.TimePutter.Enqueue(j)
+                    End SyncLock
+                End If
+            Next
+        End SyncLock
     End Sub
 
 #End Region
@@ -520,10 +576,120 @@ Partial Public Class JobProcessClass
     Private _timeout As System.TimeSpan
     Private stpWatch As System.Diagnostics.Stopwatch
     Private JobProcessLog_Disposed As Boolean
+    Public CurrentJob As Job
 
 #End Region
 
 #Region "Methods"
+
+    Public Sub New(ByVal j As Job)
+        CurrentJob = j
+    End Sub
+
+    ''' <summary>
+    ''' Runs the job once on the calling thread: the mail on start, its task by Type, its statistics
+    ''' (last run, number of runs, execution time), the mails on done, of the output and of the exit
+    ''' code, its log when LogToFile; then RunOnce and RemoveAfterExecution, and the jobs are saved.
+    ''' </summary>
+    Public Sub Run()
+        Dim j As Job = CurrentJob
+        Dim started As Date = Now
+        Dim task As TaskFoundationClass = Nothing
+        Active = True
+        stpWatch = Stopwatch.StartNew
+        j.Status = 2
+        LogAPI.Log(LogAPI.EventType.Info, "Running job: " & j.Name, j.Id)
+        WriteJobLog("Job started")
+        If j.SendEmailStart Then
+            Email.SendJobMail(j.ToEmail, j.Name & " started", j.Name & " started at " & started.ToString)
+        End If
+        Try
+            Select Case j.Type
+                Case JobAPI.Types.Execute
+                    task = New ProcessTaskExecuteClass(j)
+                Case JobAPI.Types.HTTP
+                    task = New ProcessTaskHTTPClass(j)
+                Case JobAPI.Types.Kill
+                    task = New ProcessTaskKillClass(j)
+                Case JobAPI.Types.SendKeys
+                    task = New ProcessTaskSendKeysClass(j)
+                Case JobAPI.Types.Reminder
+                    RunReminder()
+            End Select
+            If task IsNot Nothing Then
+                task.Run()
+            End If
+        Catch ex As Exception
+            LogAPI.Log(LogAPI.EventType.Err, "Error running job " & j.Name & ": " & ex.ToString, j.Id)
+        Finally
+            If task IsNot Nothing Then
+                CType(task, IDisposable).Dispose()
+            End If
+        End Try
+        stpWatch.Stop()
+        Dim exitCode As Integer = If(task Is Nothing, 0, task.Result)
+        Dim output As String = If(task Is Nothing, "", task.Output)
+        SyncLock JobAPI.JobLock
+            j.DateLastExecution = started
+            j.NoExecutes = j.NoExecutes + 1
+            j.ExecutionTime = stpWatch.Elapsed.TotalSeconds
+        End SyncLock
+        LogAPI.Log(LogAPI.EventType.Info, "Job done: " & j.Name & ", result: " & exitCode.ToString & ", execution time: " & j.ExecutionTime.ToString & " s", j.Id)
+        WriteJobLog("Job done, result: " & exitCode.ToString & ", execution time: " & j.ExecutionTime.ToString & " s")
+        If j.SendEmailDone Then
+            Email.SendJobMail(j.ToEmail, j.Name & " done", j.Name & " done at " & Now.ToString & ", execution time: " & j.ExecutionTime.ToString & " s")
+        End If
+        If j.UseSendOutputToEmail Then
+            Email.SendJobMail(j.SendOutputToEmail, j.Name & " output", output)
+        End If
+        If j.UseSendExitCodeEmail Then
+            Email.SendJobMail(j.SendExitCodeEmail, j.Name & " exit code", "Exit code: " & exitCode.ToString)
+        End If
+        SyncLock JobAPI.JobLock
+            If j.RunOnce Then
+                j.Active = False
+            End If
+            j.Status = If(j.Active, 1, 0)
+            If j.RemoveAfterExecution Then
+                JobAPI.Jobs.Remove(j.Id)
+            End If
+            XML.SaveJobs()
+        End SyncLock
+        Active = False
+    End Sub
+
+    ''' <summary>
+    ''' A reminder: the window with the job's name, the time and PopupMessage, the sound, and the
+    ''' mail to ReminderEmails, each as the job says.
+    ''' </summary>
+    Private Sub RunReminder()
+        Dim j As Job = CurrentJob
+        If j.UsePopupMessage Then
+            Dim r As New ReminderThreadClass
+            r.strMessage = j.PopupMessage
+            r.Show(j)
+        End If
+        If j.PlayReminderSound Then
+            Using s As New aq.SoundNotificationClass(j)
+                s.PlayNotification()
+            End Using
+        End If
+        If j.SendReminderEmail Then
+            Email.SendJobMail(j.ReminderEmails, j.Name, j.PopupMessage)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' With LogToFile, appends a line about this run to the job's log, log/job_(Id).log beside the program.
+    ''' </summary>
+    Private Sub WriteJobLog(ByVal text As String)
+        If Not CurrentJob.LogToFile Then
+            Return
+        End If
+        Dim folder As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "log")
+        IO.Directory.CreateDirectory(folder)
+        IO.File.AppendAllText(IO.Path.Combine(folder, "job_" & CurrentJob.Id & ".log"), Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & CurrentJob.Name & vbTab & text & Environment.NewLine)
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If JobTimer IsNot Nothing Then
@@ -557,6 +723,48 @@ Public Class ProcessAPI
 #End Region
 
 #Region "Methods"
+
+    ''' <summary>
+    ''' Runs the job once on a thread of its own; its JobProcessClass stays in JobProcesses while it runs.
+    ''' </summary>
+    Public Shared Sub StartJob(ByVal j As Job)
+        Dim jp As New JobProcessClass(j)
+        Dim id As Integer
+        SyncLock JobProcessesLock
+            JobProcessIncrement = JobProcessIncrement + 1
+            id = JobProcessIncrement
+            JobProcesses.Add(id, jp)
+        End SyncLock
+        Dim t As New Thread(Sub()
+                                Try
+                                    jp.Run()
+                                Catch ex As Exception
+                                    LogAPI.Log(LogAPI.EventType.Err, "Error in job process: " & ex.ToString, j.Id)
+                                Finally
+                                    SyncLock JobProcessesLock
+                                        JobProcesses.Remove(id)
+                                    End SyncLock
+                                    jp.Dispose()
+                                End Try
+                            End Sub)
+        t.IsBackground = True
+        t.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Whether a run of the job still goes on: a JobProcessClass of it is in JobProcesses, or a
+    ''' process named JobProcessName runs.
+    ''' </summary>
+    Public Shared Function IsRunning(ByVal j As Job) As Boolean
+        SyncLock JobProcessesLock
+            For Each jp As JobProcessClass In JobProcesses.Values
+                If jp.CurrentJob.Id = j.Id Then
+                    Return True
+                End If
+            Next
+        End SyncLock
+        Return j.JobProcessName <> "" AndAlso Process.GetProcessesByName(j.JobProcessName).Length > 0
+    End Function
 
 #End Region
 

@@ -12,8 +12,13 @@ Public Class OutPutReaderClass
     End Enum
     Public OutputType As OutPutReaderClass.OutputT
 
+    ''' <summary>
+    ''' Reads the chosen stream of CurrentProcess to its end into sbOutput, then sets Done.
+    ''' </summary>
     Public Sub ReadStream()
-
+        Dim r As IO.StreamReader = If(OutputType = OutputT.OutputError, CurrentProcess.StandardError, CurrentProcess.StandardOutput)
+        sbOutput.Append(r.ReadToEnd())
+        Done = True
     End Sub
 End Class
 End Namespace

@@ -32,6 +32,55 @@ Public Class Email
 #End Region
 
 #Region "Methods"
+
+    ''' <summary>
+    ''' A mail of the server to the addresses in toEmail, through the SMTP settings of SettingsAPI.
+    ''' </summary>
+    Public Shared Sub SendJobMail(ByVal toEmail As String, ByVal subject As String, ByVal body As String)
+        Dim m As New Email
+        m.HostName = SettingsAPI.SMTPHost
+        m.Port = SettingsAPI.SMTPPort
+        m.AuthReq = SettingsAPI.SMTPUseAuthentication
+        m.UserName = SettingsAPI.SMTPUserName
+        m.PassWord = SettingsAPI.SMTPPassWord
+        m.FromEmail = SettingsAPI.SMTPFromEmail
+        m.FromName = SettingsAPI.SMTPFromName
+        m.ToEmail = toEmail
+        m.Subject = subject
+        m.Body = body
+        m.Send()
+    End Sub
+
+    ''' <summary>
+    ''' Sends one message per address in ToEmail (separated by ";"); with no FromEmail the recipient
+    ''' is also the sender. A failed send is logged and the next address is tried.
+    ''' </summary>
+    Public Sub Send()
+        If HostName = "" Then
+            LogAPI.Log(LogAPI.EventType.Err, "Email not sent, no SMTP host set: " & Subject, Nothing)
+            Return
+        End If
+        Using smtp As New System.Net.Mail.SmtpClient(HostName, Port)
+            If AuthReq Then
+                smtp.Credentials = New System.Net.NetworkCredential(UserName, PassWord)
+            End If
+            For Each address As String In ToEmail.Split(";"c)
+                Try
+                    Using msg As New System.Net.Mail.MailMessage()
+                        msg.From = If(FromEmail <> "", New System.Net.Mail.MailAddress(FromEmail, FromName), New System.Net.Mail.MailAddress(address))
+                        msg.To.Add(address)
+                        msg.Subject = Subject
+                        msg.Body = Body
+                        smtp.Send(msg)
+                    End Using
+                    LogAPI.Log(LogAPI.EventType.Info, "Email sent to " & address & ": " & Subject, Nothing)
+                Catch ex As Exception
+                    LogAPI.Log(LogAPI.EventType.Err, "Error sending email to " & address & ": " & ex.Message, Nothing)
+                End Try
+            Next
+        End Using
+    End Sub
+
 #End Region
 
 End Class

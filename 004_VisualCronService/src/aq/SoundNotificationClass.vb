@@ -1,7 +1,15 @@
 Namespace aq
 Friend Class SoundNotificationClass
-    Inherits JobBase
     Implements IDisposable
+
+    ''' <summary>
+    ''' The job whose reminder sound (ReminderSound, a wav file) plays.
+    ''' </summary>
+    Private Job As VisualCronService.Job
+
+    Public Sub New(ByVal j As VisualCronService.Job)
+        Job = j
+    End Sub
 
     ''' <summary>
     ''' PlaySound returns nonzero when the sound starts and zero when it cannot be played. Failures
@@ -47,31 +55,10 @@ Friend Class SoundNotificationClass
 #End Region
 
     Public Sub PlayNotification()
-        ' Task may be Nothing here, and the log entry then carries no task id.
-        If Task Is Nothing Then
-            AppLogger.EventLogger.Write(False, VisualCron.LogClass.EventT.Notice, "Trying run Notification (Sound)", Job.Id, Nothing)
-        Else
-            AppLogger.EventLogger.Write(False, VisualCron.LogClass.EventT.Notice, "Trying run Notification (Sound)", Job.Id, Task.Id)
-        End If
+        VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Trying run Notification (Sound)", Job.Id)
         Dim result As Integer
-        Dim filepath As String = String.Empty
-        ' If SoundToPlay matches none of these cases, filepath stays String.Empty.
-        Select Case Notification.Sound.SoundToPlay
-            Case VisualCron.SoundNotificationClass.SoundType.Custom
-                filepath = Notification.Sound.SoundPath
-            Case VisualCron.SoundNotificationClass.SoundType.Reminder1
-                ' Built-in reminder sounds are read from the sounds folder under ApplicationPath.
-                filepath = MailSettings.ApplicationPath & "/sounds/reminder1.wav"
-            Case VisualCron.SoundNotificationClass.SoundType.Reminder2
-                filepath = MailSettings.ApplicationPath & "/sounds/reminder2.wav"
-            Case VisualCron.SoundNotificationClass.SoundType.Reminder3
-                filepath = MailSettings.ApplicationPath & "/sounds/reminder3.wav"
-        End Select
-        If Task Is Nothing Then
-            AppLogger.EventLogger.Write(False, VisualCron.LogClass.EventT.Notice, "Trying to play sound: " & Job.Name & "(" & filepath & ")", Job.Id, Nothing)
-        Else
-            AppLogger.EventLogger.Write(False, VisualCron.LogClass.EventT.Notice, "Trying to play sound: " & Job.Name & "(" & filepath & ")", Job.Id, Task.Id)
-        End If
+        Dim filepath As String = Job.ReminderSound
+        VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Trying to play sound: " & Job.Name & "(" & filepath & ")", Job.Id)
         result = PlaySoundFile(filepath)
     End Sub
 
@@ -83,8 +70,7 @@ Friend Class SoundNotificationClass
             Dim j As PlaySoundFlags = PlaySoundFlags.Async Or PlaySoundFlags.FileName
             Return PlaySound(filepath, x, j)
         Catch ex As Exception
-            AppLogger.EventLogger.Write(False, VisualCron.LogClass.EventT.Exception, "Can't play file, error: " & ex.ToString, Job.Id, Task.Id)
-            ClientRouter.ShowMessageBox(String.Empty, LocalizedStrings.GetString("MSG_SERVERMESSAGE", 65535) & " - " & Job.Name, LocalizedStrings.GetString("ERR_COULDNOTPLAY", 65535) & " " & ex.Message.ToString, System.Windows.Forms.MessageBoxIcon.Error, System.Windows.Forms.MessageBoxButtons.OK)
+            VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Err, "Can't play file, error: " & ex.ToString, Job.Id)
         End Try
         ' This is reached only after an exception. Otherwise PlaySound's own result is returned.
         Return -1
