@@ -1,7 +1,6 @@
 Namespace VisualCronAPI
 
     ''' <summary>The clients connected to the server.</summary>
-    <ComClass()>
     Public Class ClientConnections
 
         Public Sub New(ByVal s As Server)

@@ -3,7 +3,6 @@ Imports VisualCron
 Namespace VisualCronAPI
 
     ''' <summary>The server's connections (FTP and the like).</summary>
-    <ComClass()>
     Public Class Connections
 
         Public Sub New(ByVal s As Server)

@@ -1,7 +1,6 @@
 Namespace VisualCronAPI
 
     ''' <summary>The server's variables; Server.GetVar reads them.</summary>
-    <ComClass()>
     Public Class Variables
 
         Public Sub New(ByVal s As Server)
