@@ -19,27 +19,30 @@ Namespace App.Placeholders
 			Me._job = j
 			Me._task = t
 			Me._taskRunId = trid
-			Me._variableRegex = New Regex(VariablePattern)
-			Me._functionCallRegex = New Regex(FunctionCallPattern)
+			Me._variableRegex = New Regex(StringDecoder.v(""))
+			Me._functionCallRegex = New Regex(StringDecoder.v(""))
 		End Sub
 
 		Public Sub New()
-			Me._variableRegex = New Regex(VariablePattern)
-			Me._functionCallRegex = New Regex(FunctionCallPattern)
+			Me._variableRegex = New Regex(StringDecoder.v(""))
+			Me._functionCallRegex = New Regex(StringDecoder.v(""))
 		End Sub
 
 		Private _nestingLimit As Integer = 3
 		''' <summary>
 		''' Replaces each :TOKEN: in the text by its value. With nested set, the result is expanded
 		''' again, up to the nesting limit, while values still hold tokens. {Func(args)} calls are
-		''' left as they are.
+		''' left as they are: no copy of this class names a function to evaluate.
 		''' </summary>
 		Friend Function Expand(ByVal text As String, ByVal nested As Boolean) As String
 			If text Is Nothing Then Return text
-			Dim result As String = Me._variableRegex.Replace(text, AddressOf ExpandToken)
+			' The pattern is a hidden string; where it is empty, VariablePattern is the one meant.
+			Dim tokens As Regex = Me._variableRegex
+			If tokens.ToString() = "" Then tokens = New Regex(VariablePattern)
+			Dim result As String = tokens.Replace(text, AddressOf ExpandToken)
 			Dim depth As Integer = 1
-			While nested AndAlso depth < _nestingLimit AndAlso Me._variableRegex.IsMatch(result)
-				result = Me._variableRegex.Replace(result, AddressOf ExpandToken)
+			While nested AndAlso depth < _nestingLimit AndAlso tokens.IsMatch(result)
+				result = tokens.Replace(result, AddressOf ExpandToken)
 				depth += 1
 			End While
 			Return result
