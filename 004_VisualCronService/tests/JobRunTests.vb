@@ -351,4 +351,20 @@ Public Class JobRunTests
         Assert.Contains("logged" & vbTab & "Job done, result: 0", text)
     End Sub
 
+    <Fact>
+    Public Sub SendKeysLooksForTheWindowOfTheProcessFirst()
+        ' user32 (FindWindow, SetForegroundWindow) is Windows only; here no process has a main window,
+        ' so the keys go nowhere and the job's result says so.
+        Dim j As Job = NewJob(JobAPI.Types.SendKeys, "keys")
+        j.SendKeysType = JobAPI.SendKeysTypes.ProcessName
+        j.SendToProcessName = "vc5-no-such-window"
+        j.KeysToSend = "xyz"
+        Dim from As Integer = LogCount()
+        Using p As New JobProcessClass(j)
+            p.Run()
+        End Using
+        Assert.Contains("Window to send keys to not found: vc5-no-such-window", LogSince(from))
+        Assert.Contains("Job done: keys, result: 1", LogSince(from))
+    End Sub
+
 End Class
