@@ -6,8 +6,9 @@ Namespace RemoteConnection
 Partial Friend Class ServerConnection
 
    ''' <summary>
-   ''' Opens the TCP connection to the server's address and port, secures it with SSL (the
-   ''' server's certificate must pass ValidateServerCertificate) and starts the read thread.
+   ''' Opens the TCP connection to the server's address and port and starts the read thread. The
+   ''' server's first byte tells whether SSL follows (1) or not (0); with SSL its certificate must
+   ''' pass ValidateServerCertificate.
    ''' </summary>
    Friend Sub Connect()
 
@@ -15,8 +16,13 @@ Partial Friend Class ServerConnection
       RaiseEvent Connecting(Me)
       Try
          Tcp = New TcpClient(conn.Address, conn.Port)
-         SecureStream = New SslStream(Tcp.GetStream(), False, AddressOf ValidateServerCertificate)
-         SecureStream.AuthenticateAsClient(conn.Address)
+         If Tcp.GetStream().ReadByte() = 1 Then
+            Dim ssl As New SslStream(Tcp.GetStream(), False, AddressOf ValidateServerCertificate)
+            ssl.AuthenticateAsClient(conn.Address)
+            SecureStream = ssl
+         Else
+            SecureStream = Tcp.GetStream()
+         End If
       Catch ex As SocketException
          OnSocketError(Me, ex)
          Exit Sub
@@ -39,10 +45,11 @@ Partial Friend Class ServerConnection
    End Sub
 
    ''' <summary>
-   ''' One whole frame from the server: unpacked (when the connection uses compression), turned
-   ''' back into its object and handed on.
+   ''' One whole frame from the server (Base64 text without its 0x00 end): decoded, unpacked (when
+   ''' the connection uses compression), turned back into its object and handed on.
    ''' </summary>
    Private Sub rHX51QJ6B(ByVal bytes As Byte())
+      bytes = Convert.FromBase64String(System.Text.Encoding.ASCII.GetString(bytes))
       If Server.ConnectionHandler.UseCompression = True Then bytes = App.Compression.StringCodec.Decompress(bytes)
       Dim data As Object = Compression2.Compressor.Deserialize(bytes)
       RaiseEvent MessageReceived(Me, data)

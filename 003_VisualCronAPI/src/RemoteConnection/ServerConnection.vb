@@ -17,7 +17,7 @@ Partial Friend Class ServerConnection
    Public Tcp As TcpClient '< Client object
 #If Not PocketPC Then
 
-   Public SecureStream As SslStream '< Network stream
+   Public SecureStream As Stream '< Network stream (an SslStream when the server uses SSL)
 
 #End If
    Public Attempts As Integer
@@ -91,7 +91,9 @@ Partial Friend Class ServerConnection
    Friend Function MarkDisconnected() As Boolean
 
       IsRunning = False
-      Return False
+      If ReadThread IsNot Nothing Then ReadThread.Join(5000)
+      Disconnect(Me)
+      Return True
 
    End Function
 
@@ -173,47 +175,40 @@ Partial Friend Class ServerConnection
 
          While Tcp.Connected And IsRunning
 
+            ' A frame ends at its 0x00 byte (the payload is Base64, so it holds none); one read
+            ' may end a frame, hold several or stop inside one.
             If Tcp.Available > 0 Then
-               Do
-                  bytesRead = SecureStream.Read(receiveBuffer, 0, receiveBuffer.Length)
-                  If receiveBuffer(bytesRead - 1) = terminator Then
-                     Dim byte_messsage As Byte() = New Byte(bytesRead - 2) {}
-                     Array.Copy(receiveBuffer, byte_messsage, bytesRead - 1)
-
+               bytesRead = SecureStream.Read(receiveBuffer, 0, receiveBuffer.Length)
+               offset = 0
+               For i As Integer = 0 To bytesRead - 1
+                  If receiveBuffer(i) = terminator Then
+                     Dim byte_messsage As Byte() = New Byte(i - offset - 1) {}
+                     Array.Copy(receiveBuffer, offset, byte_messsage, 0, byte_messsage.Length)
                      parts.Add(byte_messsage)
-
-                     If parts.Count = 1 Then
-                        Array.Resize(message, parts(parts.Count - 1).Length - 1)
-                        message = parts(0)
-                     Else
-                        totalLength = 0
-                        For Each part As Byte() In parts
-                           totalLength += part.Length
-                        Next
-                        Array.Resize(message, totalLength)
-                        offset = 0
-                        For Each part As Byte() In parts
-                           Array.ConstrainedCopy(part, 0, message, offset, part.Length)
-                           offset += part.Length
-                        Next
-                     End If
-
+                     totalLength = 0
+                     For Each part As Byte() In parts
+                        totalLength += part.Length
+                     Next
+                     message = New Byte(totalLength - 1) {}
+                     totalLength = 0
+                     For Each part As Byte() In parts
+                        Array.ConstrainedCopy(part, 0, message, totalLength, part.Length)
+                        totalLength += part.Length
+                     Next
                      parts.Clear()
-
-                     Dim bytes As Byte() = CType(message.Clone(), Byte())
-                     rHX51QJ6B(bytes)
-                     Exit Do
-
-                  Else
-                     Dim byte_messsage As Byte() = New Byte(bytesRead - 1) {}
-                     Array.Copy(receiveBuffer, byte_messsage, byte_messsage.Length)
-                     parts.Add(byte_messsage)
+                     rHX51QJ6B(message)
+                     offset = i + 1
                   End If
-               Loop While bytesRead <> 0
+               Next
+               If offset < bytesRead Then
+                  Dim rest As Byte() = New Byte(bytesRead - offset - 1) {}
+                  Array.Copy(receiveBuffer, offset, rest, 0, rest.Length)
+                  parts.Add(rest)
+               End If
             End If
 
             If hasData Then
-               SecureStream.Write(sendBuffer)
+               SecureStream.Write(sendBuffer, 0, sendBuffer.Length)
                hasData = False
             Else
                SyncLock SendLock
@@ -261,6 +256,7 @@ Partial Friend Class ServerConnection
 
       Dim bytes As Byte() = Compression2.Compressor.Csbm9hMq0(data)
       If Server.ConnectionHandler.UseCompression = True And Compress = False Then bytes = App.Compression.StringCodec.Compress(bytes)
+      bytes = System.Text.Encoding.ASCII.GetBytes(Convert.ToBase64String(bytes))
 
       If ReadThread Is Nothing Then
          RaiseEvent Disconnected(Me)

@@ -234,6 +234,19 @@ Public Class MessageClass
             Me.objTaskResult = Value
         End Set
     End Property
+    ''' <summary>
+    ''' What the server sends in the message: the answer to the request of the same Id, or (with no
+    ''' Id) an object it pushes to the client.
+    ''' </summary>
+    Public Property Data() As Object
+        Get
+            Return Me.objData
+        End Get
+        Set(ByVal Value As Object)
+            Me.objData = Value
+        End Set
+    End Property
+    Dim objData As Object
     Public Sub New()
         MyBase.New()
     End Sub

@@ -31,6 +31,15 @@ Public Class SecUserClass
             Me.objSec = Value
         End Set
     End Property
+    Dim bytPassWord As Byte()
+    Public Property PassWord() As Byte()
+        Get
+            Return Me.bytPassWord
+        End Get
+        Set(ByVal Value As Byte())
+            Me.bytPassWord = Value
+        End Set
+    End Property
     Public Sub New()
         MyBase.New()
     End Sub

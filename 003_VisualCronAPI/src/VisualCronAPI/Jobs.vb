@@ -16,6 +16,13 @@ Namespace VisualCronAPI
 
         Public Tasks As New Tasks
 
+        ''' <summary>Keeps a job the server sent (a new one, or a newer copy of one held).</summary>
+        Friend Sub StoreJob(ByVal j As JobClass)
+            SyncLock _syncLock
+                Me._jobsById(j.Id) = j
+            End SyncLock
+        End Sub
+
         Public Function GetAll() As List(Of JobClass)
             SyncLock _syncLock
                 Return New List(Of JobClass)(Me._jobsById.Values)

@@ -331,9 +331,11 @@ Namespace VisualCronAPI
         Dim MessageID As String = Message.SetId
 
         ' If Send fails, the function ends without a Return and yields the enum's default value,
-        ' zero.
+        ' zero. On success the reply names the user now logged in.
         If Send(Message) Then
-            Return DirectCast(WaitForReply(MessageID), LoginResultClass.ResultT)
+            Dim Result As LoginResultClass = DirectCast(WaitForReply(MessageID), LoginResultClass)
+            If Result.Result = LoginResultClass.ResultT.Success Then _loggedUser = Result.User
+            Return Result.Result
         End If
     End Function
 
@@ -407,9 +409,11 @@ Namespace VisualCronAPI
         Dim MessageID As String = Message.SetId
 
         If Send(Message) Then
-            ' WaitForReply throws if no reply arrives, so the status is logged only after a reply
-            ' comes back.
+            ' WaitForReply throws if no reply arrives, so the status is taken and logged only after
+            ' a reply comes back.
             Dim LicenseInfo As VisualCron.LicenseClass = DirectCast(WaitForReply(MessageID), VisualCron.LicenseClass)
+            License.LicenseStatus = LicenseInfo.Status
+            License.TrialEndTime = LicenseInfo.TrialEndTime
 
             LogAPI.WriteLogEntry(LogAPI.LogEventType.Notice, License.GetLicenseStatusText)
         End If

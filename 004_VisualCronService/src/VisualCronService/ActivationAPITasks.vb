@@ -15,7 +15,7 @@ Imports Definitions
 #End Region
 
 Namespace VisualCronService
-Public Class Handlers
+Partial Public Class Handlers
 
 
 #Region "Fields"
@@ -41,7 +41,7 @@ Public Class Handlers
 
 End Class
 
-Public Class ConnectionAPI
+Partial Public Class ConnectionAPI
 
 #Region "Fields"
 
@@ -67,7 +67,7 @@ Public Class ConnectionAPI
 End Class
 
 
-Public Class SocketServerClass
+Partial Public Class SocketServerClass
 
 #Region "Fields"
 
@@ -91,6 +91,7 @@ Public Class SocketServerClass
     Public Sub Start()
         iPort = SettingsAPI.ServerPort
         iAddress = If(SettingsAPI.AllowLocalConnectionsOnly, System.Net.IPAddress.Loopback, System.Net.IPAddress.Any)
+        PermissionsAPI.LoadUsers()
         server = New TcpListener(iAddress, iPort)
         server.Start()
         Active = True
@@ -116,13 +117,14 @@ Public Class SocketServerClass
         If server IsNot Nothing Then
             server.Stop()
         End If
+        ConnectionAPI.CloseAll()
     End Sub
 
 #End Region
 
 End Class
 
-Public Class ClientThreadClass
+Partial Public Class ClientThreadClass
 
 #Region "Fields"
 
@@ -158,6 +160,7 @@ Public Class ClientThreadClass
         Me.client = client
         Active = True
         LogAPI.Log(LogAPI.EventType.Comm, "Client connected: " & client.Client.RemoteEndPoint.ToString, Nothing)
+        Begin()
     End Sub
 
 #End Region
@@ -389,7 +392,7 @@ Public Class clsTimePicker
 
 End Class
 
-Public Class MessageAPI
+Partial Public Class MessageAPI
 
 #Region "Fields"
 

@@ -39,7 +39,7 @@ Public Class NotificationsAPI
 #End Region
 
 End Class
-Public Class PermissionsAPI
+Partial Public Class PermissionsAPI
 #Region "Fields"
 
 #End Region
