@@ -60,6 +60,10 @@ Public Class Email
             LogAPI.Log(LogAPI.EventType.Err, "Email not sent, no SMTP host set: " & Subject, Nothing)
             Return
         End If
+        If ToEmail = "" Then
+            LogAPI.Log(LogAPI.EventType.Err, "Email not sent, no recipient: " & Subject, Nothing)
+            Return
+        End If
         Using smtp As New System.Net.Mail.SmtpClient(HostName, Port)
             If AuthReq Then
                 smtp.Credentials = New System.Net.NetworkCredential(UserName, PassWord)
