@@ -22,15 +22,17 @@ Public Class JobRunTests
         Return j
     End Function
 
-    Private Shared Function LogCount() As Integer
-        SyncLock LogAPI.ArrLog
-            Return LogAPI.ArrLog.Count
-        End SyncLock
+    ' ArrLog keeps its last LogSizeLimit lines only, so a test marks where its lines start.
+    Private Shared Function LogMark() As String
+        Dim mark As String = "test mark " & Guid.NewGuid.ToString
+        LogAPI.Log(LogAPI.EventType.Debug, mark, Nothing)
+        Return mark
     End Function
 
-    Private Shared Function LogSince(ByVal from As Integer) As String
+    Private Shared Function LogSince(ByVal mark As String) As String
         SyncLock LogAPI.ArrLog
-            Return String.Join(vbLf, LogAPI.ArrLog.ToArray().Skip(Math.Min(from, LogAPI.ArrLog.Count)))
+            Dim all As String = String.Join(vbLf, LogAPI.ArrLog.ToArray())
+            Return all.Substring(Math.Max(0, all.IndexOf(mark)))
         End SyncLock
     End Function
 
@@ -159,7 +161,7 @@ Public Class JobRunTests
         j.Arguments = "3"
         j.CheckIfRunning = True
         JobAPI.AddJobs(j)
-        Dim from As Integer = LogCount()
+        Dim from As String = LogMark()
         Main.StartTimePickerThread()
         Main.StartTimePutterThread()
         Try
@@ -183,7 +185,7 @@ Public Class JobRunTests
         j.RedirectOutput = True
         j.OutputFile = output
         j.AppendToFile = True
-        Dim from As Integer = LogCount()
+        Dim from As String = LogMark()
         Using p As New JobProcessClass(j)
             p.Run()
         End Using
@@ -201,7 +203,7 @@ Public Class JobRunTests
         j.KillAfterX = 1
         j.KillAfterXTimeType = JobAPI.TimeTypes.Second
         j.KillAfterXKillType = JobAPI.KillTypes.Kill
-        Dim from As Integer = LogCount()
+        Dim from As String = LogMark()
         Using p As New JobProcessClass(j)
             p.Run()
         End Using
@@ -239,7 +241,7 @@ Public Class JobRunTests
         j.HTTPParameters = "a=1&b=2"
         j.HTTPTimeOut = 10
         j.HTTPNetworkCredential = "web"
-        Dim from As Integer = LogCount()
+        Dim from As String = LogMark()
         Try
             Using p As New JobProcessClass(j)
                 p.Run()
@@ -288,7 +290,7 @@ Public Class JobRunTests
         j.ReminderSound = "/nonexistent/reminder.wav"
         j.SendReminderEmail = True
         j.ReminderEmails = "team@example.com"
-        Dim from As Integer = LogCount()
+        Dim from As String = LogMark()
         Using p As New JobProcessClass(j)
             p.Run()
         End Using
@@ -359,11 +361,11 @@ Public Class JobRunTests
         j.SendKeysType = JobAPI.SendKeysTypes.ProcessName
         j.SendToProcessName = "vc5-no-such-window"
         j.KeysToSend = "xyz"
-        Dim from As Integer = LogCount()
+        Dim from As String = LogMark()
         Using p As New JobProcessClass(j)
             p.Run()
         End Using
-        Assert.Contains("Window to send keys to not found: vc5-no-such-window", LogSince(from))
+        Assert.True(LogSince(from).Contains("Window to send keys to not found: vc5-no-such-window"), LogSince(from))
         Assert.Contains("Job done: keys, result: 1", LogSince(from))
     End Sub
 

@@ -352,9 +352,13 @@ Partial Public Class ProcessTaskSendKeysClass
             Else
                 Dim comparison As StringComparison = If(j.SendKeysCaseSensitive, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
                 For Each p As Process In Process.GetProcesses()
-                    If String.Equals(p.ProcessName, j.SendToProcessName, comparison) AndAlso p.MainWindowHandle <> IntPtr.Zero Then
-                        hwnd = p.MainWindowHandle.ToInt32
-                    End If
+                    Try
+                        If String.Equals(p.ProcessName, j.SendToProcessName, comparison) AndAlso p.MainWindowHandle <> IntPtr.Zero Then
+                            hwnd = p.MainWindowHandle.ToInt32
+                        End If
+                    Catch ex As InvalidOperationException
+                        ' The process ended while the list was read.
+                    End Try
                 Next
             End If
             found = hwnd <> 0 AndAlso SetForegroundWindow(hwnd) <> 0
