@@ -176,8 +176,9 @@ Partial Friend Class ServerConnection
          While Tcp.Connected And IsRunning
 
             ' A frame ends at its 0x00 byte (the payload is Base64, so it holds none); one read
-            ' may end a frame, hold several or stop inside one.
-            If Tcp.Available > 0 Then
+            ' may end a frame, hold several or stop inside one. Inside a frame the read goes on,
+            ' since SSL may hold the rest already read from the socket.
+            If Tcp.Available > 0 OrElse parts.Count > 0 Then
                bytesRead = SecureStream.Read(receiveBuffer, 0, receiveBuffer.Length)
                offset = 0
                For i As Integer = 0 To bytesRead - 1
