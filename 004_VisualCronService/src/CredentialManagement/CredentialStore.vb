@@ -19,7 +19,7 @@ Namespace CredentialManagement
             End If
             If IO.File.Exists(PathT) Then
                 'Log event
-                AppLogger.EventLogger.AddEvent(False, VisualCron.LogClass.EventT.VisualCronService, "Loading network credentials", Nothing, Nothing)
+                VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Loading network credentials", Nothing)
                 'Initialize
                 Dim Reader As System.IO.StreamReader
                 Dim e As VisualCron.NetworkCredentialClass
@@ -42,26 +42,26 @@ Namespace CredentialManagement
                         SaveCredential(e, OverwriteEnabledValues, Nothing, String.Empty)
                     Next
                     'Log event
-                    AppLogger.EventLogger.AddEvent(False, VisualCron.LogClass.EventT.VisualCronService, "Loaded: " & Credentials.Count.ToString & " network credential(s)", Nothing, Nothing)
+                    VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Loaded: " & Credentials.Count.ToString & " network credential(s)", Nothing)
                 Catch ex As Exception
                     ' Credentials added before the exception stay in the dictionary; only an
                     ' exception sets this flag.
                     LoadFailed = True
                     'Log error
-                    AppLogger.EventLogger.AddEvent(False, VisualCron.LogClass.EventT.[Error], "Error loading network credentials: " & ex.Message, Nothing, Nothing)
+                    VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Err, "Error loading network credentials: " & ex.Message, Nothing)
                 Finally
                     'Close reader
                     Reader.Close()
                 End Try
             Else
                 'File does not exists
-                AppLogger.EventLogger.AddEvent(False, VisualCron.LogClass.EventT.VisualCronService, "Network credentials file did not exist.", Nothing, Nothing)
+                VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Network credentials file did not exist.", Nothing)
             End If
             'Should we save?
             If ExportOnError And LoadFailed Then
                 ' This runs only when the caller asked for it and deserializing or adding threw,
                 ' not when the file was missing.
-                SettingsExporter.MailSettings.Export(VisualCron.TaskExportSettingsClass.SettingsT.NetworkCredential)
+                SaveCredentialsFile(String.Empty)
             End If
         End Sub
 
@@ -115,7 +115,7 @@ Namespace CredentialManagement
             If Credentials.ContainsKey(Id) Then
                 Credentials.Remove(Id)
                 'Log event
-                AppLogger.EventLogger.AddUserEvent(Username, "Deleted Credential: " & Id, Nothing, Nothing)
+                VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Deleted Credential: " & Id, Username)
 
                 'Send updated task message
                 CredentialStore.SendDeleteMessage(Id, Message)
@@ -131,7 +131,7 @@ Namespace CredentialManagement
         Friend Shared Sub SendDeleteMessage(ByVal CredentialId As String, ByVal Message As VisualCron.MessageClass)
             'Initialize
             Dim messageE As New VisualCron.MessageClass
-            messageE.MessageType = VisualCron.MessageClass.MType.XMLCommand
+            messageE.MessageType = VisualCron.MessageClass.MType.XmlEncodedMessage
             messageE.XMLCommand = New VisualCron.XMLCommandClass
             messageE.XMLCommand.Command = "NCDELETE"
             messageE.XMLCommand.Message = CredentialId
@@ -145,7 +145,7 @@ Namespace CredentialManagement
                 End If
             End If
 
-            MessageBus.ClientManager.SendMessage(messageE, String.Empty)
+            VisualCronService.Handlers.SendToAll(VisualCronService.MessageAPI.Serialize(messageE), 0)
         End Sub
 
         ''' <summary>
@@ -157,24 +157,24 @@ Namespace CredentialManagement
             If Credentials.ContainsKey(NetworkCredential.Id) Then
                 Credentials(NetworkCredential.Id) = NetworkCredential
                 'Log event
-                AppLogger.EventLogger.AddUserEvent(Username, "Updated Credential (" & GetCredentialLabel(NetworkCredential) & ")", Nothing, Nothing)
+                VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Updated Credential (" & GetCredentialLabel(NetworkCredential) & ")", Username)
             Else
                 'Add
                 Credentials.Add(NetworkCredential.Id, NetworkCredential)
                 'Log event
-                AppLogger.EventLogger.AddUserEvent(Username, "Added Credential (" & GetCredentialLabel(NetworkCredential) & ")", Nothing, Nothing)
+                VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Added Credential (" & GetCredentialLabel(NetworkCredential) & ")", Username)
             End If
             'Send message
             Dim MessageE As New VisualCron.MessageClass
-            MessageE.MessageType = VisualCron.MessageClass.MType.UpdatedNetworkCredential
-            MessageE.NetworkCredential = NetworkCredential
+            MessageE.MessageType = VisualCron.MessageClass.MType.Sync
+            MessageE.Data = NetworkCredential
             'Send updated task message
             If Message IsNot Nothing Then
                 If Message.Id IsNot Nothing Then
                     MessageE.Id = Message.Id
                 End If
             End If
-            MessageBus.ClientManager.SendMessage(MessageE, String.Empty)
+            VisualCronService.Handlers.SendToAll(VisualCronService.MessageAPI.Serialize(MessageE), 0)
 
             'Save credentials
             If OverwriteEnabledValues = True Then
@@ -195,7 +195,7 @@ Namespace CredentialManagement
                 PathT = SettingsPath
             End If
             'Log event
-            AppLogger.EventLogger.AddEvent(False, VisualCron.LogClass.EventT.VisualCronService, "Saving Credentials", Nothing, Nothing)
+            VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Saving Credentials", Nothing)
             'Initialize
             Dim Schedules((Credentials.Count - 1)) As VisualCron.NetworkCredentialClass
             ' The array is sized from Count and filled in the dictionary's order. With 3
@@ -221,7 +221,7 @@ Namespace CredentialManagement
                 xmlSerializer.Serialize(Writer, Schedules)
             Catch ex As Exception
                 ' The error is logged, not rethrown, so callers cannot tell that the save failed.
-                AppLogger.EventLogger.AddEvent(False, VisualCron.LogClass.EventT.[Error], "Error saving network credentials: " & ex.ToString, Nothing, Nothing)
+                VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Err, "Error saving network credentials: " & ex.ToString, Nothing)
             End Try
             ' The writer is closed after both success and a logged failure.
             Writer.Close()
@@ -248,7 +248,7 @@ Namespace CredentialManagement
         ''' </summary>
         Public Shared Function GetCredentialLabel(ByVal Credential As VisualCron.NetworkCredentialClass) As String
             'Return
-            Return Cryptography.CryptoHelper.Decrypt(Credential.UserName) & "@" & Cryptography.CryptoHelper.Decrypt(Credential.Domain)
+            Return System.Text.Encoding.Unicode.GetString(Credential.UserName) & "@" & System.Text.Encoding.Unicode.GetString(Credential.Domain)
         End Function
     End Class
 End Namespace

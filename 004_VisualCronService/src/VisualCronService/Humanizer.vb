@@ -223,7 +223,7 @@ Partial Public Class SettingsAPI
     Public Const RegAppName As String = "V-C"
     Public Const RegSection As String = "Xtr"
 
-    Public Shared NetworkCredentials As New Dictionary(Of String, NetworkCredentialClass)
+    Public Shared NetworkCredentials As Dictionary(Of String, NetworkCredentialClass) = CredentialManagement.CredentialStore.Credentials
     Public Shared SuccesfulStart As Boolean = True
     Public Shared MaximumExecutionTime As New TimeSpan
 
@@ -266,27 +266,6 @@ Partial Public Class SettingsAPI
 
     Public Shared Sub GetComputerName()
         ServerName = Environment.MachineName
-    End Sub
-
-    ''' <summary>
-    ''' Reads settings/networkcredentials.xml (an array of NetworkCredentialClass) into
-    ''' NetworkCredentials by Id; a later duplicate in the file wins. A missing file is only logged.
-    ''' </summary>
-    Public Shared Sub LoadNetworkCredentials()
-        Dim credentialsFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "settings", "networkcredentials.xml")
-        If Not File.Exists(credentialsFile) Then
-            LogAPI.Log(LogAPI.EventType.Info, "Network credentials file did not exist.", Nothing)
-            Return
-        End If
-        Dim urls(0) As NetworkCredentialClass
-        Dim s As New System.Xml.Serialization.XmlSerializer(urls.GetType)
-        Using r As New StreamReader(credentialsFile, New UTF8Encoding())
-            urls = CType(s.Deserialize(r), NetworkCredentialClass())
-        End Using
-        For Each c As NetworkCredentialClass In urls
-            NetworkCredentials(c.Id) = c
-        Next
-        LogAPI.Log(LogAPI.EventType.Info, "Loaded: " & NetworkCredentials.Count.ToString & " network credential(s)", Nothing)
     End Sub
 
 #End Region

@@ -207,7 +207,7 @@ Partial Module Main
 
 
         Try
-            SettingsAPI.LoadNetworkCredentials()
+            CredentialManagement.CredentialStore.LoadCredentials(String.Empty, False, False)
         Catch ex As Exception
             LogAPI.Log(LogAPI.EventType.Err, "Error loading networkcredentials: " & ex.ToString, Nothing)
         End Try
