@@ -29,7 +29,7 @@ Namespace d0cdUGg8qnd5KIE8gdM
                 settingsKey.Close()
             Catch ex As Exception
                 ' Errors are logged and swallowed, so callers get no sign that the write failed.
-                AppLogger.EventLogger.FcublkLxT(False, VisualCron.LogClass.EventT.Error, "Error at WriteRegistry: " + ex.ToString(), Nothing, Nothing)
+                VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Err, "Error at WriteRegistry: " + ex.ToString(), Nothing)
             End Try
         End Sub
 
@@ -55,7 +55,7 @@ Namespace d0cdUGg8qnd5KIE8gdM
                     Return settingsKey.GetValue(Key, RegValue)
                 End If
             Catch ex As Exception
-                AppLogger.EventLogger.FcublkLxT(False, VisualCron.LogClass.EventT.Error, "Error at ReadRegistry: " + ex.ToString(), Nothing, Nothing)
+                VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Err, "Error at ReadRegistry: " + ex.ToString(), Nothing)
             End Try
             ' Reached when the subkey is missing or reading failed, so callers get Nothing instead
             ' of their default in those cases.
