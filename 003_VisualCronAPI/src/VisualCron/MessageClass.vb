@@ -24,6 +24,7 @@ Public Class MessageClass
         UpdateConditionSet
         VCKillProcess
         XmlEncodedMessage
+        PGPKeyRing_Delete_Request
     End Enum
 
     Dim objMessageType As MessageClass.MType

@@ -6,6 +6,7 @@ Public Class SecSettingClass
     Public Enum SecSettingT
         None
         Read
+        Denied
     End Enum
 
     Public Sub New()

@@ -139,9 +139,10 @@ Namespace VisualCronAPI
         Return Remove(pkrc.Name)
     End Function
     Public Function Remove(ByVal strPGPKeyRingId As String) As Boolean
-        If ServerConnection.Permissions.HasPermission(ServerConnection._loggedUser.Sec.FTPConnections.Delete) = True Then
+        If ServerConnection.Permissions.HasPermission(ServerConnection._loggedUser.Sec.PGPKeyRings.Delete) = True Then
             'Send request
             Dim m As New VisualCron.MessageClass
+            m.MessageType = VisualCron.MessageClass.MType.PGPKeyRing_Delete_Request
             m.PGPKeyRingDelete = New VisualCron.PGPKeyRingDeleteClass
             m.PGPKeyRingDelete.Id = strPGPKeyRingId
             Dim ret As Boolean

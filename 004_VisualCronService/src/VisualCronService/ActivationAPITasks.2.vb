@@ -269,6 +269,14 @@ Partial Public Class MessageAPI
                         lic.TrialEndTime = SettingsAPI.TrialEndTime
                         Reply(ct, msg, lic)
                 End Select
+            Case MessageClass.MType.UpdateConditionSet, MessageClass.MType.RemoveConditionSet,
+                 MessageClass.MType.NotificationAddUpdate, MessageClass.MType.NotificationDelete,
+                 MessageClass.MType.SecUserAdd, MessageClass.MType.SecUserRemove,
+                 MessageClass.MType.CertificateAdd, MessageClass.MType.CertificateDelete,
+                 MessageClass.MType.PGPKeyRing_Add_Request, MessageClass.MType.PGPKeyRing_Delete_Request,
+                 MessageClass.MType.AddUpdateTimeExceptionCollection, MessageClass.MType.DeleteTimeException,
+                 MessageClass.MType.DeleteTimeExceptionCollection, MessageClass.MType.RunTask, MessageClass.MType.VCKillProcess
+                HandleCollection(ct, msg)
         End Select
     End Sub
 
@@ -296,6 +304,7 @@ Partial Public Class MessageAPI
         For Each u As SecUserClass In PermissionsAPI.GetUsers()
             items.Add(u)
         Next
+        AddCollections(items)
         For Each o As Object In items
             Handlers.SendPrivate(Push(o), ct.GetHashCode)
         Next

@@ -527,7 +527,7 @@ Public Class TimeTick
     End Property
 End Class
 
-Public Class TimeExceptionsAPI
+Partial Public Class TimeExceptionsAPI
 
 #Region "Fields"
 
@@ -620,12 +620,14 @@ Partial Public Class JobProcessClass
                     RunReminder()
             End Select
             If task IsNot Nothing Then
+                ProcessAPI.TaskStarted(Me, task)
                 task.Run()
             End If
         Catch ex As Exception
             LogAPI.Log(LogAPI.EventType.Err, "Error running job " & j.Name & ": " & ex.ToString, j.Id)
         Finally
             If task IsNot Nothing Then
+                ProcessAPI.TaskEnded(Me)
                 CType(task, IDisposable).Dispose()
             End If
         End Try
@@ -704,7 +706,7 @@ Partial Public Class JobProcessClass
 
 End Class
 
-Public Class ProcessAPI
+Partial Public Class ProcessAPI
 
 #Region "Fields"
 
@@ -737,7 +739,9 @@ Public Class ProcessAPI
             JobProcessIncrement = JobProcessIncrement + 1
             id = JobProcessIncrement
             JobProcesses.Add(id, jp)
+            jp.Id = id
         End SyncLock
+        JobStarted(jp)
         Dim t As New Thread(Sub()
                                 Try
                                     jp.Run()
@@ -747,6 +751,7 @@ Public Class ProcessAPI
                                     SyncLock JobProcessesLock
                                         JobProcesses.Remove(id)
                                     End SyncLock
+                                    JobEnded(jp)
                                     jp.Dispose()
                                 End Try
                             End Sub)

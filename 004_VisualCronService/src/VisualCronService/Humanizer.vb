@@ -304,7 +304,7 @@ Public Class RegistryClass
 
 End Class
 
-Public Class ConditionsAPI
+Partial Public Class ConditionsAPI
 
 #Region "Fields"
 

@@ -205,6 +205,15 @@ Partial Module Main
             LogAPI.Log(LogAPI.EventType.Err, "Error loading timeexceptions: " & ex.ToString, Nothing)
         End Try
 
+        Try
+            ConditionsAPI.Load()
+            NotificationsAPI.Load()
+            CertificatesAPI.Load()
+            PGPKeyRingsAPI.Load()
+        Catch ex As Exception
+            LogAPI.Log(LogAPI.EventType.Err, "Error loading conditions, notifications, certificates or PGP key rings: " & ex.ToString, Nothing)
+        End Try
+
 
         Try
             CredentialManagement.CredentialStore.LoadCredentials(String.Empty, False, False)

@@ -18,7 +18,7 @@ Public Class ThreadAPI
 
 End Class
 
-Public Class NotificationsAPI
+Partial Public Class NotificationsAPI
 #Region "Fields"
 
     Shared NotificationsList As New ArrayList
