@@ -214,11 +214,12 @@ Public Class CollectionTests
             Sub(p) p.KillTaskProcess(CType(p.GetTaskProcesses(j.Id)(0), VCTaskProcessClass).TaskPId),
             Sub(p) p.KillTaskProcesses(j.Id)}
         For Each kill As Action(Of Processes) In kills
+            Dim before As Integer() = Process.GetProcessesByName("sleep").Select(Function(p) p.Id).ToArray()
             a.Jobs.Tasks.Run(j.Id, j.Id)
             Assert.True(WaitFor(Function() b.Processes.IsJobRunning(j.Id) AndAlso b.Processes.IsTaskRunning(j.Id)))
             Assert.Single(b.Processes.GetJobProcesses(j.Id))
             Assert.Single(b.Processes.GetTaskProcesses(j.Id))
-            Thread.Sleep(300)
+            Assert.True(WaitFor(Function() Process.GetProcessesByName("sleep").Any(Function(p) Not before.Contains(p.Id))))
             Dim sw As Stopwatch = Stopwatch.StartNew()
             kill(a.Processes)
             Assert.True(WaitFor(Function() Not b.Processes.IsJobRunning(j.Id) AndAlso Not b.Processes.IsTaskRunning(j.Id)))
