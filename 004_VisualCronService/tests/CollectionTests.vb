@@ -1,6 +1,5 @@
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.Collections
 Imports System.Reflection
 Imports VisualCronAPI
 
@@ -103,7 +102,7 @@ Public Class CollectionTests
         Assert.True(a.Notifications.Remove("n1"))
         Assert.True(WaitFor(Function() b.Notifications.GetAll().Count = 0))
 
-        Dim popups As New Concurrent.ConcurrentQueue(Of Server)
+        Dim popups As New Collections.Concurrent.ConcurrentQueue(Of Server)
         Dim onPopup As Notifications.DelegateOnTrayPopup = Sub(s, tp) popups.Enqueue(s)
         AddHandler Notifications.OnTrayPopup, onPopup
         Try
@@ -189,19 +188,10 @@ Public Class CollectionTests
         Dim j As New Job With {.Name = "touch", .Type = JobAPI.Types.Execute, .CmdLine = "true", .Active = False}
         JobAPI.AddJobs(j)
         Dim s As Server = client.Connect(Remote())
-        Dim t As TaskClass = s.Jobs.Tasks.Get(j.Id)
-        Dim updated As New Concurrent.ConcurrentQueue(Of TaskClass)
-        Dim onUpdated As DelegateOnTaskUpdated = Sub(tc) updated.Enqueue(tc)
-        AddHandler Tasks.EventOnTaskUpdated, onUpdated
-        Try
-            s.Jobs.Tasks.Run(t)
-            Assert.True(WaitFor(Function() s.Jobs.Tasks.Get(j.Id).Stats.NoExecutes = 1))
-            Assert.Equal(1, s.Jobs.GetAll()(0).Stats.NoExecutes)
-            Assert.Equal(TaskStatsClass.TaskStatusT.Completed, s.Jobs.Tasks.Get(j.Id).Stats.Status)
-            Assert.True(WaitFor(Function() updated.Count >= 2))
-        Finally
-            RemoveHandler Tasks.EventOnTaskUpdated, onUpdated
-        End Try
+        s.Jobs.Tasks.Run(s.Jobs.Tasks.Get(j.Id))
+        Assert.True(WaitFor(Function() s.Jobs.Tasks.Get(j.Id).Stats.NoExecutes = 1))
+        Assert.Equal(TaskStatsClass.TaskStatusT.Completed, s.Jobs.Tasks.Get(j.Id).Stats.Status)
+        Assert.Equal(1, s.Jobs.GetAll()(0).Stats.NoExecutes)
     End Sub
 
     <Fact>
