@@ -122,6 +122,10 @@ Partial Public Class ClientThreadClass
     Public Sub Write(ByVal row As Byte())
         Dim frame As Byte() = MessageAPI.Pack(row, UseCompression)
         Try
+            If ipcClient IsNot Nothing Then
+                ipcClient.Send(MessageAPI.Deserialize(row))
+                Exit Sub
+            End If
             SyncLock syncObject
                 stream.Write(frame, 0, frame.Length)
                 stream.Flush()
@@ -149,12 +153,12 @@ Partial Public Class ClientThreadClass
 
     Public Sub Close()
         SyncLock syncObject
-            If client Is Nothing Then Exit Sub
+            If Not Active Then Exit Sub
             Active = False
             LoggedIn = False
             Handlers.Remove(Me)
             ConnectionAPI.Remove(Me)
-            client.Close()
+            If client IsNot Nothing Then client.Close()
             client = Nothing
         End SyncLock
         LogAPI.Log(LogAPI.EventType.Comm, "Client disconnected", Nothing)

@@ -96,6 +96,7 @@ Partial Public Class SocketServerClass
         server.Start()
         Active = True
         ConnectionAPI.SSC = Me
+        ConnectionAPI.StartLocal()
         LogAPI.Log(LogAPI.EventType.Info, "Server listening on " & iAddress.ToString & ":" & iPort.ToString, Nothing)
         While Active
             Dim client As TcpClient
@@ -117,6 +118,7 @@ Partial Public Class SocketServerClass
         If server IsNot Nothing Then
             server.Stop()
         End If
+        ConnectionAPI.StopLocal()
         ConnectionAPI.CloseAll()
     End Sub
 

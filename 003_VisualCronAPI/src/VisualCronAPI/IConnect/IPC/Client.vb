@@ -61,7 +61,7 @@ Namespace VisualCronAPI.IConnect.IPC
             Dim channel As IChannel = ChannelServices.GetChannel(clientProps.Item(StringDecoder.Decode("bgBhAG0AZQA=")).ToString())
             client_channel = CType(channel, IpcClientChannel)
             If client_channel Is Nothing Then
-                client_channel = New IpcClientChannel(clientProps, Nothing)
+                client_channel = New PeerChannel(ClientSender.Address)
                 ChannelServices.RegisterChannel(client_channel, False)
             End If
             EnvelopeHandler = CType(Activator.GetObject(GetType(EnvelopeHandler), StringDecoder.Decode("aQBwAGMAOgAvAC8A") & ClientSender.Address & StringDecoder.Decode("LwBFAG4AdgBlAGwAbwBwAGUASABhAG4AZABsAGUAcgA=")), EnvelopeHandler)

@@ -12,7 +12,7 @@ Namespace VisualCronAPI.IConnect.IPC
         Private Sub StartClientChannel()
             server_channel = New IpcServerChannel(ServerSender.Address, ServerSender.Address)
             ChannelServices.RegisterChannel(server_channel, False)
-            RemotingConfiguration.RegisterWellKnownServiceType(GetType(Global.VisualCronAPI.IConnect.EnvelopeHandler), GetType(Global.VisualCronAPI.IConnect.EnvelopeHandler).Name, WellKnownObjectMode.Singleton)
+            PeerChannel.PublishHandler()
             AddHandler Global.VisualCronAPI.IConnect.EnvelopeHandler.EnvelopeReceived, AddressOf EnvelopeHandler_NewEnvelopeEvent
         End Sub
 

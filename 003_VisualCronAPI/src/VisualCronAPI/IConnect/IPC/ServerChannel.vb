@@ -12,7 +12,7 @@ Namespace VisualCronAPI.IConnect.IPC
         Private Sub StartServerChannel()
             ServerChannel = New IpcServerChannel(ServerSender.Address, ServerSender.Address)
             ChannelServices.RegisterChannel(ServerChannel, False)
-            RemotingConfiguration.RegisterWellKnownServiceType(GetType(Global.VisualCronAPI.IConnect.EnvelopeHandler), GetType(Global.VisualCronAPI.IConnect.EnvelopeHandler).Name, WellKnownObjectMode.Singleton)
+            PeerChannel.PublishHandler()
             AddHandler Global.VisualCronAPI.IConnect.EnvelopeHandler.EnvelopeReceived, AddressOf EnvelopeHandler_On_Envelope
         End Sub
 

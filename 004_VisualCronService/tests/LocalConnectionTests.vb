@@ -1,0 +1,97 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports VisualCronAPI
+
+' Issue 8: an API client on this machine reaches the service started in-process over IPC (a Local
+' Connection). The client runs in an application domain of its own, as in a process of its own:
+' remoting channels and the envelope event belong to a domain.
+Public Class LocalConnectionTests
+    Implements IDisposable
+
+    Shared ReadOnly Base As String = AppDomain.CurrentDomain.BaseDirectory
+    Private ReadOnly service As Thread
+    Private ReadOnly domain As AppDomain = AppDomain.CreateDomain("local client", Nothing, AppDomain.CurrentDomain.SetupInformation)
+    Private ReadOnly client As LocalClient = CType(domain.CreateInstanceAndUnwrap(GetType(LocalClient).Assembly.FullName, GetType(LocalClient).FullName), LocalClient)
+
+    ' A fresh service on a free TCP port, as in ProtocolTests.
+    Public Sub New()
+        Main.B = New VisualCronAPI.Babel.Functions
+        JobAPI.Jobs.Clear()
+        File.Delete(Base & "\jobs.xml")
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Directory.CreateDirectory(Path.Combine(Base, "settings"))
+        File.WriteAllText(Path.Combine(Base, "settings", "serversettings.xml"),
+            "<ServerSettings><ServerPort>" & port & "</ServerPort><AllowLocalConnectionsOnly>true</AllowLocalConnectionsOnly></ServerSettings>")
+        Dim from As Integer = LogCount()
+        service = New Thread(AddressOf Main.StartService)
+        service.IsBackground = True
+        service.Start()
+        Assert.True(WaitFor(Function() LogSince(from).Contains("Server listening")), LogSince(from))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        client.Disconnect()
+        Main.StopService()
+        service.Join(10000)
+        AppDomain.Unload(domain)
+    End Sub
+
+    Private Shared Function LogCount() As Integer
+        SyncLock LogAPI.ArrLog
+            Return LogAPI.ArrLog.Count
+        End SyncLock
+    End Function
+
+    Private Shared Function LogSince(ByVal from As Integer) As String
+        SyncLock LogAPI.ArrLog
+            Return String.Join(vbLf, LogAPI.ArrLog.ToArray().Skip(Math.Min(from, LogAPI.ArrLog.Count)))
+        End SyncLock
+    End Function
+
+    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        While sw.Elapsed.TotalSeconds < 15 AndAlso Not condition()
+            Thread.Sleep(50)
+        End While
+        Return condition()
+    End Function
+
+    <Fact>
+    Public Sub ALocalClientLogsInSyncsPingsAndReadsTheJobs()
+        JobAPI.AddJobs(New Job With {.Name = "backup", .Type = JobAPI.Types.Execute, .CmdLine = "tar", .Active = False})
+        Assert.Equal("True True backup Success", client.Connect())
+    End Sub
+
+    <Fact>
+    Public Sub ALocalClientThatWentAwayIsDroppedWhenASendToItFails()
+        client.Connect()
+        Assert.Equal(1, ConnectionAPI.Connections.Count)
+        client.Disconnect()
+        Dim from As Integer = LogCount()
+        Handlers.SendToAll(MessageAPI.Push(MessageAPI.GetServerSettings()), 0)
+        Assert.Contains("Client disconnected", LogSince(from))
+        Assert.Equal(0, ConnectionAPI.Connections.Count)
+    End Sub
+
+End Class
+
+''' <summary>The API client, in the test's second domain.</summary>
+Public Class LocalClient
+    Inherits MarshalByRefObject
+
+    Private ReadOnly client As New Client
+
+    ''' <summary>Connects locally (login and sync); says whether it is logged in and in sync, the jobs it holds and the ping's answer.</summary>
+    Public Function Connect() As String
+        Dim s As Server = client.Connect(New Connection With {.ConnectionType = Connection.ConnectionT.Local, .TimeOut = 10})
+        Return String.Join(" ", s.Authenticated, s.InSync, String.Join(",", s.Jobs.GetAll().Select(Function(j) j.Name)), s.Ping())
+    End Function
+
+    Public Sub Disconnect()
+        If client.Servers IsNot Nothing Then client.DisconnectAll()
+    End Sub
+
+End Class
