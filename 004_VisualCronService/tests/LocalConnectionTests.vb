@@ -60,9 +60,9 @@ Public Class LocalConnectionTests
     End Function
 
     <Fact>
-    Public Sub ALocalClientLogsInSyncsPingsAndReadsTheJobs()
+    Public Sub ALocalClientLogsInSyncsPingsReadsTheJobsAndAddsANotification()
         JobAPI.AddJobs(New Job With {.Name = "backup", .Type = JobAPI.Types.Execute, .CmdLine = "tar", .Active = False})
-        Assert.Equal("True True backup Success", client.Connect())
+        Assert.Equal("True True backup Success local 0", client.Connect(True))
     End Sub
 
     <Fact>
@@ -84,10 +84,19 @@ Public Class LocalClient
 
     Private ReadOnly client As New Client
 
-    ''' <summary>Connects locally (login and sync); says whether it is logged in and in sync, the jobs it holds and the ping's answer.</summary>
-    Public Function Connect() As String
+    ''' <summary>
+    ''' Connects locally (login and sync); says whether it is logged in and in sync, the jobs it
+    ''' holds, the ping's answer, and (asked to) the notifications it holds after it adds one
+    ''' through the service, and their count after it removes that one.
+    ''' </summary>
+    Public Function Connect(Optional ByVal notification As Boolean = False) As String
         Dim s As Server = client.Connect(New Connection With {.ConnectionType = Connection.ConnectionT.Local, .TimeOut = 10})
-        Return String.Join(" ", s.Authenticated, s.InSync, String.Join(",", s.Jobs.GetAll().Select(Function(j) j.Name)), s.Ping())
+        Dim said As String = String.Join(" ", s.Authenticated, s.InSync, String.Join(",", s.Jobs.GetAll().Select(Function(j) j.Name)), s.Ping())
+        If Not notification Then Return said
+        s.Notifications.AddUpdate(New NotificationClass With {.Id = "local"})
+        said &= " " & String.Join(",", s.Notifications.GetAll().Cast(Of NotificationClass).Select(Function(n) n.Id))
+        s.Notifications.Remove("local")
+        Return said & " " & s.Notifications.GetAll().Count
     End Function
 
     Public Sub Disconnect()
