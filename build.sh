@@ -4,10 +4,15 @@ set -e -o pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 if [ -z "$DISPLAY" ]; then
-  Xvfb :99 >/dev/null 2>&1 &
-  XVFB=$!
-  trap 'kill $XVFB 2>/dev/null' EXIT
-  export DISPLAY=:99
+  for n in $(seq 99 120); do
+    [ -e /tmp/.X$n-lock ] && continue
+    Xvfb :$n >/dev/null 2>&1 &
+    XVFB=$!
+    sleep 1
+    kill -0 $XVFB 2>/dev/null && break
+  done
+  trap 'kill $XVFB 2>/dev/null; wait $XVFB 2>/dev/null' EXIT
+  export DISPLAY=:$n
 fi
 projects=$(git ls-files '*.vbproj' '*.csproj' | sort)
 for p in $projects; do
@@ -18,7 +23,7 @@ status=0
 log=$(mktemp)
 for p in $(git ls-files '*/tests/*.vbproj' '*/tests/*.csproj'); do
   dir=$(dirname "$p"); name=$(basename "${p%.*}")
-  mono "$runner" "$dir/bin/Release/net48/$name.dll" | tee -a "$log" || status=1
+  timeout 900 mono "$runner" "$dir/bin/Release/net48/$name.dll" | tee -a "$log" || status=1
 done
 awk '/Total: [0-9]+, Errors/ { gsub(",", ""); t += $3; e += $5; f += $7; s += $9 }
      END { printf "tests: %d passed, %d failed, %d skipped\n", t - e - f - s, e + f, s }' "$log"

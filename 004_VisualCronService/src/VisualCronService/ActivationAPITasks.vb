@@ -263,6 +263,16 @@ Public Class FunctionsAPI
         SortNextRunTimer.Start()
     End Sub
 
+    ''' <summary>
+    ''' Stops the two timers that Init started.
+    ''' </summary>
+    Public Shared Sub StopTimers()
+        randomTimer.Stop()
+        RemoveHandler randomTimer.Elapsed, AddressOf randomTimer_Elapsed
+        SortNextRunTimer.Stop()
+        RemoveHandler SortNextRunTimer.Elapsed, AddressOf SortNextRunTimer_Elapsed
+    End Sub
+
     Private Shared Sub randomTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
         SyncLock JobAPI.JobLock
             For Each j As Job In JobAPI.Jobs.Values

@@ -29,6 +29,7 @@ Partial Module Main
         ssc.StopServer()
         TimePicker.Alive = False
         TimePutter.Alive = False
+        FunctionsAPI.StopTimers()
         If ThreadTimePicker IsNot Nothing Then ThreadTimePicker.Join()
         If ThreadTimePutter IsNot Nothing Then ThreadTimePutter.Join()
         LogAPI.Log(LogAPI.EventType.Info, "Service stopped", Nothing)
