@@ -8,7 +8,6 @@ Public Class SecPermissionsClass
     Dim objNotifications As New SecPermissionClass
     Dim objCertificates As New SecPermissionClass
     Dim objPGPKeyRings As New SecPermissionClass
-    Dim objFTPConnections As New SecPermissionClass
     Dim objTEExceptions As New SecPermissionClass
     Dim objTECollections As New SecPermissionClass
     Dim objUserAdministration As New SecPermissionClass
@@ -51,14 +50,6 @@ Public Class SecPermissionsClass
         End Get
         Set(ByVal Value As SecPermissionClass)
             Me.objPGPKeyRings = Value
-        End Set
-    End Property
-    Public Property FTPConnections() As SecPermissionClass
-        Get
-            Return Me.objFTPConnections
-        End Get
-        Set(ByVal Value As SecPermissionClass)
-            Me.objFTPConnections = Value
         End Set
     End Property
     Public Property TEExceptions() As SecPermissionClass
