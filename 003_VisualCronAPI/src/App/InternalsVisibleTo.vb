@@ -1,2 +1,4 @@
-' The library's tests reach its Friend helpers (StringCodec, UniqueNameGenerator).
+' The library's tests reach its Friend helpers (StringCodec, UniqueNameGenerator); the service
+' frames its messages with the same serializer and GZip codec (Compressor, StringCodec).
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("VisualCronAPI.Tests")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("VisualCronService")>

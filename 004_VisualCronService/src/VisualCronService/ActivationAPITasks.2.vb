@@ -1,8 +1,6 @@
 Imports System.IO
-Imports System.IO.Compression
 Imports System.Net.Security
 Imports System.Net.Sockets
-Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.Threading
 
 ' The service's half of the API protocol: a frame is a serialized MessageClass, GZip-packed when
@@ -120,12 +118,12 @@ Partial Public Class ClientThreadClass
 
     ''' <summary>Sends one serialized message to this client, packed as the client logged in.</summary>
     Public Sub Write(ByVal row As Byte())
-        Dim frame As Byte() = MessageAPI.Pack(row, UseCompression)
         Try
             If ipcClient IsNot Nothing Then
                 ipcClient.Send(MessageAPI.Deserialize(row))
                 Exit Sub
             End If
+            Dim frame As Byte() = MessageAPI.Pack(row, UseCompression)
             SyncLock syncObject
                 stream.Write(frame, 0, frame.Length)
                 stream.Flush()
@@ -168,31 +166,18 @@ End Class
 
 Partial Public Class MessageAPI
 
+    ''' <summary>The API's own serializer, so both sides speak alike.</summary>
     Public Shared Function Serialize(ByVal msg As MessageClass) As Byte()
-        Using ms As New MemoryStream
-            Dim bf As New BinaryFormatter
-            bf.Serialize(ms, msg)
-            Return ms.ToArray()
-        End Using
+        Return Global.Compression2.Compressor.Csbm9hMq0(msg)
     End Function
 
     Public Shared Function Deserialize(ByVal row As Byte()) As MessageClass
-        Using ms As New MemoryStream(row)
-            Dim bf As New BinaryFormatter
-            Return DirectCast(bf.Deserialize(ms), MessageClass)
-        End Using
+        Return DirectCast(Global.Compression2.Compressor.Deserialize(row), MessageClass)
     End Function
 
     ''' <summary>A serialized message as a frame: GZip (when asked), Base64, one 0x00 byte.</summary>
     Public Shared Function Pack(ByVal row As Byte(), ByVal compress As Boolean) As Byte()
-        If compress Then
-            Using ms As New MemoryStream
-                Using gz As New GZipStream(ms, CompressionMode.Compress, True)
-                    gz.Write(row, 0, row.Length)
-                End Using
-                row = ms.ToArray()
-            End Using
-        End If
+        If compress Then row = Global.App.Compression.StringCodec.Compress(row)
         Dim text As String = Convert.ToBase64String(row)
         Dim frame(text.Length) As Byte
         System.Text.Encoding.ASCII.GetBytes(text, 0, text.Length, frame, 0)
@@ -205,12 +190,7 @@ Partial Public Class MessageAPI
     ''' </summary>
     Public Shared Function Unpack(ByVal frame As Byte()) As Byte()
         Dim row As Byte() = Convert.FromBase64String(System.Text.Encoding.ASCII.GetString(frame))
-        If row.Length > 1 AndAlso row(0) = &H1F AndAlso row(1) = &H8B Then
-            Using gz As New GZipStream(New MemoryStream(row), CompressionMode.Decompress), ms As New MemoryStream
-                gz.CopyTo(ms)
-                row = ms.ToArray()
-            End Using
-        End If
+        If row.Length > 1 AndAlso row(0) = &H1F AndAlso row(1) = &H8B Then row = Global.App.Compression.StringCodec.Decompress(row)
         Return row
     End Function
 
