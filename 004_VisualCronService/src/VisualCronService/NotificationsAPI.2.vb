@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Text
-Imports System.Xml.Serialization
 
 Namespace VisualCronService
 
@@ -15,12 +14,9 @@ Partial Public Class PermissionsAPI
         SyncLock Users
             Users.Clear()
             If File.Exists(NotificationFileSet) Then
-                Dim s As New XmlSerializer(GetType(SecUserClass()))
-                Using r As New StreamReader(NotificationFileSet, Encoding.UTF8)
-                    For Each u As SecUserClass In CType(s.Deserialize(r), SecUserClass())
-                        Users(u.Id) = u
-                    Next
-                End Using
+                For Each u As SecUserClass In MessageAPI.LoadFile(Of SecUserClass)(NotificationFileSet)
+                    Users(u.Id) = u
+                Next
             Else
                 Dim u As New SecUserClass
                 u.Id = Guid.NewGuid.ToString
