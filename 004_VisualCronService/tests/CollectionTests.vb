@@ -8,7 +8,6 @@ Imports VisualCronAPI
 Public Class CollectionTests
     Implements IDisposable
 
-    Shared ReadOnly Base As String = AppDomain.CurrentDomain.BaseDirectory
     Private port As Integer
     Private service As Thread
     Private ReadOnly client As New Client
@@ -19,13 +18,7 @@ Public Class CollectionTests
             File.Delete(f)
         Next
         JobAPI.Jobs.Clear()
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        port = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        Directory.CreateDirectory(Path.Combine(Base, "settings"))
-        File.WriteAllText(Path.Combine(Base, "settings", "serversettings.xml"),
-            "<ServerSettings><ServerPort>" & port & "</ServerPort><AllowLocalConnectionsOnly>true</AllowLocalConnectionsOnly></ServerSettings>")
+        port = UseFreePort()
         StartService()
         a = client.Connect(Remote())
         b = client.Connect(Remote())
@@ -42,13 +35,8 @@ Public Class CollectionTests
 
     ' As a new process would: a fresh language table and time exception set, then Main.StartService.
     Private Sub StartService()
-        Main.B = New VisualCronAPI.Babel.Functions
         TimeExceptionsAPI.TimeExceptionSet.Clear()
-        Dim from As Integer = LogAPI.ArrLog.Count
-        service = New Thread(AddressOf Main.StartService)
-        service.IsBackground = True
-        service.Start()
-        Assert.True(WaitFor(Function() String.Join(vbLf, LogAPI.ArrLog.ToArray().Skip(from)).Contains("Server listening")))
+        service = StartedService()
     End Sub
 
     Private Shared Function StoreFiles() As String()
@@ -65,15 +53,6 @@ Public Class CollectionTests
         Dim c As New Connection With {.Address = "127.0.0.1", .Port = port, .PassWord = passWord, .TimeOut = 10}
         If user IsNot Nothing Then c.UserName = user
         Return c
-    End Function
-
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        While sw.Elapsed.TotalSeconds < 15
-            If condition() Then Return True
-            Thread.Sleep(50)
-        End While
-        Return condition()
     End Function
 
     <Fact>

@@ -5,7 +5,6 @@ Imports System.Net.Sockets
 ' classes), each job kind through the code the time putter runs.
 Public Class JobRunTests
 
-    Shared ReadOnly Base As String = AppDomain.CurrentDomain.BaseDirectory
 
     ' A job of the kind given that is due every second from now on.
     Private Shared Function NewJob(ByVal kind As JobAPI.Types, ByVal name As String) As Job
@@ -34,15 +33,6 @@ Public Class JobRunTests
             Dim all As String = String.Join(vbLf, LogAPI.ArrLog.ToArray())
             Return all.Substring(Math.Max(0, all.IndexOf(mark)))
         End SyncLock
-    End Function
-
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 15) As Boolean
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        While sw.Elapsed.TotalSeconds < seconds
-            If condition() Then Return True
-            Thread.Sleep(50)
-        End While
-        Return condition()
     End Function
 
     Private Shared Function Temp(ByVal name As String) As String

@@ -8,28 +8,16 @@ Imports VisualCronAPI
 Public Class LocalConnectionTests
     Implements IDisposable
 
-    Shared ReadOnly Base As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly service As Thread
     Private ReadOnly domain As AppDomain = AppDomain.CreateDomain("local client", Nothing, AppDomain.CurrentDomain.SetupInformation)
     Private ReadOnly client As LocalClient = CType(domain.CreateInstanceAndUnwrap(GetType(LocalClient).Assembly.FullName, GetType(LocalClient).FullName), LocalClient)
 
     ' A fresh service on a free TCP port, as in ProtocolTests.
     Public Sub New()
-        Main.B = New VisualCronAPI.Babel.Functions
         JobAPI.Jobs.Clear()
         File.Delete(Base & "\jobs.xml")
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        Directory.CreateDirectory(Path.Combine(Base, "settings"))
-        File.WriteAllText(Path.Combine(Base, "settings", "serversettings.xml"),
-            "<ServerSettings><ServerPort>" & port & "</ServerPort><AllowLocalConnectionsOnly>true</AllowLocalConnectionsOnly></ServerSettings>")
-        Dim from As Integer = LogCount()
-        service = New Thread(AddressOf Main.StartService)
-        service.IsBackground = True
-        service.Start()
-        Assert.True(WaitFor(Function() LogSince(from).Contains("Server listening")), LogSince(from))
+        UseFreePort()
+        service = StartedService()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -39,25 +27,6 @@ Public Class LocalConnectionTests
         AppDomain.Unload(domain)
     End Sub
 
-    Private Shared Function LogCount() As Integer
-        SyncLock LogAPI.ArrLog
-            Return LogAPI.ArrLog.Count
-        End SyncLock
-    End Function
-
-    Private Shared Function LogSince(ByVal from As Integer) As String
-        SyncLock LogAPI.ArrLog
-            Return String.Join(vbLf, LogAPI.ArrLog.ToArray().Skip(Math.Min(from, LogAPI.ArrLog.Count)))
-        End SyncLock
-    End Function
-
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        While sw.Elapsed.TotalSeconds < 15 AndAlso Not condition()
-            Thread.Sleep(50)
-        End While
-        Return condition()
-    End Function
 
     <Fact>
     Public Sub ALocalClientLogsInSyncsPingsReadsTheJobsAndAddsANotification()

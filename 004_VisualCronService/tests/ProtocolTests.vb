@@ -10,29 +10,17 @@ Imports VisualCronAPI
 Public Class ProtocolTests
     Implements IDisposable
 
-    Shared ReadOnly Base As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly port As Integer
     Private ReadOnly service As Thread
     Private ReadOnly client As New Client
 
     ' A fresh service: no jobs, no users file (so the default user), its own free port.
     Public Sub New()
-        Main.B = New VisualCronAPI.Babel.Functions
         JobAPI.Jobs.Clear()
         File.Delete(Base & "\jobs.xml")
         File.Delete(PermissionsAPI_UsersFile())
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        port = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        Directory.CreateDirectory(Path.Combine(Base, "settings"))
-        File.WriteAllText(Path.Combine(Base, "settings", "serversettings.xml"),
-            "<ServerSettings><ServerPort>" & port & "</ServerPort><AllowLocalConnectionsOnly>true</AllowLocalConnectionsOnly></ServerSettings>")
-        Dim from As Integer = LogCount()
-        service = New Thread(AddressOf Main.StartService)
-        service.IsBackground = True
-        service.Start()
-        Assert.True(WaitFor(Function() LogSince(from).Contains("Server listening")), LogSince(from))
+        port = UseFreePort()
+        service = StartedService()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -54,27 +42,6 @@ Public Class ProtocolTests
         Dim f As FieldInfo = o.GetType.GetField(name, flags)
         If f IsNot Nothing Then Return f.GetValue(o)
         Return o.GetType.GetProperty(name, flags).GetValue(o)
-    End Function
-
-    Private Shared Function LogCount() As Integer
-        SyncLock LogAPI.ArrLog
-            Return LogAPI.ArrLog.Count
-        End SyncLock
-    End Function
-
-    Private Shared Function LogSince(ByVal from As Integer) As String
-        SyncLock LogAPI.ArrLog
-            Return String.Join(vbLf, LogAPI.ArrLog.ToArray().Skip(Math.Min(from, LogAPI.ArrLog.Count)))
-        End SyncLock
-    End Function
-
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        While sw.Elapsed.TotalSeconds < 15
-            If condition() Then Return True
-            Thread.Sleep(50)
-        End While
-        Return condition()
     End Function
 
     <Fact>

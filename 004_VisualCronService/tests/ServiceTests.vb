@@ -5,68 +5,28 @@ Imports System.Net.Sockets
 
 Public Class ServiceTests
 
-    Shared ReadOnly Base As String = AppDomain.CurrentDomain.BaseDirectory
     Shared ReadOnly JobsFile As String = Base & "\jobs.xml"
     Shared ReadOnly TimeExceptionsFile As String = Base & "\settings\timeexceptions.xml"
 
-    ' A clean folder: no jobs, no time exceptions, a settings file with a free loopback port; and a
-    ' fresh language table, as in a new process (Babel can't load the same words twice).
+    ' A clean folder: no jobs, no time exceptions, a settings file with a free loopback port.
     Private Shared Function CleanFolder() As Integer
-        Main.B = New VisualCronAPI.Babel.Functions
         JobAPI.Jobs.Clear()
         TimeExceptionsAPI.TimeExceptionSet.Clear()
         File.Delete(JobsFile)
         File.Delete(TimeExceptionsFile)
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        Directory.CreateDirectory(Path.Combine(Base, "settings"))
-        File.WriteAllText(Path.Combine(Base, "settings", "serversettings.xml"),
-            "<ServerSettings><ServerPort>" & port & "</ServerPort><AllowLocalConnectionsOnly>true</AllowLocalConnectionsOnly></ServerSettings>")
-        Return port
-    End Function
-
-    Private Shared Function NewLogLines(ByVal from As Integer) As String
-        SyncLock LogAPI.ArrLog
-            Return String.Join(vbLf, LogAPI.ArrLog.ToArray().Skip(from))
-        End SyncLock
-    End Function
-
-    Private Shared Function WaitForLog(ByVal from As Integer, ByVal text As String) As Boolean
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        While sw.Elapsed.TotalSeconds < 30
-            If NewLogLines(from).Contains(text) Then Return True
-            Thread.Sleep(50)
-        End While
-        Return False
-    End Function
-
-    ' Runs Main.StartService on a thread until the server listens; the caller stops it.
-    Private Shared Function StartMain(ByVal from As Integer) As Thread
-        Dim t As New Thread(AddressOf Main.StartService)
-        t.IsBackground = True
-        t.Start()
-        Assert.True(WaitForLog(from, "Server listening"), NewLogLines(from))
-        Return t
-    End Function
-
-    Private Shared Function LogCount() As Integer
-        SyncLock LogAPI.ArrLog
-            Return LogAPI.ArrLog.Count
-        End SyncLock
+        Return UseFreePort()
     End Function
 
     <Fact>
     Public Sub StartsOnAnEmptyFolderWritesJobsLogsAndListens()
         Dim port As Integer = CleanFolder()
         Dim from As Integer = LogCount()
-        Dim t As Thread = StartMain(from)
+        Dim t As Thread = StartedService(30)
         Try
             Assert.True(File.Exists(JobsFile))
-            Assert.Contains("0 job(s) were loaded", NewLogLines(from))
+            Assert.Contains("0 job(s) were loaded", LogSince(from))
             Assert.Equal("N/A", Main.B.GetWord("LBL_NOTAVAILABLE"))
-            Assert.Contains("Startup finished", NewLogLines(from))
+            Assert.Contains("Startup finished", LogSince(from))
             Assert.Contains("Server listening on 127.0.0.1:" & port, File.ReadAllText(LogAPI.LOG_EXECUTE_FILE))
             Using c As New TcpClient()
                 c.Connect(IPAddress.Loopback, port)
@@ -112,8 +72,7 @@ Public Class ServiceTests
         JobAPI.AddJobs(j)
         XML.SaveJobs()
         JobAPI.Jobs.Clear()
-        Dim from As Integer = LogCount()
-        Dim t As Thread = StartMain(from)
+        Dim t As Thread = StartedService(30)
         Main.StopService()
         Assert.True(t.Join(10000))
 
@@ -137,10 +96,11 @@ Public Class ServiceTests
         Dim port As Integer = CleanFolder()
         Dim from As Integer = LogCount()
         Dim h As New Host
+        Main.B = New VisualCronAPI.Babel.Functions
         h.StartAsHost()
-        Assert.True(WaitForLog(from, "Server listening on 127.0.0.1:" & port), NewLogLines(from))
+        Assert.True(WaitFor(Function() LogSince(from).Contains("Server listening on 127.0.0.1:" & port), 30), LogSince(from))
         h.StopAsHost()
-        Assert.True(WaitForLog(from, "Server stopped listening"))
+        Assert.True(WaitFor(Function() LogSince(from).Contains("Server stopped listening"), 30))
         Assert.Throws(Of SocketException)(Sub() Call New TcpClient().Connect(IPAddress.Loopback, port))
     End Sub
 
