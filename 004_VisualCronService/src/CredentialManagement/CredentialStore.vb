@@ -248,7 +248,7 @@ Namespace CredentialManagement
         ''' </summary>
         Public Shared Function GetCredentialLabel(ByVal Credential As VisualCron.NetworkCredentialClass) As String
             'Return
-            Return System.Text.Encoding.Unicode.GetString(Credential.UserName) & "@" & System.Text.Encoding.Unicode.GetString(Credential.Domain)
+            Return Global.Helpers.ByteConverter.GetString(Credential.UserName) & "@" & Global.Helpers.ByteConverter.GetString(Credential.Domain)
         End Function
     End Class
 End Namespace

@@ -204,7 +204,7 @@ Public Class TaskFoundationClass
         If b Is Nothing Then
             Return ""
         End If
-        Return System.Text.Encoding.Unicode.GetString(b)
+        Return Global.Helpers.ByteConverter.GetString(b)
     End Function
 
 #End Region

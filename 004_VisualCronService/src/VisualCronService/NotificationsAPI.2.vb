@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Text
 
 Namespace VisualCronService
 
@@ -20,7 +19,7 @@ Partial Public Class PermissionsAPI
             Else
                 Dim u As New SecUserClass
                 u.Id = Guid.NewGuid.ToString
-                u.Name = Encoding.Unicode.GetBytes("YQBkAG0AaQBuAA==")
+                u.Name = Global.Helpers.ByteConverter.GetBytes("YQBkAG0AaQBuAA==")
                 u.PassWord = New Byte() {}
                 Users(u.Id) = u
             End If
@@ -32,8 +31,8 @@ Partial Public Class PermissionsAPI
     Public Shared Function Login(ByVal userName As String, ByVal passWord As String) As SecUserClass
         SyncLock Users
             For Each u As SecUserClass In Users.Values
-                If Encoding.Unicode.GetString(u.Name) = userName AndAlso
-                   Encoding.Unicode.GetString(If(u.PassWord, New Byte() {})) = If(passWord, "") Then
+                If Global.Helpers.ByteConverter.GetString(u.Name) = userName AndAlso
+                   Global.Helpers.ByteConverter.GetString(If(u.PassWord, New Byte() {})) = If(passWord, "") Then
                     Return WithoutPassWord(u)
                 End If
             Next
