@@ -69,10 +69,11 @@ Public Class frmInstaller
                 Dim sc As New ServiceController("VisualCron3", ".")
                 If (sc.Status = ServiceControllerStatus.Running) Then
                     sc.Stop()
+                    sc.WaitForStatus(ServiceControllerStatus.Stopped)
                 End If
             End If
         Catch ex As Exception
-            EventLog.WriteEntry("Error in StopVisualCron3Service, err: ", ex.ToString)
+            EventLog.WriteEntry("Application", "Error in StopVisualCron3Service, err: " + ex.ToString)
             MsgBox("An error occured while trying to stop the VisualCron 3 service. Please try to do this manually before pressing OK.", , "Error")
         End Try
         ' The progress bar moves after each step and reaches 100 after the last.
@@ -83,7 +84,7 @@ Public Class frmInstaller
                 DisableVC3Service()
             End If
         Catch ex As Exception
-            EventLog.WriteEntry("Error in DisableVisualCron3Service, err: ", ex.ToString)
+            EventLog.WriteEntry("Application", "Error in DisableVisualCron3Service, err: " + ex.ToString)
             MsgBox("An error occured while trying to disable the VisualCron 3 service. Please try to do this manually before pressing OK.", , "Error")
         End Try
         progMove.Value = 40
@@ -93,7 +94,7 @@ Public Class frmInstaller
                 KillAllClients()
             End If
         Catch ex As Exception
-            EventLog.WriteEntry("Error in KillClient, err: ", ex.ToString)
+            EventLog.WriteEntry("Application", "Error in KillClient, err: " + ex.ToString)
             MsgBox("An error occured while trying to terminate clients. Please try to do this manually before pressing OK.", , "Error")
         End Try
         progMove.Value = 60
@@ -103,7 +104,7 @@ Public Class frmInstaller
                 CopySettings()
             End If
         Catch ex As Exception
-            EventLog.WriteEntry("Error in CopySettings, err: ", ex.ToString)
+            EventLog.WriteEntry("Application", "Error in CopySettings, err: " + ex.ToString)
             MsgBox("An error occured while trying to copy settings. Please try to do this manually before pressing OK.", , "Error")
         End Try
 
@@ -114,7 +115,7 @@ Public Class frmInstaller
                 UninstallVisualCron3()
             End If
         Catch ex As Exception
-            EventLog.WriteEntry("Error in UninstallVisualCron3, err: ", ex.ToString)
+            EventLog.WriteEntry("Application", "Error in UninstallVisualCron3, err: " + ex.ToString)
             MsgBox("An error occured while trying to uninstall VisualCron 3. Please try to do this manually before pressing OK.", , "Error")
         End Try
         progMove.Value = 90
@@ -125,7 +126,7 @@ Public Class frmInstaller
                 sc.Start()
             End If
         Catch ex As Exception
-            EventLog.WriteEntry("Error in StartVC4Services, err: ", ex.ToString)
+            EventLog.WriteEntry("Application", "Error in StartVC4Services, err: " + ex.ToString)
             MsgBox("An error occured while trying to start VC4 service. Please try to do this manually before pressing OK.", , "Error")
         End Try
         progMove.Value = 100
@@ -136,11 +137,11 @@ Public Class frmInstaller
         Dim sUninstallString As String = String.Empty
         Dim hklm As RegistryKey = Registry.LocalMachine
         Dim uninstallKeys As RegistryKey = hklm.OpenSubKey( _
-            "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall", True)
+            "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall", False)
         Dim myApp As RegistryKey
 
         For Each subKeyName As String In uninstallKeys.GetSubKeyNames
-            myApp = uninstallKeys.OpenSubKey(subKeyName, True)
+            myApp = uninstallKeys.OpenSubKey(subKeyName, False)
             ' A missing DisplayName reads as an empty string, so Contains never gets Nothing.
             Dim sName As String = CType(myApp.GetValue("DisplayName", _
                 String.Empty), String)
@@ -153,9 +154,12 @@ Public Class frmInstaller
                 sUninstallString = sUninstallString.Substring(index1, _
                     sUninstallString.Length - index1)
                 ' Only the first matching entry is used.
+                myApp.Close()
                 Exit For
             End If
+            myApp.Close()
         Next
+        uninstallKeys.Close()
         ' The string stays empty when no entry matched, and then nothing is launched.
         If Not sUninstallString = String.Empty Then
             Dim procInfo As New ProcessStartInfo()
@@ -188,6 +192,9 @@ Public Class frmInstaller
         ' the service to Disabled.
         methodParameters("StartMode") = "Disabled"
         outParams = service.InvokeMethod("Change", methodParameters, Nothing)
+        If CInt(outParams("ReturnValue")) <> 0 Then
+            Throw New Exception("Win32_Service.Change returned " + outParams("ReturnValue").ToString)
+        End If
 
     End Sub
 End Class
