@@ -105,7 +105,11 @@ Namespace Macros.Playback
                 Me.errors.Add(ex)
             End Try
             ' Runs before variables are cleared because it executes with them.
-            Me.SendClosingKeyStrokes()
+            Try
+                Me.SendClosingKeyStrokes()
+            Catch closingError As System.Exception
+                Me.errors.Add(closingError)
+            End Try
             Me.variables = Nothing
             Me.instructions = Nothing
             Me.Unhook(True)
