@@ -81,9 +81,11 @@ Namespace VisualCronAPI.Babel
 
 			Dim s As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(objData.GetType())
 
-			Me.CurrentProject = DirectCast(s.Deserialize(sr), VisualCronAPI.Babel.Project)
-
-			sr.Close()
+			Try
+				Me.CurrentProject = DirectCast(s.Deserialize(sr), VisualCronAPI.Babel.Project)
+			Finally
+				sr.Close()
+			End Try
 
 			Return CurrentProject
 
@@ -163,9 +165,11 @@ Namespace VisualCronAPI.Babel
 
 			Dim s As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(objData.GetType())
 
-			Me.LanguageTemp = DirectCast(s.Deserialize(sr), VisualCronAPI.Babel.Language)
-
-			sr.Close()
+			Try
+				Me.LanguageTemp = DirectCast(s.Deserialize(sr), VisualCronAPI.Babel.Language)
+			Finally
+				sr.Close()
+			End Try
 		End Sub
 
 		''' <summary>
