@@ -11,8 +11,8 @@ Namespace VisualCronAPI
 ''' <remarks></remarks>
 Public Class ExitCodes
   ''' <summary>
-  ''' Shared and empty until Load reads into it; GetDescription before a successful Load fails at
-  ''' Tables.Item(0).
+  ''' Shared and empty until Load reads into it; GetDescription before a successful Load returns a
+  ''' not-found message.
   ''' </summary>
   Private Shared exitCodeData As DataSet = New DataSet
 
@@ -48,16 +48,18 @@ Public Class ExitCodes
   ''' <remarks></remarks>
   Public Shared Function GetDescription(ByVal intExitCode As Integer) As String
     With exitCodeData.Tables
-      ' Only the first table in the data set is searched.
-      Dim dtExitCodes As DataTable = .Item(0)
-      Dim settings As DataRow()
-      settings = dtExitCodes.[Select](StringDecoder.v("QwBvAGQAZQAgAD0AIAA=") + intExitCode.ToString())
+      ' Only the first table in the data set is searched; with no table, settings stays Nothing.
+      Dim settings As DataRow() = Nothing
+      If .Count > 0 Then
+        Dim dtExitCodes As DataTable = .Item(0)
+        settings = dtExitCodes.[Select](StringDecoder.v("QwBvAGQAZQAgAD0AIAA=") + intExitCode.ToString())
+      End If
       If Not settings Is Nothing Then
         Dim objRow As DataRow
         If settings.Length > 0 Then
           objRow = settings(0)
-          ' If several rows share a code, the first one wins; a null description fails the cast.
-          Return DirectCast(objRow(StringDecoder.v("RABlAHMAYwByAGkAcAB0AGkAbwBuAA==")), String)
+          ' If several rows share a code, the first one wins; a null description gives empty text.
+          Return Convert.ToString(objRow(StringDecoder.v("RABlAHMAYwByAGkAcAB0AGkAbwBuAA==")))
         Else
           Return StringDecoder.v("RQByAHIAbwByACAAZABlAHMAYwByAGkAcAB0AGkAbwBuACAAdwBhAHMAIABuAG8AdAAgAGYAbwB1AG4AZAAgACgA") + intExitCode.ToString() + StringDecoder.v("KQA=")
         End If
