@@ -10,6 +10,8 @@ Public Class ImpersonationClass
     Private Worker_Thread_Token As IntPtr
     Private Impersonation_Token As IntPtr
     Private Profile_Token As IntPtr
+    Private Flow_Control As System.Threading.AsyncFlowControl
+    Private Flow_Suppressed As Boolean
 
     Public Sub Impersonate(ByVal strUserName As String, ByVal strPassWord As String, ByVal strDomain As String, Optional ByVal SuppressFlow As Boolean = True, Optional ByVal DoLogonUser As Boolean = False, Optional ByVal NetworkLogon As Boolean = False)
         Try
@@ -48,7 +50,7 @@ Public Class ImpersonationClass
                 Dim tempWindowsIdentity As New WindowsIdentity(Me.Worker_Thread_Token)
                 Me.Impersonation_Conetext = tempWindowsIdentity.Impersonate()
                 If Me.Worker_Thread_Token <> IntPtr.Zero Then
-                    Win32.CloseHandle(Me.Worker_Thread_Token)
+                    Me.Impersonation_Token = Me.Worker_Thread_Token
                 End If
                 If DoLogonUser Then
                     Dim Profile_Name As String
@@ -75,7 +77,8 @@ Public Class ImpersonationClass
                     If System.Threading.ExecutionContext.IsFlowSuppressed Then
                         Exit Sub
                     Else
-                        Dim afc = System.Threading.ExecutionContext.SuppressFlow()
+                        Me.Flow_Control = System.Threading.ExecutionContext.SuppressFlow()
+                        Me.Flow_Suppressed = True
                     End If
                 End If
             Else
@@ -122,6 +125,10 @@ Public Class ImpersonationClass
             End If
             If Me.Impersonation_Token <> IntPtr.Zero Then
                 Win32.CloseHandle(Me.Impersonation_Token)
+            End If
+            If Me.Flow_Suppressed = True Then
+                Me.Flow_Suppressed = False
+                Me.Flow_Control.Undo()
             End If
         Catch ex As Exception
             LogAPI.WriteLogEntry(LogAPI.LogEventType.Warning, StringDecoder.v("VQBuAGgAYQBuAGQAbABlAGQAIABVAG4AZABvAEkAbQBwAGUAcgBzAG8AbgBhAHQAaQBvAG4AIABlAHIAcgBvAHIAOgAgAA==") + ex.Message.ToString)
