@@ -61,7 +61,7 @@ Public Class LogAPI
 
                     'Create a new file if it does not exists otherwise append
 
-                    Dim file As StreamWriter = fi.AppendText()
+                    Using file As StreamWriter = fi.AppendText()
 
                     'Write to log
                     file.WriteLine(Now.ToString(System.Globalization.CultureInfo.CurrentCulture) & StringDecoder.v("CQAJAA==") & message)
@@ -71,6 +71,7 @@ Public Class LogAPI
 
                     'Close file
                     file.Close()
+                    End Using
                 Catch ex As Exception
                     'Console out on error
                     Console.WriteLine(StringDecoder.v("QwBvAHUAbABkACAAbgBvAHQAIAB3AHIAaQB0AGUAIABsAG8AZwAgAGYAaQBsAGUALAAgAGUAcgByAG8AcgA6ACAA") & ex.ToString)
