@@ -86,10 +86,12 @@ Namespace VisualCronAPI
         ''' <remarks>Throws a Permissions.UserNotFoundException if user cannot be found</remarks>
         Public Function [Get](ByVal userId As String) As VisualCron.SecUserClass
             If _server.Permissions.HasPermission(_server._loggedUser.Sec.UserAdministration.Read) Then
-                ' The user is looked up without taking _syncRoot.
-                If GetUsers().ContainsKey(userId) Then
-                    Return GetUsers()(userId)
-                End If
+                ' The user is looked up under _syncRoot.
+                SyncLock _syncRoot
+                    If GetUsers().ContainsKey(userId) Then
+                        Return GetUsers()(userId)
+                    End If
+                End SyncLock
 
                 ExceptionHandler.RaiseException(New VisualCronAPI.Permissions.UserNotFoundException(userId))
             End If
@@ -313,13 +315,15 @@ Namespace VisualCronAPI
         End Function
 
         Friend Function RemoveById(ByVal userId As String) As Boolean
-            If GetUsers().ContainsKey(userId) Then
-                Dim u As VisualCron.SecUserClass = GetUsers()(userId)
-                ' Removal goes through RemoveUser so EventOnUserRemoved is still raised.
-                Return RemoveUser(u)
-            Else
-                Return False
-            End If
+            SyncLock _syncRoot
+                If GetUsers().ContainsKey(userId) Then
+                    Dim u As VisualCron.SecUserClass = GetUsers()(userId)
+                    ' Removal goes through RemoveUser so EventOnUserRemoved is still raised.
+                    Return RemoveUser(u)
+                Else
+                    Return False
+                End If
+            End SyncLock
         End Function
 
         ''' <summary>
