@@ -233,7 +233,9 @@ Namespace VisualCronAPI
         ' A reply stored as Nothing cannot be told apart from no reply, so it also raises
         ' ReplyTimeoutException.
         If obj Is Nothing Then
-            _replies.Remove(Code)
+            SyncLock _syncLock
+                _replies.Remove(Code)
+            End SyncLock
             Throw New ReplyTimeoutException
         End If
 
