@@ -216,8 +216,11 @@ Partial Public Class Tasks
     End Sub
     Friend Sub EndTaskProcess(ByVal msg As MessageClass)
         ' A kill request for an id with no registered process is ignored.
-        If Not RunningTasks.ContainsKey(msg.KillProcess.VCPId) Then Exit Sub
-        RunningTasks(msg.KillProcess.VCPId).EndProcess()
+        Dim tp As IForegroundTaskProcess = Nothing
+        SyncLock Me.RunningTasksLock
+            If Not RunningTasks.TryGetValue(msg.KillProcess.VCPId, tp) Then Exit Sub
+        End SyncLock
+        tp.EndProcess()
     End Sub
 End Class
 End Namespace
