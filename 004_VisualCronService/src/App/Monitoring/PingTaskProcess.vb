@@ -38,6 +38,7 @@ Namespace App.Monitoring
 			If Not Me._taskProcess.Active Then
 				Me.EndProcess()
 				Diagnostics2.EventLogger.voMIs5qLV(False, LogClass.EventT.AppWarning, TextDecoder.ep("VABhAHMAawAgAHAAcgBvAGMAZQBzAHMAIAB3AGEAcwAgAGEAYgBvAHIAdABlAGQAIABiAHkAIAB1AHMAZQByAC4A"), Me._taskProcess.Job.Id, Me._taskProcess.Task.Id)
+				Return
 			End If
 			If Me._taskProcess.Task.TimeOut.Use Then
 				' Elapsed time equal to the limit already counts as a timeout.
