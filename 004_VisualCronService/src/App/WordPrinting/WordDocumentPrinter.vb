@@ -193,6 +193,7 @@ Friend Class WordDocumentPrinter
                 oDoc.Close(oBackground)
                 wordapplication.Quit()
             End If
+            Throw
 
         End Try
 
