@@ -118,7 +118,7 @@ Friend Class ColorSpace
             Case ColorSpaceType.Lab
                 Atom = AtomBase.FromString("[ /Lab << " & vbCrLf & _
                         New String(ControlChars.Tab, 8) & "/WhitePoint [0.9505 1.0000 1.0890] " & vbCrLf & _
-                        New String(ControlChars.Tab, 8) & "/Range [-128 127 -128 127]]" & vbCrLf & _
+                        New String(ControlChars.Tab, 8) & "/Range [-128 127 -128 127]" & vbCrLf & _
                         New String(ControlChars.Tab, 7) & ">> " & vbCrLf & _
                         New String(ControlChars.Tab, 6) & "]")
             Case ColorSpaceType.Indexed
