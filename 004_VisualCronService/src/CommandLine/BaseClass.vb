@@ -125,12 +125,15 @@ Namespace CommandLine
                                 clients.SshClient.KeyStorage.Clear()
                             End If
                             Dim sshKey As New SBSSHKeyStorage.TElSSHKey
-                            ' Unlike the SFTP branch, a failed load here is neither logged nor
-                            ' reported.
-                            If sshKey.LoadPrivateKey(keyPath, CryptoHelper.Decrypt(connection.PrivateKeyPassWord)) = 0 Then
+                            ' As in the SFTP branch, a failed load here is logged with its
+                            ' numeric code.
+                            result = sshKey.LoadPrivateKey(keyPath, CryptoHelper.Decrypt(connection.PrivateKeyPassWord))
+                            If result = 0 Then
                                 clients.SshClient.KeyStorage = New SBSSHKeyStorage.TElSSHMemoryKeyStorage
                                 clients.SshClient.KeyStorage.Add(sshKey)
                                 clients.SshClient.AuthenticationTypes = clients.SshClient.AuthenticationTypes Or 2
+                            Else
+                                LogHelper.WriteLog(False, VisualCron.LogClass.EventT.Error, "Failed loading private key: " & result.ToString(), taskProcess)
                             End If
 
                             If sshError = 3337 Then
