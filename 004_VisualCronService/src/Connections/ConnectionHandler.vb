@@ -34,8 +34,8 @@ Namespace Connections
                                 ' otherwise, so it always follows UseCredentials and is never left
                                 ' stale.
                                 Clients.FtpClient.WebTunnelAuthentication = 1
-                                Clients.FtpClient.WebTunnelUserId = VariableTranslator.Translate(b.UserName)
-                                Clients.FtpClient.WebTunnelPassword = VariableTranslator.Translate(b.PassWord)
+                                Clients.FtpClient.WebTunnelUserId = VariableTranslator.Translate(b.Proxy.UserName)
+                                Clients.FtpClient.WebTunnelPassword = VariableTranslator.Translate(b.Proxy.PassWord)
                             Else
                                 Clients.FtpClient.WebTunnelAuthentication = 0
                             End If
@@ -113,8 +113,8 @@ Namespace Connections
                             Clients.SftpClient.WebTunnelPort = b.Proxy.Port
                             If b.Proxy.UseCredentials Then
                                 Clients.SftpClient.WebTunnelAuthentication = 1
-                                Clients.SftpClient.WebTunnelUserId = VariableTranslator.Translate(b.UserName)
-                                Clients.SftpClient.WebTunnelPassword = VariableTranslator.Translate(b.PassWord)
+                                Clients.SftpClient.WebTunnelUserId = VariableTranslator.Translate(b.Proxy.UserName)
+                                Clients.SftpClient.WebTunnelPassword = VariableTranslator.Translate(b.Proxy.PassWord)
                             Else
                                 Clients.SftpClient.WebTunnelAuthentication = 0
                             End If
@@ -134,8 +134,8 @@ Namespace Connections
                             Clients.HttpClient.WebTunnelPort = b.Proxy.Port
                             If b.Proxy.UseCredentials Then
                                 Clients.HttpClient.WebTunnelAuthentication = 1
-                                Clients.HttpClient.WebTunnelUserId = VariableTranslator.Translate(b.UserName)
-                                Clients.HttpClient.WebTunnelPassword = VariableTranslator.Translate(b.PassWord)
+                                Clients.HttpClient.WebTunnelUserId = VariableTranslator.Translate(b.Proxy.UserName)
+                                Clients.HttpClient.WebTunnelPassword = VariableTranslator.Translate(b.Proxy.PassWord)
                             Else
                                 Clients.HttpClient.WebTunnelAuthentication = 0
                             End If
