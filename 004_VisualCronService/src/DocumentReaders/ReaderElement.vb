@@ -227,7 +227,7 @@ Namespace DocumentReaders
                 If Parent IsNot Nothing Then
                     ' This recurses to the root, and each ancestor caches its own full matrix
                     ' along the way.
-                    _matrix.Multiply(Parent.GetFullMatrix(), System.Drawing.Drawing2D.MatrixOrder.Prepend)
+                    _matrix.Multiply(Parent.GetFullMatrix(), System.Drawing.Drawing2D.MatrixOrder.Append)
                 End If
 
             End If
