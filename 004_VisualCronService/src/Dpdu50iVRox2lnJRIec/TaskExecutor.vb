@@ -125,7 +125,9 @@ Namespace Dpdu50iVRox2lnJRIec
                 End Select
                 _taskProcess.Task.Stats.Status = TaskStatsClass.TaskStatusT.Complete
             End With
-            RaiseEvent TaskFailed(Me._taskProcess)
+            If _taskProcess.Task.Stats.ExitCode <> 0 Then
+                RaiseEvent TaskFailed(Me._taskProcess)
+            End If
         End Sub
 
         ''' <summary>
