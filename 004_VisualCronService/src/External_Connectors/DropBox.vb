@@ -75,7 +75,7 @@ Partial Friend Class DropBox
             ftpConnector.LastError = errorText
 
             If GlobalSettings.LogConnectionErrors Then
-                LogHelper.WriteEvent(False, LogClass.EventT.Information, "Connection error in process """ & errorText & """. (" & CStr(taskProcess.VCProcess.TaskPId) & ")", taskProcess)
+                LogHelper.WriteEvent(False, LogClass.EventT.Information, "Connection error in process """ & errorText & """. (" & If(taskProcess IsNot Nothing, CStr(taskProcess.VCProcess.TaskPId), "") & ")", taskProcess)
             End If
 
         End SyncLock
