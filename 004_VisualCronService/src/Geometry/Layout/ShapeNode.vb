@@ -81,7 +81,7 @@ Friend Class ShapeNode
 
         ' A copy of the first stop is placed at position 0 so the colour is defined from the
         ' start.
-        If Me.SegmentList.Count > 0 AndAlso TryCast(Me.SegmentList(0), Segment).GetPosition() > 1 Then
+        If Me.SegmentList.Count > 0 AndAlso TryCast(Me.SegmentList(0), Segment).GetPosition() > 0 Then
             Dim firstSegment As Segment = TryCast(Me.SegmentList(0), Segment).Clone()
             firstSegment.SetPosition(0)
             boxList.Add(firstSegment)
@@ -103,7 +103,7 @@ Friend Class ShapeNode
         ' This repeats the last colour out to the enlarged Scale so the outer area keeps that
         ' colour.
         If zoomFactor > 1 AndAlso lastSegment IsNot Nothing Then
-            boxList.Add(New Segment(Me.Scale, lastSegment.GetOffset(), Me.Converter))
+            boxList.Add(New Segment(1, lastSegment.GetOffset(), Me.Converter))
         End If
 
         Return boxList
