@@ -167,7 +167,7 @@ Namespace Graphics.Shapes
                 ElseIf Me.FillPaint.HasAdapter() Then
                     Dim color As Offset = Me.FillPaint.GetAdapter().Resolve()
                     Me.secondaryOpacity = Me.FillPaint.GetAdapter().GetOpacity()
-                    e.SetPrimaryColor(color.GetRed(), color.GetGreen(), color.GetBlue())
+                    e.SetSecondaryColor(color.GetRed(), color.GetGreen(), color.GetBlue())
                 Else
                     e.SetSecondaryColor(Me.FillPaint.GetRed(), Me.FillPaint.GetGreen(), Me.FillPaint.GetBlue())
                 End If
