@@ -22,11 +22,15 @@ Class SysLogNotifier
         Dim _strFrom As String = Net.Dns.GetHostName & " "
         Dim _strTo As String = String.Empty
 
-        ' Resolution sits outside the Try, so a DNS exception leaves this method without the error
-        ' log below.
-        If Not Net.Dns.GetHostEntry(Me.Notification.SysLog.Host).AddressList Is Nothing Then
+        ' A failed or empty resolution is logged below as an unresolved address.
+        Dim addresses() As Net.IPAddress = Nothing
+        Try
+            addresses = Net.Dns.GetHostEntry(Me.Notification.SysLog.Host).AddressList
+        Catch
+        End Try
+        If Not addresses Is Nothing AndAlso addresses.Length > 0 Then
             ' Only the first resolved address is used.
-            _strTo = Net.Dns.GetHostEntry(Me.Notification.SysLog.Host).AddressList(0).ToString()
+            _strTo = addresses(0).ToString()
         Else
             If Not Me.CurrentTask Is Nothing Then
                 AppLogger.EventLogger.WriteLog(False, LogClass.EventT.Error, "Could not resolve ip in Notification.", Me.CurrentJob.Id, Me.CurrentTask.Id)
@@ -54,6 +58,8 @@ Class SysLogNotifier
             udpClient = Nothing
 
         Catch ex As Exception
+
+            If Not udpClient Is Nothing Then udpClient.Close()
 
             If Not Me.CurrentTask Is Nothing Then
                 AppLogger.EventLogger.WriteLog(False, LogClass.EventT.Error, "Error in SysLog Notification: " & ex.ToString(), Me.CurrentJob.Id, Me.CurrentTask.Id)
