@@ -59,7 +59,7 @@ Namespace OBOKIIHBDBPMCFALPGECCIFHCDJPEDKODDGK
                 For Each oAttachment As AttachmentClass In M_Attachments
                     Dim lstFiles As List(Of String) = SearchAPI.GetFiles(oAttachment.FileFilter, VR)
                     ' Impersonation is set up again only when the credential differs from the
-                    ' previous attachment's. Consecutive attachments with the same credential skip
+                    ' one still in effect. An attachment whose credential is still in effect skips
                     ' this block.
                     If oAttachment.Credential <> String.Empty AndAlso sCredential <> oAttachment.Credential Then
                         sCredential = oAttachment.Credential
@@ -100,6 +100,8 @@ Namespace OBOKIIHBDBPMCFALPGECCIFHCDJPEDKODDGK
                     ' attachment starts from the service's own identity.
                     If oImpersonation IsNot Nothing Then
                         oImpersonation.UndoImpersonation(True, True)
+                        oImpersonation = Nothing
+                        sCredential = ""
                     End If
                 Next
             End If
@@ -167,6 +169,9 @@ Namespace OBOKIIHBDBPMCFALPGECCIFHCDJPEDKODDGK
             End If
 
             Dim cSeparator As Char = Char.Parse(StringTable.Instance.GetString(239998))
+            If ToEmail = "" Then
+                Return
+            End If
             Dim sToUsers() As String = ToEmail.Split(cSeparator)
 
             Dim oSmtp As New OpenSmtp.Mail.Smtp(HostName, Port)
