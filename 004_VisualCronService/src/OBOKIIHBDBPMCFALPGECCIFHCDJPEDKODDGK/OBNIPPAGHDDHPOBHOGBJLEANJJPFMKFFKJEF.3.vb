@@ -38,7 +38,7 @@ Partial Class OBNIPPAGHDDHPOBHOGBJLEANJJPFMKFFKJEF
         ' Set new wait time
         timeout = timeout * 100
 
-        ' The loop only ends on the counter, so the call always lasts the full timeout even if
+        ' Apart from a failed read, the loop only ends on the counter, so it lasts the full timeout even if
         ' output finished early. With timeout 5, that is 500 ticks of 10 ms, about 5 seconds plus
         ' receive time.
         Dim c As Integer = 0
@@ -48,14 +48,15 @@ Partial Class OBNIPPAGHDDHPOBHOGBJLEANJJPFMKFFKJEF
         While receive
             ' Zero wait, so the counter keeps advancing whether or not data is pending.
             If MNCDGJEODEICEAHGJDKDHCNMDJAJCMJGPCAH.PHOIKNKPGLECDABMBJCFACMHIELHPAJCOGNK.CanReceive(0) Then
-                ' A failed read is dropped and polling continues until the count runs out.
+                ' A failed read is logged and polling stops.
                 Try
                     Dim tempBuf As String = MNCDGJEODEICEAHGJDKDHCNMDJAJCMJGPCAH.PHOIKNKPGLECDABMBJCFACMHIELHPAJCOGNK.ReceiveText()
                     If tempBuf.Length > 0 Then
                         buffer.Append(tempBuf)
                     End If
                 Catch ex As Exception
-
+                    IALHLDIMABENJNOAAMKEJFEMOLJLBFKPBMPF.EOADOOFKLGPEGGPADMHJFGJBANDBOGKPGCHA(False, CType(2, LogClass.EventT), "Error on SSH receive: " + ex.Message, ENOIEKJKAFBFKOPIHCOGMOELAJNAPDKEGLGO)
+                    Exit While
                 End Try
             End If
 
@@ -78,9 +79,8 @@ Partial Class OBNIPPAGHDDHPOBHOGBJLEANJJPFMKFFKJEF
                 ' With status 1 and no exit message this yields "Runtime error 1: .".
                 MDGBNMCNGHGINBIGFMCDALBFHCJNFFEOAGAC.KALGHDHGCPKCBAKBHIHAAHACFJOLPIINPNEN = "Runtime error " + CType(MDGBNMCNGHGINBIGFMCDALBFHCJNFFEOAGAC.IMLFGALDOFHGLENKGGELGBHPOJKMDBBKPDEP, String) + ": " + "."
             Else
-                ' The exit message is prepended with no separator, e.g. "deniedRuntime error 1:
-                ' .".
-                MDGBNMCNGHGINBIGFMCDALBFHCJNFFEOAGAC.KALGHDHGCPKCBAKBHIHAAHACFJOLPIINPNEN = MNCDGJEODEICEAHGJDKDHCNMDJAJCMJGPCAH.PHOIKNKPGLECDABMBJCFACMHIELHPAJCOGNK.ExitMessage + "Runtime error " + CType(MDGBNMCNGHGINBIGFMCDALBFHCJNFFEOAGAC.IMLFGALDOFHGLENKGGELGBHPOJKMDBBKPDEP, String) + ": " + "."
+                ' The exit message follows the colon, e.g. "Runtime error 1: denied.".
+                MDGBNMCNGHGINBIGFMCDALBFHCJNFFEOAGAC.KALGHDHGCPKCBAKBHIHAAHACFJOLPIINPNEN = "Runtime error " + CType(MDGBNMCNGHGINBIGFMCDALBFHCJNFFEOAGAC.IMLFGALDOFHGLENKGGELGBHPOJKMDBBKPDEP, String) + ": " + MNCDGJEODEICEAHGJDKDHCNMDJAJCMJGPCAH.PHOIKNKPGLECDABMBJCFACMHIELHPAJCOGNK.ExitMessage + "."
             End If
         End If
 
