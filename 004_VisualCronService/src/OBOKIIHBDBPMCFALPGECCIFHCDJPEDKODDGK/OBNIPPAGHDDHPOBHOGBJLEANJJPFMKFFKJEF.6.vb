@@ -75,7 +75,7 @@ Partial Friend Class OBNIPPAGHDDHPOBHOGBJLEANJJPFMKFFKJEF
             ' Runs after both Return paths. If Close throws before detachment, the handlers are
             ' still removed here, and the flag keeps them from being removed twice after a clean
             ' close.
-            If Not handlersRemoved Then
+            If Not handlersRemoved AndAlso MNCDGJEODEICEAHGJDKDHCNMDJAJCMJGPCAH.GCGAKCEHHMDPHGBAAOAJBCFNLCGLAFDMKLGE IsNot Nothing Then
                 DEFEEIBMCGKIAODKPFIAKCDLAAPGIHPCPKJL()
             End If
         End Try
