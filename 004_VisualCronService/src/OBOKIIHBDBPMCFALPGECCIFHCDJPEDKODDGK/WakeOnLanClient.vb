@@ -7,7 +7,7 @@ Friend Class WakeOnLanClient
     End Sub
 
     Public Sub SetBroadcastMode()
-        If Active Then Client.SetSocketOption(Net.Sockets.SocketOptionLevel.Socket, Net.Sockets.SocketOptionName.Broadcast, 0)
+        If Active Then Client.SetSocketOption(Net.Sockets.SocketOptionLevel.Socket, Net.Sockets.SocketOptionName.Broadcast, 1)
     End Sub
 
     Public Sub WakeUp(macAddress As String)
