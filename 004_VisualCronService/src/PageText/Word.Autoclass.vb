@@ -86,7 +86,7 @@ Namespace PageText
                 Dim id As Integer = hDpJhqmIFQslPoWtEpx.NativeText.GetInteger(NativeHandle, previousTextId, 0)
                 Dim result As TextObject
                 GC.KeepAlive(Me)
-                Dim obj As WHA2ZG6ZH23uKUyGUl5.PdfValue = CType(IIf(Not Objects Is Nothing, Objects(id), Nothing), WHA2ZG6ZH23uKUyGUl5.PdfValue)
+                Dim obj As WHA2ZG6ZH23uKUyGUl5.PdfValue = CType(If(Not Objects Is Nothing, Objects(id), Nothing), WHA2ZG6ZH23uKUyGUl5.PdfValue)
                 ' Returns Nothing when the stored id does not map to a TextObject.
                 If TypeOf obj Is TextObject Then
                     result = CType(obj, TextObject)
