@@ -21,7 +21,7 @@ Class WakeUpTimer
             AddHandler FIRE, AddressOf OnTimerFired
 
             ' Period 0 fires once; fResume True lets it wake the computer from sleep.
-            SetWaitableTimer(timerHandle, dueTime, 0, Nothing, IntPtr.Zero, True)
+            Return SetWaitableTimer(timerHandle, dueTime, 0, Nothing, IntPtr.Zero, True)
         Catch ex As Exception
             Throw New Exception(ProtectionString.ProtectionString.Initialize(144656) + Marshal.GetLastWin32Error().ToString() + ProtectionString.ProtectionString.Initialize(144680) + ex.Message)
         End Try
@@ -32,13 +32,13 @@ Class WakeUpTimer
 
     End Sub
 
-    <DllImport("kernel32.dll", EntryPoint:="CreateWaitableTimer")>
+    <DllImport("kernel32.dll", EntryPoint:="CreateWaitableTimer", SetLastError:=True)>
     Private Shared Function CreateWaitableTimer(ByVal lpTimerAttributes As IntPtr, ByVal bManualReset As Boolean, ByVal lpTimerName As String) As IntPtr
 
     End Function
 
-    <DllImport("kernel32.dll", EntryPoint:="SetWaitableTimer")>
-    Private Shared Function SetWaitableTimer(ByVal hTimer As IntPtr, ByRef pDueTime As Long, ByVal lPeriod As Integer, ByVal pfnCompletionRoutine As FIREEventHandler, ByVal lpArgToCompletionRoutine As IntPtr, ByVal fResume As Boolean) As IntPtr
+    <DllImport("kernel32.dll", EntryPoint:="SetWaitableTimer", SetLastError:=True)>
+    Private Shared Function SetWaitableTimer(ByVal hTimer As IntPtr, ByRef pDueTime As Long, ByVal lPeriod As Integer, ByVal pfnCompletionRoutine As FIREEventHandler, ByVal lpArgToCompletionRoutine As IntPtr, ByVal fResume As Boolean) As Boolean
 
     End Function
 
