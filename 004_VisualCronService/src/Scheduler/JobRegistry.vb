@@ -42,6 +42,7 @@ Partial Class JobRegistry
     End Function
 
     Public Shared Sub DeleteTask(ByVal request As VisualCron.TaskDeleteClass, ByVal userName As String)
+        SyncLock JobsLock
         If Jobs.ContainsKey(request.JobId) AndAlso JobHasTask(Jobs(request.JobId), request.TaskId) Then
             Dim job As VisualCron.JobClass
             Dim taskName As String
@@ -60,9 +61,11 @@ Partial Class JobRegistry
             BroadcastJob(job)
             ServerState.VehnLCVmM = True
         End If
+        End SyncLock
     End Sub
 
     Public Shared Sub SaveTask(ByVal task As VisualCron.TaskClass, ByVal userName As String)
+        SyncLock JobsLock
         If Jobs.ContainsKey(task.JobId) Then
             Dim job As VisualCron.JobClass = Jobs(task.JobId)
             If JobHasTask(job, task.Id) Then
@@ -83,6 +86,7 @@ Partial Class JobRegistry
             BroadcastJob(job)
             ServerState.VehnLCVmM = True
         End If
+        End SyncLock
     End Sub
 
     Public Shared Function JobHasTask(ByVal job As VisualCron.JobClass, ByVal taskId As String) As Boolean
@@ -505,15 +509,16 @@ Partial Class JobRegistry
         Else
             ' ExecutionTime is in seconds. For example, 3725.4 gives 1 hour, then (3725.4 - 3600)
             ' / 60 = 2.09, so 2 minutes, then 5.4, so 5 seconds, formatted as "01:02:05.4".
-            Dim hours As Double = job.Stats.ExecutionTime / 3600
+            Dim totalTime As Double = System.Math.Round(job.Stats.ExecutionTime * 10, System.MidpointRounding.AwayFromZero) / 10
+            Dim hours As Double = totalTime / 3600
             Dim hoursTot As Long = CLng(System.Math.Floor(hours))
-            Dim minutes As Double = (job.Stats.ExecutionTime - (hoursTot * 3600)) / 60
+            Dim minutes As Double = (totalTime - (hoursTot * 3600)) / 60
             Dim minutesTot As Long = CLng(System.Math.Floor(minutes))
-            Dim seconds As Double = job.Stats.ExecutionTime - (hoursTot * 3600) - (minutesTot * 60)
+            Dim seconds As Double = totalTime - (hoursTot * 3600) - (minutesTot * 60)
             Dim secondsTot As Long = CLng(System.Math.Floor(seconds))
             ' This is the fraction of a second times ten, so only tenths are shown. Format "0"
             ' rounds, so 0.3999 (from floating point error) still prints 4.
-            Dim milliseconds As Double = (job.Stats.ExecutionTime - System.Math.Floor(job.Stats.ExecutionTime)) * 10
+            Dim milliseconds As Double = (totalTime - System.Math.Floor(totalTime)) * 10
             ' Hours are not wrapped at 24. A run longer than 99 hours prints three or more hour
             ' digits.
             Return String.Concat(hoursTot.ToString("00"), ":", minutesTot.ToString("00"), ":", secondsTot.ToString("00"), System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator, milliseconds.ToString("0"))
