@@ -25,6 +25,15 @@ Namespace Svg.PathData
         Public Sub AppendArc(ByVal rx As Double, ByVal ry As Double, ByVal angle As Double, ByVal largeArc As Double, ByVal sweep As Double, ByVal endX As Double, ByVal endY As Double, ByVal startX As Double, ByVal startY As Double)
             rx = Math.Abs(rx)
             ry = Math.Abs(ry)
+            ' Identical endpoints draw nothing; a zero radius draws a straight line.
+            If startX = endX AndAlso startY = endY Then
+                Return
+            End If
+            If rx = 0.0 OrElse ry = 0.0 Then
+                Output.LineTo(endX, endY)
+                _sink.AddPoint(endX, endY)
+                Return
+            End If
             ' 0.0174532925199433 is pi/180; the rotation angle is given in degrees.
             Dim sinAngle As Double = Math.Sin(angle * 0.0174532925199433)
             Dim cosAngle As Double = Math.Cos(angle * 0.0174532925199433)
@@ -209,6 +218,14 @@ Namespace Svg.PathData
             ' command before it, and the smooth handlers use that.
             Dim previous As Char = " "c
             Position = 0
+            _currentX = 0.0
+            _currentY = 0.0
+            _startX = 0.0
+            _startY = 0.0
+            _startPending = True
+            _lastCommand = Nothing
+            _controlDeltaX = 0.0
+            _controlDeltaY = 0.0
             Do While Position < _pathData.Length
                 Dim command As Char = _pathData(Position)
                 If Char.IsLetter(previous) Then
@@ -223,6 +240,12 @@ Namespace Svg.PathData
                 If Char.IsDigit(command) OrElse command = "-"c OrElse command = "."c Then
                     If _lastCommand <> " "c Then
                         command = _lastCommand
+                        ' Extra pairs after a move are implicit lines.
+                        If command = "M"c Then
+                            command = "L"c
+                        ElseIf command = "m"c Then
+                            command = "l"c
+                        End If
                     End If
                 End If
                 Select Case command
@@ -412,7 +435,7 @@ Namespace Svg.PathData
                         Exit Do
                     End If
                 End If
-                If Char.IsDigit(_pathData(endPos)) OrElse _pathData(endPos) = "."c OrElse _pathData(endPos) = "e"c OrElse _pathData(endPos) = "E"c Then
+                If Char.IsDigit(_pathData(endPos)) OrElse (_pathData(endPos) = "."c AndAlso _pathData.IndexOfAny(New Char() {"."c, "e"c, "E"c}, Position, endPos - Position) < 0) OrElse _pathData(endPos) = "e"c OrElse _pathData(endPos) = "E"c Then
                     endPos = endPos + 1
                 Else
                     Exit Do
