@@ -40,8 +40,9 @@ Friend Class SvgToPdfConverter
         Dim transformValue As String
         Do
             Dim position As Integer = index
-            transformValue = Me.GetParser().HBnnV9NEh(TextDecoder.ep("dAByAGEAbgBzAGYAbwByAG0A"), index - 1, position)
+            transformValue = Me.GetParser().HBnnV9NEh(TextDecoder.ep("dAByAGEAbgBzAGYAbwByAG0A"), index + 1, position)
             If transformValue IsNot Nothing Then
+                index = position
                 Dim xmlTransformation As New ElementLocator(transformValue)
                 matrix.Multiply(xmlTransformation.jqc10XC4V(), MatrixOrder.Append)
             End If
