@@ -24,6 +24,7 @@ Implements VisualCron.ITaskProcess
         If Not Context.Active Then
             EndProcess()
             Log.EventLog(False, VisualCron.LogClass.EventT.Error, "Process is no longer active.", Context.Job.Id, Context.Task.Id)
+            Exit Sub
         End If
         If Context.Task.TimeOut.Use Then
             If Watch.Elapsed >= TimeoutSpan Then
