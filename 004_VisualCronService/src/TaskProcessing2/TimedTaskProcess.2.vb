@@ -77,9 +77,9 @@ Namespace TaskProcessing2
                     taskState.JobId = Me.Wo7Thu8ef.Task.JobTaskControl.JobId
                     taskState.TaskId = Me.Wo7Thu8ef.Task.JobTaskControl.TaskId
                     If Scheduler.JobRegistry.FcublkLxT(taskState, String.Empty) Then
-                        Me.pd.AppendLine("Task: " & controlledTask.Name & " was set to Active")
+                        Me.pd.AppendLine("Task: " & If(controlledTask Is Nothing, CStr(Me.Wo7Thu8ef.Task.JobTaskControl.TaskId), controlledTask.Name) & " was set to Active")
                     Else
-                        Me.pe.AppendLine("Task: " & controlledTask.Name & " did not changed status")
+                        Me.pe.AppendLine("Task: " & If(controlledTask Is Nothing, CStr(Me.Wo7Thu8ef.Task.JobTaskControl.TaskId), controlledTask.Name) & " did not changed status")
                     End If
                     'End: Activate the Task
 
@@ -90,9 +90,9 @@ Namespace TaskProcessing2
                     taskState.JobId = Me.Wo7Thu8ef.Task.JobTaskControl.JobId
                     taskState.TaskId = Me.Wo7Thu8ef.Task.JobTaskControl.TaskId
                     If Scheduler.JobRegistry.FcublkLxT(taskState, String.Empty) Then
-                        Me.pd.AppendLine("Task: " & controlledTask.Name & " was set to Inactive")
+                        Me.pd.AppendLine("Task: " & If(controlledTask Is Nothing, CStr(Me.Wo7Thu8ef.Task.JobTaskControl.TaskId), controlledTask.Name) & " was set to Inactive")
                     Else
-                        Me.pe.AppendLine("Task: " & controlledTask.Name & " did not changed status")
+                        Me.pe.AppendLine("Task: " & If(controlledTask Is Nothing, CStr(Me.Wo7Thu8ef.Task.JobTaskControl.TaskId), controlledTask.Name) & " did not changed status")
                     End If
                     'End: Deactivate the Task
 
