@@ -16,6 +16,7 @@ Namespace TaskTimeouts2
 			If Not CurrentProcess.Active Then
 				Me.EndProcess()
 				AppLogger.EventLogger.LogEvent(False, VisualCron.LogClass.EventT.Info, "Task process was aborted by user.", CurrentProcess.Job.Id, CurrentProcess.Task.Id)
+				Return
 			End If
 			If CurrentProcess.Task.TimeOut.Use Then
 				Dim Diff As TimeSpan
