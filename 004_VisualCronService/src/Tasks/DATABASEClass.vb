@@ -65,7 +65,7 @@ Friend Class DATABASEClass
             Cnst = Connections.GetItem(TaskItem.SQL.ConnectionId)
 
             If Cnst Is Nothing Then
-                VisualCronService.InternalEventsAPI.ConnectionDoesNotExist(NetworkCredentialId, TaskItem)
+                VisualCronService.InternalEventsAPI.ConnectionDoesNotExist(TaskItem.SQL.ConnectionId, TaskItem)
                 Log.CreateLogEntry(False, VisualCron.LogClass.EventT.Error, TranslateText(167578), CurrentJob.Id, Nothing)
             Else
                 ' The connection string is kept encrypted and decrypted only here, just before
@@ -383,7 +383,11 @@ Friend Class DATABASEClass
 
                     Param.Value = Value
                     Param.Direction = SQLparam.Direction
-                    Param.Size = Param.Value.ToString.Length
+                    If Param.Direction = ParameterDirection.Input Then
+                        Param.Size = Param.Value.ToString.Length
+                    Else
+                        Param.Size = -1
+                    End If
                     SQLCommand.Parameters.Add(Param)
                 Next
             End If
@@ -426,21 +430,21 @@ Friend Class DATABASEClass
 
             'Remove last comma
             Procedure = Procedure.Remove(Procedure.Length - 1, 1)
-            ' With two parameters and CommandText "MyProc" this builds " {MyProc} ?,? }"; with no
-            ' parameters the Else branch gives " {MyProc} }". Only the ODBC path calls this.
+            ' With two parameters and CommandText "MyProc" this builds "{ call MyProc(?,?) }"; with no
+            ' parameters the Else branch gives "{ call MyProc }". Only the ODBC path calls this.
             ReDim Split(4)
             'Build
-            Split(0) = " {"
+            Split(0) = "{ call "
             Split(1) = CommandText
-            Split(2) = "} "
+            Split(2) = "("
             Split(3) = Procedure
-            Split(4) = " }"
+            Split(4) = ") }"
 
             'Result
             Text = String.Concat(Split)
         Else
             'Result
-            Text = " {" & CommandText & "} }"
+            Text = "{ call " & CommandText & " }"
         End If
 
         Return Text
