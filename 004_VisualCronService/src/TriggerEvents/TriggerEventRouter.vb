@@ -45,6 +45,8 @@ Class TriggerEventRouter
                         Service.Active = False
                     Case VisualCron.EventClass.EventTy.Ftp
                         Ftp.Active = False
+                    Case VisualCron.EventClass.EventTy.Script
+                        Script.Active = False
                 End Select
                 ' Raised after the watcher is deactivated, so listeners see the stopped state.
                 RaiseEvent TriggerChanged(Trigger)
