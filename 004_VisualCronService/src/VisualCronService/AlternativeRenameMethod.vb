@@ -44,7 +44,7 @@ Namespace VisualCronService
                     strNewFileName = Replace(strMaskBase, "*", strFileBase)
                     ' A trailing asterisk in an extensionless mask keeps the source extension,
                     ' e.g. "new_*" with "report.txt" gives "new_report.txt".
-                    If iPosition = iCounter Then
+                    If iPosition = iCounter AndAlso strFileExt <> "" Then
                         strNewFileName = strNewFileName & "." & strFileExt
                     End If
                 Else
