@@ -944,10 +944,10 @@ Namespace VisualCronService
     Public Function GetCreatedDate() As String
         Dim strDate As String
         ' CStr of a Date whose date part is the default gives only the time, in the current
-        ' culture's long time format. For an unset DateCreated (year 1, midnight), this line
-        ' therefore compares that rendering of midnight with "00:00:00". When they match, the
+        ' culture's long time format, so this line compares DateCreated with the unset value
+        ' (year 1, midnight) itself rather than its text. When they match, the
         ' not-available text is returned instead of a date.
-        If CStr(DateCreated) = "00:00:00" Then
+        If DateCreated = Date.MinValue Then
             strDate = Main.B.GetWord("LBL_NOTAVAILABLE", 65535)
         Else
             ' Any other value is formatted with CStr, so the text follows the current culture.
@@ -959,7 +959,7 @@ Namespace VisualCronService
         Dim strDate As String
         ' Same test as in GetCreatedDate, applied to the last run time, so a job that has never
         ' run shows the not-available text.
-        If CStr(DateLastExecution) = "00:00:00" Then
+        If DateLastExecution = Date.MinValue Then
             strDate = Main.B.GetWord("LBL_NOTAVAILABLE", 65535)
         Else
             strDate = CStr(DateLastExecution)
