@@ -172,11 +172,7 @@ Partial Module Main
         RunAs.Init("<RUNAS_LICENSE_KEY>")
 
 
-        AddStatusCodes()
-
         'Load language
-        InitMonths()
-        InitDays()
         Dim p As New Babel.Project
 
         ' A language load failure is only logged, and startup continues.
@@ -194,6 +190,10 @@ Partial Module Main
         Catch ex As Exception
             LogAPI.Log(LogAPI.EventType.Err, "Could not load languagefile: " & ex.ToString, Nothing)
         End Try
+
+        AddStatusCodes()
+        InitMonths()
+        InitDays()
 
 
         Try
