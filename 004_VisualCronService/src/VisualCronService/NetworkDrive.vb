@@ -26,7 +26,7 @@ Public Class NetworkDrive
     Private Declare Function WNetCancelConnection2 Lib "mpr.dll" Alias "WNetCancelConnection2A" (ByVal lpName As String, _
     ByVal dwFlags As Integer, ByVal fForce As Integer) As Integer
     ' Restored saved connections
-    Private Declare Function WNetRestoreConnection Lib "mpr.dll" Alias "WNetRestoreConnectionW) " (ByVal hwndOwner As Integer, ByVal lpszDevice As String) As Integer
+    Private Declare Unicode Function WNetRestoreConnection Lib "mpr.dll" Alias "WNetRestoreConnectionW" (ByVal hwndOwner As Integer, ByVal lpszDevice As String) As Integer
 
     ' Win32 API calls to enumerate the servers in your NetNeighborhood
     Private Declare Function WNetOpenEnum Lib "mpr.dll" Alias "WNetOpenEnumA" _
@@ -73,7 +73,7 @@ Public Class NetworkDrive
         RESOURCETYPE_ANY = 0
         RESOURCETYPE_DISK = 1
         RESOURCETYPE_PRINT = 2
-        RESOURCETYPE_RESERVED = 3
+        RESOURCETYPE_RESERVED = 8
     End Enum
     ''' <summary>
     ''' Usage values are bit flags and may be combined with Or.
