@@ -55,7 +55,11 @@ Namespace VisualCronService
                     strInsert = GetQuestionMarkReplacement(strFileName, strRenameTo, iPosition, strInsert)
                 End If
 
-                strAfter = strRenameTo.Substring(iPosition + 1)
+                If strRenameTo.IndexOf(sChar) < 0 Then
+                    strAfter = strRenameTo.Substring(iPosition + strInsert.Length)
+                Else
+                    strAfter = strRenameTo.Substring(iPosition + 1)
+                End If
                 If strAfter <> "" Then
                     'Remove the extension of the inserted part when the mask continues
                     iDot = strInsert.LastIndexOf("."c)
@@ -99,17 +103,16 @@ Namespace VisualCronService
             End If
 
             If iLastPosition >= 0 Then
-                If iPosition + iLastPosition < strFileName.Length Then
-                    strInsert = strFileName.Substring(iPosition, iLastPosition)
+                If iLastPosition >= iPosition Then
+                    strInsert = strFileName.Substring(iPosition, iLastPosition - iPosition)
                 Else
                     strInsert = If(strFileName.Length > iPosition, strFileName.Substring(iPosition), "")
                 End If
             Else
-                ' With no usable following character, the position of the mask's last dot decides
-                ' which tail of the source is taken.
+                ' With no usable following character, a mask with a dot takes the source's extension.
                 iDot = strRenameTo.LastIndexOf(".")
                 If iDot > 0 AndAlso strFileName.Length > iDot - 1 Then
-                    strInsert = strFileName.Substring(iDot - 1)
+                    strInsert = strFileName.Substring(strFileName.LastIndexOf(".") + 1)
                 ElseIf iDot = 0 Then
                     strInsert = strFileName.Substring(iDot + 2)
                 ElseIf strFileName.Length >= iPosition Then
@@ -154,7 +157,7 @@ Namespace VisualCronService
             strBefore = strRenameTo.Substring(0, iPosition)
             strAfter = strRenameTo.Substring(iPosition)
             iNextDot = strAfter.IndexOf(".")
-            strAfter = strRenameTo.Substring(iPosition + iNextDot)
+            strAfter = strRenameTo.Substring(iPosition + Math.Max(iNextDot, 0))
             If iNextDot < 0 Then
                 iNextDot = 0
                 strAfter = strAfter.Replace("?", "")
