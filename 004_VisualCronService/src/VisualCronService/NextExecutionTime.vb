@@ -219,7 +219,7 @@ Module NextExecutionTime
                         GoTo 4
                     End If
                 End While
-                If dteCurrent < dteRealTime Then
+                If dteCurrent > dteRealTime Then
                     dteCurrent = New Date(dteCurrent.Year, dteCurrent.Month, dteCurrent.Day, dteCurrent.Hour, dteCurrent.Minute, dteCurrent.Second)
                 End If
             Else
