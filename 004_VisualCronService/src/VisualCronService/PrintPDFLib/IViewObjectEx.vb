@@ -7,6 +7,7 @@ Friend Interface IViewObjectEx
     Inherits IViewObject2
 
     ' Methods
+    Sub _VtblGap1_7()
     Sub GetRect(ByVal dwAspect As UInteger, <Out()> ByRef pRect As ElementAdapter14)
     Sub GetViewStatus(<Out()> ByRef pdwStatus As UInteger)
     ''' <summary>
