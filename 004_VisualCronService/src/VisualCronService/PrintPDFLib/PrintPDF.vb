@@ -114,6 +114,7 @@ Public Class PrintPDF
     Dim _OriginalPage As Integer = 0
     Dim _CurrentCopy As Integer
     Dim _WaterMark As String = ""
+    Dim _WaterMarkedPages As New HashSet(Of Integer)
 
     Private Function validateFrom() As Boolean
         Dim result As Boolean = False
@@ -195,6 +196,7 @@ Public Class PrintPDF
         _CurrentPage = _WordDoc.PrinterSettings.FromPage
         _OriginalPage = _WordApp.PageNumber
         _CurrentCopy = 1
+        _WaterMarkedPages.Clear()
     End Sub
 
     Private Sub wordDoc_EndPrint(ByVal sender As Object, ByVal e As PrintEventArgs)
@@ -207,17 +209,18 @@ Public Class PrintPDF
     Private Sub wordDoc_PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
         If Not _WordDoc.PrinterSettings.Collate Then
             _WordApp.PageNumber = _CurrentPage
-            ' The copy counter is incremented before it is compared with Copies; when it reaches
+            ' The copy counter is incremented before it is compared with Copies; when it passes
             ' Copies the next page is selected and the counter restarts at 1.
-            If Math.Max(Threading.Interlocked.Increment(_CurrentCopy), _CurrentCopy - 1) >= _WordDoc.PrinterSettings.Copies Then
+            If Math.Max(Threading.Interlocked.Increment(_CurrentCopy), _CurrentCopy - 1) > _WordDoc.PrinterSettings.Copies Then
                 _CurrentPage = _CurrentPage + 1
                 _CurrentCopy = 1
             End If
             e.HasMorePages = (_CurrentPage <= _WordDoc.PrinterSettings.ToPage)
         Else
-            ' PageNumber gets the value after the increment, so _CurrentPage and the page being
-            ' drawn are the same number when compared with ToPage.
-            _WordApp.PageNumber = Math.Max(Threading.Interlocked.Increment(_CurrentPage), _CurrentPage - 1)
+            ' PageNumber gets the value before the increment, so _CurrentPage is the next page to
+            ' draw when compared with ToPage.
+            _WordApp.PageNumber = _CurrentPage
+            _CurrentPage = _CurrentPage + 1
             e.HasMorePages = (_CurrentPage <= _WordDoc.PrinterSettings.ToPage)
             ' Collated printing: once a pass reaches ToPage and copies remain, restart at FromPage
             ' for the next full set.
@@ -232,7 +235,7 @@ Public Class PrintPDF
             ' page and copy counters advancing.
             If _WordApp.PageCount = 0 OrElse _WordApp.Page = 0 Then Return
 
-            If _WaterMark.Trim.Length > 0 Then writeWaterMark(_WaterMark)
+            If _WaterMark.Trim.Length > 0 AndAlso _WaterMarkedPages.Add(_WordApp.PageNumber) Then writeWaterMark(_WaterMark)
             ' CropBox is in PDF points (1/72 inch); page bounds are in hundredths of an inch. A
             ' 612 x 792 point page becomes 850 x 1100.
             Dim width As Double = _WordApp.CropBox.Width / 72 * 100
