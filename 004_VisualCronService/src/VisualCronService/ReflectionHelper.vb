@@ -529,9 +529,10 @@ Public Class ReflectionHelper
                   sb.Append(o.ToString())
                   sb.Append(",")
                Next
-               ' TrimEnd strips every trailing comma, including those in the last element's own
-               ' text. For example, {"a", "b,"} builds "a,b,," and returns "a,b".
-               valuestring = sb.ToString().TrimEnd(",".ToCharArray())
+               ' Only the separator after the last element is removed, so the last element keeps
+               ' its own text. For example, {"a", "b,"} builds "a,b,," and returns "a,b,".
+               If sb.Length > 0 Then sb.Length -= 1
+               valuestring = sb.ToString()
                sb = Nothing
             Else
                valuestring = value.ToString()
@@ -574,7 +575,8 @@ Public Class ReflectionHelper
             sb.Append(";")
          Loop
       End If
-      Return sb.ToString().TrimEnd(";".ToCharArray())
+      If sb.Length > 0 Then sb.Length -= 1
+      Return sb.ToString()
    End Function
 End Class
 End Namespace
