@@ -25,8 +25,8 @@ Retry:
             WaitTimer.Reset()
             WaitTimer.Start()
         End If
-        ' watch for process (Win32_Process) termination (__InstanceDeletionEvent)
-        watcher = New ManagementEventWatcher(scope, New WqlEventQuery("SELECT * FROM __InstanceDeletionEvent WITHIN 1 WHERE TargetInstance ISA 'Win32_Process' AND TargetInstance.ProcessId=" & reResult.ProcessId.ToString))
+        ' watch for process termination (Win32_ProcessStopTrace, which carries the exit status)
+        watcher = New ManagementEventWatcher(scope, New WqlEventQuery("SELECT * FROM Win32_ProcessStopTrace WHERE ProcessID=" & reResult.ProcessId.ToString))
         Dim options As EventWatcherOptions = watcher.Options
         options.Timeout = New TimeSpan(0, 0, 0, 10, 0)
 
@@ -59,9 +59,7 @@ Retry:
                 If WaitTimer IsNot Nothing Then
                     WaitTimer.Stop()
                 End If
-                If watcher IsNot Nothing Then
-                    watcher.Stop()
-                End If
+                StopWatcher()
                 GoTo Retry
             End If
 
@@ -72,6 +70,7 @@ Retry:
                 Exception = ex
             Else
                 RetryException = False
+                StopWatcher()
                 GoTo Retry
             End If
         End Try
@@ -95,8 +94,8 @@ Retry:
         Dim I As System.Management.ManagementBaseObject = e.NewEvent
         Console.WriteLine("ExitedCODE" & reResult.ProcessId.ToString)
 
-        reResult.ExitCode = CInt(I.Item("ExitCode"))
-        reResult.SessionId = CInt(I.Item("SessionId"))
+        reResult.ExitCode = BitConverter.ToInt32(BitConverter.GetBytes(CUInt(I.Item("ExitStatus"))), 0)
+        reResult.SessionId = CInt(I.Item("SessionID"))
         EventReceived = True
     End Sub
 
@@ -117,6 +116,11 @@ Retry:
         If watcher Is Nothing Then
             Exit Sub
         End If
+        Try
+            RemoveHandler watcher.EventArrived, AddressOf watcher_EventArrived
+        Catch ex As Exception
+        End Try
+
         Try
             watcher.Stop()
         Catch ex As Exception
