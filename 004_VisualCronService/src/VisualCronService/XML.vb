@@ -71,6 +71,7 @@ Module XML
             teclass = CType(s.Deserialize(r), TimeExceptionCollectionClass())
         Catch ex As Exception
             LogAPI.Log(LogAPI.EventType.Err, "Error loading time exceptions: " & ex.ToString, Nothing)
+            teclass = New TimeExceptionCollectionClass() {}
         End Try
         r.Close()
         For Each t As TimeExceptionCollectionClass In teclass
