@@ -111,7 +111,7 @@ Partial Friend Class WindowInfo
         win.m_Handle = hWnd
 
         'get caption
-        sb = New StringBuilder(32)
+        sb = New StringBuilder(NativeWindowApi.GetWindowTextLength(hwndRef) + 1)
         NativeWindowApi.GetWindowText(hwndRef, sb, sb.Capacity)
         win.m_Title = sb.ToString()
 
