@@ -46,6 +46,12 @@ Friend Class WmiObjectTrigger
     End Sub
 
     Public Sub EndWatcher() Implements IEventProcess.EndWatcher
+        If Watcher IsNot Nothing Then
+            RemoveHandler Watcher.EventArrived, AddressOf EventArrived
+            Watcher.Stop()
+            Watcher.Dispose()
+            Watcher = Nothing
+        End If
     End Sub
 
 
