@@ -48,18 +48,22 @@ Namespace d0cdUGg8qnd5KIE8gdM
         Public Function ReadRegistryValue(ByVal Key As String, ByVal RegValue As Object) As Object
             Try
                 Dim MpKey As RegistryKey = Registry.LocalMachine
-                Dim settingsKey As RegistryKey = MpKey.OpenSubKey("Software\V-C", True)
+                Dim settingsKey As RegistryKey = MpKey.OpenSubKey("Software\V-C", False)
                 If Not IsNothing(settingsKey) Then
                     ' GetValue returns RegValue only when the subkey exists but the named value is
                     ' missing.
-                    Return settingsKey.GetValue(Key, RegValue)
+                    Try
+                        Return settingsKey.GetValue(Key, RegValue)
+                    Finally
+                        settingsKey.Close()
+                    End Try
                 End If
             Catch ex As Exception
                 VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Err, "Error at ReadRegistry: " + ex.ToString(), Nothing)
             End Try
-            ' Reached when the subkey is missing or reading failed, so callers get Nothing instead
-            ' of their default in those cases.
-            Return Nothing
+            ' Reached when the subkey is missing or reading failed, so callers get their default
+            ' in those cases.
+            Return RegValue
         End Function
     End Class
 End Namespace
