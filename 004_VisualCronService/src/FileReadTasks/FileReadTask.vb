@@ -34,6 +34,7 @@ Class FileReadTask
 		If Not _taskProcess.Active Then
 			EndProcess()
 			MZyd9nPSDu3TXUpx2a5.EventLogger.voMIs5qLV(False, LogClass.EventT.OnError, TextDecoder.ep("VABhAHMAawAgAHAAcgBvAGMAZQBzAHMAIAB3AGEAcwAgAGEAYgBvAHIAdABlAGQAIABiAHkAIAB1AHMAZQByAC4A"), _taskProcess.Job.Id, _taskProcess.Task.Id)
+			Return
 		End If
 
 		If _taskProcess.Task.TimeOut.Use Then

@@ -69,6 +69,7 @@ Partial Friend Class FileRenameProcess
         If Not _taskProcess.Active Then
             EndProcess()
             Diagnostics2.EventLogger.voMIs5qLV(False, LogClass.EventT.Error, TextDecoder.ep("VABhAHMAawAgAHAAcgBvAGMAZQBzAHMAIAB3AGEAcwAgAGEAYgBvAHIAdABlAGQAIABiAHkAIAB1AHMAZQByAC4A"), _taskProcess.Job.Id, _taskProcess.Task.Id)
+            Return
         End If
         If _taskProcess.Task.TimeOut.Use AndAlso _stopwatch.Elapsed >= TimeSpan Then
             If _taskProcess.Task.OnError.RaiseError(OnTaskErrorClass.ErrorT.TriggerError) Then

@@ -17,14 +17,15 @@ Class TaskTimeoutMonitor
     End Sub
 
     ''' <summary>
-    ''' Timer callback; the argument is ignored. An inactive task stops the timer and logs an error,
-    ''' yet the timeout check below still runs.
+    ''' Timer callback; the argument is ignored. An inactive task stops the timer, logs an error
+    ''' and returns.
     ''' </summary>
     Public Sub TimeOut(ByVal Object_ As Object)
         If Not _taskProcess.Active Then
             EndProcess()
 
             Diagnostics2.EventLogger.voMIs5qLV(False, VisualCron.LogClass.EventT.Error, TextDecoder.ep("VABhAHMAawAgAHAAcgBvAGMAZQBzAHMAIAB3AGEAcwAgAGEAYgBvAHIAdABlAGQAIABiAHkAIAB1AHMAZQByAC4A"), _taskProcess.Job.Id, _taskProcess.Task.Id)
+            Return
         End If
 
         With _taskProcess

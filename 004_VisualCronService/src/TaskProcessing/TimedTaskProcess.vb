@@ -26,6 +26,7 @@ Partial Friend Class TimedTaskProcess
         If Not (Me.Wo7Thu8ef.Active) Then
             Me.EndProcess()
             AppLogger.EventLogger.FcublkLxT(False, VisualCron.LogClass.EventT.Debugger, "Task process was aborted by user.", Me.Wo7Thu8ef.Job.Id, Me.Wo7Thu8ef.Task.Id)
+            Return
         End If
         ' Elapsed time is only checked when the task has its timeout enabled.
         If (Me.Wo7Thu8ef.Task.TimeOut.Use = True) Then

@@ -130,11 +130,10 @@ Namespace TaskProcessing2
 
         Public Sub TimeOut(ByVal state As Object) Implements VisualCron.ITaskProcess.TimeOut
 
-            ' This branch does not return, so the time-out check below still runs, and both
-            ' messages can be logged in one call.
             If Not Me.Wo7Thu8ef.Active Then
                 Me.EndProcess()
                 AppLogger.EventLogger.FcublkLxT(False, VisualCron.LogClass.EventT.Information_Message, "Task process was aborted by user.", Me.Wo7Thu8ef.Job.Id, Me.Wo7Thu8ef.Task.Id)
+                Return
             End If
 
             ' Equal counts as timed out: with a five-minute span, a callback at exactly 5:00 ends

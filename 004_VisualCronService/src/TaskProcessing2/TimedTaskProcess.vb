@@ -54,6 +54,7 @@ Namespace TaskProcessing2
                 EndProcess()
 
                 MZyd9nPSDu3TXUpx2a5.EventLogger.voMIs5qLV(False, LogClass.EventT.Error, TextDecoder.ep("VABhAHMAawAgAHAAcgBvAGMAZQBzAHMAIAB3AGEAcwAgAGEAYgBvAHIAdABlAGQAIABiAHkAIAB1AHMAZQByAC4A"), _taskProcess.Job.Id, _taskProcess.Task.Id)
+                Return
             End If
 
             If (_taskProcess.Task.TimeOut.Use) Then

@@ -30,13 +30,13 @@ Namespace TaskProcessing3
             End If
         End Sub
         ''' <summary>
-        ''' Timer callback. It does not return after the abort branch, so the timeout check below
-        ''' still runs on the same tick.
+        ''' Timer callback. After an abort it only ends the process.
         ''' </summary>
         Public Sub TimeOut(state As Object) Implements VisualCron.ITaskProcess.TimeOut
             If Not Me.Wo7Thu8ef.Active Then
                 Me.EndProcess()
                 AppLogger.EventLogger.FcublkLxT(False, CType(1, VisualCron.LogClass.EventT), "Task process was aborted by user.", Me.Wo7Thu8ef.Job.Id, Me.Wo7Thu8ef.Task.Id)
+                Return
             End If
 
             ' The limit counts as reached when elapsed time equals the timeout exactly.

@@ -31,10 +31,9 @@ Class TaskTimeoutProcess
         ' If task has stopped
         ''''''''''''''''''''''''''''''''''
         If Not Me.VisualCronTaskProcess.Active Then
-            ' This branch does not return, so the timeout check below still runs after a user
-            ' abort.
             Me.EndProcess()
             AppLogger.EventLogger.WriteLog(False, VisualCron.LogClass.EventT.Warning, "Task process was aborted by user.", Me.VisualCronTaskProcess.Job.Id, Me.VisualCronTaskProcess.Task.Id)
+            Return
         End If
 
         ''''''''''''''''''''''''''''''''''
