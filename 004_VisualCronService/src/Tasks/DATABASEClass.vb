@@ -143,9 +143,13 @@ Friend Class DATABASEClass
                     Dim Value As String = VarClass.SetVar(SQLparam.Value, False, False)
                     Param.Value = Value
                     Param.Direction = SQLparam.Direction
-                    ' Size is the length of the resolved text, so "12345" gives 5. For Output and
-                    ' InputOutput directions this also bounds what the provider reads back.
-                    Param.Size = Param.Value.ToString.Length
+                    ' Size is the length of the resolved text, so "12345" gives 5; Output and
+                    ' InputOutput get room for at least 4000 characters.
+                    If Param.Direction = ParameterDirection.Input Then
+                        Param.Size = Param.Value.ToString.Length
+                    Else
+                        Param.Size = Math.Max(Param.Value.ToString.Length, 4000)
+                    End If
                     SQLCommand.Parameters.Add(Param)
                 Next
             End If
@@ -202,7 +206,11 @@ Friend Class DATABASEClass
                     Value = VarClass.SetVar(SQLparam.Value, False, False)
 
                     Param.Value = Value
-                    Param.Size = Param.Value.ToString.Length
+                    If SQLparam.Direction = ParameterDirection.Input Then
+                        Param.Size = Param.Value.ToString.Length
+                    Else
+                        Param.Size = Math.Max(Param.Value.ToString.Length, 4000)
+                    End If
                     Param.Direction = SQLparam.Direction
                     SQLCommand.Parameters.Add(Param)
                 Next
@@ -322,7 +330,11 @@ Friend Class DATABASEClass
                     Value = VarClass.SetVar(SQLparam.Value, False, False)
 
                     Param.Value = Value
-                    Param.Size = Param.Value.ToString.Length
+                    If SQLparam.Direction = ParameterDirection.Input Then
+                        Param.Size = Param.Value.ToString.Length
+                    Else
+                        Param.Size = Math.Max(Param.Value.ToString.Length, 4000)
+                    End If
                     Param.Direction = SQLparam.Direction
                     SQLCommand.Parameters.Add(Param)
                 Next
