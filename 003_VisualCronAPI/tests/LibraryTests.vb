@@ -68,6 +68,18 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
+    Public Sub ExitCodes_without_loaded_data_give_the_not_found_text()
+        Dim field = GetType(ExitCodes).GetField("exitCodeData", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim saved As Object = field.GetValue(Nothing)
+        field.SetValue(Nothing, New Data.DataSet())                  ' as before any Load
+        Try
+            Assert.Contains("4242", ExitCodes.GetDescription(4242))
+        Finally
+            field.SetValue(Nothing, saved)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FunctionsAPI_matches_wildcards()
         Assert.True(FunctionsAPI.Match("rep*.t?t", "report.txt"))
         Assert.False(FunctionsAPI.Match("rep*.t?t", "report.csv"))

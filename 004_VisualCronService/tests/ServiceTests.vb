@@ -26,6 +26,9 @@ Public Class ServiceTests
             Assert.True(File.Exists(JobsFile))
             Assert.Contains("0 job(s) were loaded", LogSince(from))
             Assert.Equal("N/A", Main.B.GetWord("LBL_NOTAVAILABLE"))
+            Assert.Equal("January", Main.MONTHS(0).Name)
+            Assert.Equal("Monday", Main.DAYS(0).Name)
+            Assert.Equal("Active", Main.STATUS(1).Status)
             Assert.Contains("Startup finished", LogSince(from))
             Assert.Contains("Server listening on 127.0.0.1:" & port, File.ReadAllText(LogAPI.LOG_EXECUTE_FILE))
             Using c As New TcpClient()
@@ -64,6 +67,20 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub UnreadableTimeExceptionsFileIsLoggedAndLeavesTheSetEmpty()
+        CleanFolder()
+        File.WriteAllText(TimeExceptionsFile, "<ArrayOfTimeExceptionCollectionClass><TimeExceptionCollectionClass>")
+        Dim from As Integer = LogCount()
+        Try
+            XML.LoadTimeExceptions()
+        Finally
+            File.Delete(TimeExceptionsFile)
+        End Try
+        Assert.Contains("Error loading time exceptions", LogSince(from))
+        Assert.Empty(TimeExceptionsAPI.TimeExceptionSet)
+    End Sub
+
+    <Fact>
     Public Sub StartComputesEachJobsNextRunFromItsFields()
         CleanFolder()
         Dim j As New Job With {.Name = "at three", .AllMonths = True, .AllDays = True}
@@ -79,6 +96,13 @@ Public Class ServiceTests
         Dim expected As Date = Today.AddHours(3)
         If expected <= Now Then expected = expected.AddDays(1)
         Assert.Equal(expected, CType(JobAPI.Jobs(j.Id), Job).DateNextExecution)
+    End Sub
+
+    <Fact>
+    Public Sub NextRunInTheSameMinuteIsAWholeSecond()
+        Dim j As New Job With {.Name = "half past", .AllMonths = True, .AllDays = True, .AllHours = True, .AllMinutes = True}
+        j.Seconds(30) = True
+        Assert.Equal(New Date(2030, 1, 1, 12, 0, 30), CalcNextExecution(New Date(2030, 1, 1, 12, 0, 0, 500), j))
     End Sub
 
     Private Class Host
