@@ -29,7 +29,7 @@ Partial Class frmInstaller
         Me.chkDisableVisualCron3Service = New System.Windows.Forms.CheckBox()
         Me.btnProceed = New System.Windows.Forms.Button()
         Me.chkKillClient = New System.Windows.Forms.CheckBox()
-        Me.CheckBox1 = New System.Windows.Forms.CheckBox()
+        Me.chkUninstallVisualCron3 = New System.Windows.Forms.CheckBox()
         Me.grpMove.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -59,7 +59,7 @@ Partial Class frmInstaller
         '
         'grpMove
         '
-        Me.grpMove.Controls.Add(Me.CheckBox1)
+        Me.grpMove.Controls.Add(Me.chkUninstallVisualCron3)
         Me.grpMove.Controls.Add(Me.chkKillClient)
         Me.grpMove.Controls.Add(Me.chkStopVisualCron3Service)
         Me.grpMove.Controls.Add(Me.progMove)
@@ -147,18 +147,18 @@ Partial Class frmInstaller
         Me.chkKillClient.Text = "Terminate all running client instances"
         Me.chkKillClient.UseVisualStyleBackColor = True
         '
-        'CheckBox1
+        'chkUninstallVisualCron3
         '
-        Me.CheckBox1.AutoSize = True
-        Me.CheckBox1.Checked = True
-        Me.CheckBox1.CheckState = System.Windows.Forms.CheckState.Checked
-        Me.CheckBox1.Enabled = False
-        Me.CheckBox1.Location = New System.Drawing.Point(9, 234)
-        Me.CheckBox1.Name = "CheckBox1"
-        Me.CheckBox1.Size = New System.Drawing.Size(128, 17)
-        Me.CheckBox1.TabIndex = 11
-        Me.CheckBox1.Text = "Uninstall VisualCron 3"
-        Me.CheckBox1.UseVisualStyleBackColor = True
+        Me.chkUninstallVisualCron3.AutoSize = True
+        Me.chkUninstallVisualCron3.Checked = True
+        Me.chkUninstallVisualCron3.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.chkUninstallVisualCron3.Enabled = False
+        Me.chkUninstallVisualCron3.Location = New System.Drawing.Point(9, 234)
+        Me.chkUninstallVisualCron3.Name = "chkUninstallVisualCron3"
+        Me.chkUninstallVisualCron3.Size = New System.Drawing.Size(128, 17)
+        Me.chkUninstallVisualCron3.TabIndex = 11
+        Me.chkUninstallVisualCron3.Text = "Uninstall VisualCron 3"
+        Me.chkUninstallVisualCron3.UseVisualStyleBackColor = True
         '
         'frmInstaller
         '
@@ -187,5 +187,5 @@ Partial Class frmInstaller
     Friend WithEvents progMove As System.Windows.Forms.ProgressBar
     Friend WithEvents chkStopVisualCron3Service As System.Windows.Forms.CheckBox
     Friend WithEvents chkKillClient As System.Windows.Forms.CheckBox
-    Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkUninstallVisualCron3 As System.Windows.Forms.CheckBox
 End Class

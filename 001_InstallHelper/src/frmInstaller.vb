@@ -111,7 +111,7 @@ Public Class frmInstaller
         progMove.Value = 80
 
         Try
-            If (CheckBox1.Checked) Then
+            If (chkUninstallVisualCron3.Checked) Then
                 UninstallVisualCron3()
             End If
         Catch ex As Exception
