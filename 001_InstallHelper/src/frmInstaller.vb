@@ -150,9 +150,9 @@ Public Class frmInstaller
                     "UninstallString", String.Empty), String)
                 ' The product code is kept from the first "{" onward, so "MsiExec.exe /I{X}"
                 ' becomes "{X}" for msiexec /x.
-                Dim index1 As Integer = sUninstallString.IndexOf("{")
-                sUninstallString = sUninstallString.Substring(index1, _
-                    sUninstallString.Length - index1)
+                Dim productCodeStart As Integer = sUninstallString.IndexOf("{")
+                sUninstallString = sUninstallString.Substring(productCodeStart, _
+                    sUninstallString.Length - productCodeStart)
                 ' Only the first matching entry is used.
                 myApp.Close()
                 Exit For
