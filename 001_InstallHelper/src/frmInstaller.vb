@@ -18,8 +18,6 @@ Public Class frmInstaller
     End Sub
 
     Private Sub SetPath()
-        Dim vcPath As String
-
         Dim options As New ConnectionOptions()
         options.Impersonation = ImpersonationLevel.Impersonate
 
@@ -31,9 +29,7 @@ Public Class frmInstaller
         Dim methodParameters As ManagementBaseObject = service.GetMethodParameters("Change")
         ' PathName may be wrapped in quotes when the path has spaces, for example "C:\A
         ' B\svc.exe"; the quotes are stripped so GetDirectoryName gets a plain path.
-        vcPath = service("PathName").ToString.Replace("""", "")
-
-        Me.PathToService3Exe = vcPath
+        Me.PathToService3Exe = service("PathName").ToString.Replace("""", "")
     End Sub
 
     Private Sub SetFolders()
