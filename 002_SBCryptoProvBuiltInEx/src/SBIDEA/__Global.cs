@@ -158,15 +158,15 @@ namespace SBIDEA
 		/// </summary>
 		public static void InitializeEncryptionCBC(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
 		{
-			if (Context.ExpandedKey == null || ((Array)Context.ExpandedKey).Length != TIDEAExpandedKeyLength)
+			if (Context.ExpandedKey == null || Context.ExpandedKey.Length != TIDEAExpandedKeyLength)
 			{
 				Context.ExpandedKey = new ushort[TIDEAExpandedKeyLength];
 			}
-			if (Context.Vector == null || ((Array)Context.Vector).Length != 8)
+			if (Context.Vector == null || Context.Vector.Length != 8)
 			{
 				Context.Vector = new byte[8];
 			}
-			if (Context.Tail == null || ((Array)Context.Tail).Length != 8)
+			if (Context.Tail == null || Context.Tail.Length != 8)
 			{
 				Context.Tail = new byte[8];
 			}
@@ -177,15 +177,15 @@ namespace SBIDEA
 
 		public static void InitializeDecryptionCBC(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
 		{
-			if (Context.ExpandedKey == null || ((Array)Context.ExpandedKey).Length != TIDEAExpandedKeyLength)
+			if (Context.ExpandedKey == null || Context.ExpandedKey.Length != TIDEAExpandedKeyLength)
 			{
 				Context.ExpandedKey = new ushort[TIDEAExpandedKeyLength];
 			}
-			if (Context.Vector == null || ((Array)Context.Vector).Length != 8)
+			if (Context.Vector == null || Context.Vector.Length != 8)
 			{
 				Context.Vector = new byte[8];
 			}
-			if (Context.Tail == null || ((Array)Context.Tail).Length != 8)
+			if (Context.Tail == null || Context.Tail.Length != 8)
 			{
 				Context.Tail = new byte[8];
 			}
@@ -205,7 +205,7 @@ namespace SBIDEA
 		{
 			byte[] array = new byte[8];
 			byte[] array2 = new byte[8];
-			uint num = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			uint num = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (num == 0)
 			{
 				OutSize = 0u;
@@ -223,7 +223,7 @@ namespace SBIDEA
 			int num4 = 0;
 			if ((OutBuf != null) ? true : false)
 			{
-				if (((Array)OutBuf).Length != num2)
+				if (OutBuf.Length != num2)
 				{
 					OutBuf = new byte[num2];
 				}
@@ -358,7 +358,7 @@ namespace SBIDEA
 			byte[] array = new byte[8];
 			int num = 0;
 			int num2 = 0;
-			uint num3 = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			uint num3 = (uint)((Chunk != null) ? Chunk.Length : 0);
 			byte[] array2 = new byte[8];
 			if (num3 == 0)
 			{
@@ -373,7 +373,7 @@ namespace SBIDEA
 			}
 			if ((OutBuf != null) ? true : false)
 			{
-				if (((Array)OutBuf).Length != num4)
+				if (OutBuf.Length != num4)
 				{
 					OutBuf = new byte[num4];
 				}
@@ -518,7 +518,7 @@ namespace SBIDEA
 		/// </summary>
 		public static bool EncryptCFB(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			uint n = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			uint n = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (n % 8 != 0 || OutSize < n)
 			{
 				OutSize = 0u;
@@ -543,7 +543,7 @@ namespace SBIDEA
 		public static bool DecryptCFB(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
 			byte[] array = new byte[8];
-			uint n = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			uint n = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (n % 8 != 0 || OutSize < n)
 			{
 				OutSize = 0u;
@@ -587,7 +587,7 @@ namespace SBIDEA
 		public static bool EncryptCFB8(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
 			byte[] array = new byte[8];
-			uint num = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			uint num = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (OutSize < num)
 			{
 				OutSize = 0u;
@@ -618,7 +618,7 @@ namespace SBIDEA
 		public static bool DecryptCFB8(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
 			byte[] array = new byte[8];
-			uint num = (uint)(((Chunk != null) ? ((Array)Chunk).Length : 0) & -1);
+			uint num = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (OutSize < num)
 			{
 				OutSize = 0u;
