@@ -221,7 +221,7 @@ namespace SBIDEA
 			}
 			int num3 = 0;
 			int num4 = 0;
-			if ((OutBuf != null) ? true : false)
+			if (OutBuf != null)
 			{
 				if (OutBuf.Length != num2)
 				{
@@ -371,7 +371,7 @@ namespace SBIDEA
 				OutSize = num4;
 				return false;
 			}
-			if ((OutBuf != null) ? true : false)
+			if (OutBuf != null)
 			{
 				if (OutBuf.Length != num4)
 				{
