@@ -140,16 +140,12 @@ namespace SBIDEA
 
 		public static void EncryptBlock(byte[] Input, ushort[] Key, out byte[] Output)
 		{
-			byte[] result;
-			Encrypt(Input, Key, out result);
-			Output = result;
+			Encrypt(Input, Key, out Output);
 		}
 
 		public static void DecryptBlock(byte[] Input, ushort[] Key, out byte[] Output)
 		{
-			byte[] result;
-			Decrypt(Input, Key, out result);
-			Output = result;
+			Decrypt(Input, Key, out Output);
 		}
 
 		/// <summary>
@@ -524,7 +520,6 @@ namespace SBIDEA
 				OutSize = 0u;
 				return false;
 			}
-			bool result = true;
 			for (uint num = 0u; num < n; num += 8)
 			{
 				// BitConverter uses machine byte order for both reading and writing, so the xor is
@@ -537,7 +532,7 @@ namespace SBIDEA
 				Encrypt(Context.Vector, Context.ExpandedKey, out Context.Vector);
 			}
 			OutSize = n;
-			return result;
+			return true;
 		}
 
 		public static bool DecryptCFB(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
@@ -550,7 +545,6 @@ namespace SBIDEA
 				return false;
 			}
 			uint num = 0u;
-			bool result = true;
 			while (num < n)
 			{
 				long value = BitConverter.ToInt64(Chunk, (int)num);
@@ -564,7 +558,7 @@ namespace SBIDEA
 				num += 8;
 			}
 			OutSize = n;
-			return result;
+			return true;
 		}
 
 		public static void InitializeEncryptionCFB8(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
@@ -593,7 +587,6 @@ namespace SBIDEA
 				OutSize = 0u;
 				return false;
 			}
-			bool result = true;
 			for (uint num2 = 0u; num2 < num; num2++)
 			{
 				OutBuf[num2] = (byte)(Chunk[num2] ^ Context.Vector[0]);
@@ -612,7 +605,7 @@ namespace SBIDEA
 				Context.BytesLeft = 8;
 			}
 			OutSize = num;
-			return result;
+			return true;
 		}
 
 		public static bool DecryptCFB8(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
@@ -624,7 +617,6 @@ namespace SBIDEA
 				OutSize = 0u;
 				return false;
 			}
-			bool result = true;
 			for (uint num2 = 0u; num2 < num; num2++)
 			{
 				OutBuf[num2] = (byte)(Chunk[num2] ^ Context.Vector[0]);
@@ -645,7 +637,7 @@ namespace SBIDEA
 				Context.BytesLeft = 8;
 			}
 			OutSize = num;
-			return result;
+			return true;
 		}
 
 		/// <summary>
@@ -691,10 +683,9 @@ namespace SBIDEA
 		/// </summary>
 		internal static ushort Invert(ushort X)
 		{
-			ushort result;
 			if (X <= 1)
 			{
-				result = X;
+				return X;
 			}
 			else
 			{
@@ -715,9 +706,8 @@ namespace SBIDEA
 					num2 = (ushort)(num2 + num * num4);
 				}
 				// Returns the negated coefficient, reduced modulo 65536.
-				result = (ushort)(1 - num2);
+				return (ushort)(1 - num2);
 			}
-			return result;
 		}
 	}
 }
