@@ -47,7 +47,7 @@ namespace SBCryptoProvBuiltInEx
 		  	// starting at offset 0. The caller must have 8 readable bytes from Index and 8
 		  	// writable bytes from OutIndex.
 		  	byte[] b1 = new byte[8];
-		  	byte[] b2 = new byte[8];
+		  	byte[] b2;
 		  	SBUtils.__Global.Move(Buffer, Index, b1, 0, 8);
 		  	SBIDEA.__Global.Encrypt(b1, FKey, out b2);
 		  	SBUtils.__Global.Move(b2, 0, OutBuffer, OutIndex, 8);
@@ -56,7 +56,7 @@ namespace SBCryptoProvBuiltInEx
 		protected override void DecryptBlock(byte[] Buffer, int Index, ref byte[] OutBuffer, int OutIndex)
 		{
 		  	byte[] b1 = new byte[8];
-		  	byte[] b2 = new byte[8];
+		  	byte[] b2;
 		  	SBUtils.__Global.Move(Buffer, Index, b1, 0, 8);
 		  	SBIDEA.__Global.Decrypt(b1, FKey, out b2);
 		  	SBUtils.__Global.Move(b2, 0, OutBuffer, OutIndex, 8);

@@ -134,7 +134,6 @@ namespace SBIDEA
 		/// </summary>
 		public static void Decrypt(byte[] Input, ushort[] Key, out byte[] Output)
 		{
-			Output = new byte[8];
 			Encrypt(Input, Key, out Output);
 		}
 
@@ -200,7 +199,7 @@ namespace SBIDEA
 		public static bool EncryptCBC(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
 			byte[] array = new byte[8];
-			byte[] array2 = new byte[8];
+			byte[] array2;
 			uint num = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (num == 0)
 			{
@@ -286,7 +285,7 @@ namespace SBIDEA
 		public static bool EncryptCBC(ref TIDEAContext Context, byte[] Chunk, uint InSize, ref byte[] OutBuf, ref uint OutSize)
 		{
 			byte[] array = new byte[8];
-			byte[] array2 = new byte[8];
+			byte[] array2;
 			uint inSize = InSize;
 			if (InSize == 0)
 			{
@@ -355,7 +354,7 @@ namespace SBIDEA
 			int num = 0;
 			int num2 = 0;
 			uint num3 = (uint)((Chunk != null) ? Chunk.Length : 0);
-			byte[] array2 = new byte[8];
+			byte[] array2;
 			if (num3 == 0)
 			{
 				OutSize = 0u;
@@ -433,7 +432,7 @@ namespace SBIDEA
 			int num = 0;
 			int num2 = 0;
 			uint inSize = InSize;
-			byte[] array2 = new byte[8];
+			byte[] array2;
 			if (InSize == 0)
 			{
 				OutSize = 0u;
@@ -537,7 +536,7 @@ namespace SBIDEA
 
 		public static bool DecryptCFB(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] array = new byte[8];
+			byte[] array;
 			uint n = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (n % 8 != 0 || OutSize < n)
 			{
@@ -580,7 +579,7 @@ namespace SBIDEA
 		/// </summary>
 		public static bool EncryptCFB8(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] array = new byte[8];
+			byte[] array;
 			uint num = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (OutSize < num)
 			{
@@ -610,7 +609,7 @@ namespace SBIDEA
 
 		public static bool DecryptCFB8(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] array = new byte[8];
+			byte[] array;
 			uint num = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (OutSize < num)
 			{
