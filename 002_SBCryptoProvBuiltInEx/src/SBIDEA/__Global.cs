@@ -261,8 +261,7 @@ namespace SBIDEA
 				{
 					array[j] = (byte)(Chunk[num3 + j] ^ Context.Vector[j]);
 				}
-				num3 += 4;
-				num3 += 4;
+				num3 += 8;
 				Encrypt(array, Context.ExpandedKey, out array2);
 				Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
 				SBUtils.__Global.Move(array2, 0, OutBuf, num4, 8);
@@ -331,8 +330,7 @@ namespace SBIDEA
 				{
 					array[j] = (byte)(Chunk[num2 + j] ^ Context.Vector[j]);
 				}
-				num2 += 4;
-				num2 += 4;
+				num2 += 8;
 				Encrypt(array, Context.ExpandedKey, out array2);
 				Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
 				SBUtils.__Global.Move(array2, 0, OutBuf, num3, 8);
