@@ -87,45 +87,45 @@ namespace SBIDEA
 		public static void Encrypt(byte[] Input, ushort[] Key, out byte[] Output)
 		{
 			Output = new byte[8];
-			ushort num = (ushort)((Input[0] << 8) | Input[1]);
-			ushort num2 = (ushort)((Input[2] << 8) | Input[3]);
-			ushort num3 = (ushort)((Input[4] << 8) | Input[5]);
-			ushort num4 = (ushort)((Input[6] << 8) | Input[7]);
-			uint num5 = 0u;
+			ushort x1 = (ushort)((Input[0] << 8) | Input[1]);
+			ushort x2 = (ushort)((Input[2] << 8) | Input[3]);
+			ushort x3 = (ushort)((Input[4] << 8) | Input[5]);
+			ushort x4 = (ushort)((Input[6] << 8) | Input[7]);
+			uint k = 0u;
 			for (int i = 0; i <= 7; i++)
 			{
 				// Eight rounds of six keys each use words 0..47; the final half-round after the
 				// loop uses 48..51.
-				num = Multiply(num, Key[num5]);
-				num2 = (ushort)(num2 + Key[num5 + 1]);
-				num3 = (ushort)(num3 + Key[num5 + 2]);
-				num4 = Multiply(num4, Key[num5 + 3]);
-				ushort num6 = num3;
-				num3 = Multiply((ushort)(num3 ^ num), Key[num5 + 4]);
-				ushort num7 = num2;
-				num2 = Multiply((ushort)((num2 ^ num4) + num3), Key[num5 + 5]);
+				x1 = Multiply(x1, Key[k]);
+				x2 = (ushort)(x2 + Key[k + 1]);
+				x3 = (ushort)(x3 + Key[k + 2]);
+				x4 = Multiply(x4, Key[k + 3]);
+				ushort oldX3 = x3;
+				x3 = Multiply((ushort)(x3 ^ x1), Key[k + 4]);
+				ushort oldX2 = x2;
+				x2 = Multiply((ushort)((x2 ^ x4) + x3), Key[k + 5]);
 				// These xors undo the round's middle swap only partly; the output half-round swaps
-				// num2 and num3 again.
-				num3 += num2;
-				num ^= num2;
-				num4 ^= num3;
-				num2 ^= num6;
-				num3 ^= num7;
-				num5 += 6u;
+				// x2 and x3 again.
+				x3 += x2;
+				x1 ^= x2;
+				x4 ^= x3;
+				x2 ^= oldX3;
+				x3 ^= oldX2;
+				k += 6u;
 			}
-			num = Multiply(num, Key[num5]);
-			// num3 and num2 take the keys crosswise so that the last round's swap cancels out.
-			num3 += Key[num5 + 1];
-			num2 += Key[num5 + 2];
-			num4 = Multiply(num4, Key[num5 + 3]);
-			Output[0] = (byte)(num >> 8);
-			Output[1] = (byte)(num & 0xFFu);
-			Output[2] = (byte)(num3 >> 8);
-			Output[3] = (byte)(num3 & 0xFFu);
-			Output[4] = (byte)(num2 >> 8);
-			Output[5] = (byte)(num2 & 0xFFu);
-			Output[6] = (byte)(num4 >> 8);
-			Output[7] = (byte)(num4 & 0xFFu);
+			x1 = Multiply(x1, Key[k]);
+			// x3 and x2 take the keys crosswise so that the last round's swap cancels out.
+			x3 += Key[k + 1];
+			x2 += Key[k + 2];
+			x4 = Multiply(x4, Key[k + 3]);
+			Output[0] = (byte)(x1 >> 8);
+			Output[1] = (byte)(x1 & 0xFFu);
+			Output[2] = (byte)(x3 >> 8);
+			Output[3] = (byte)(x3 & 0xFFu);
+			Output[4] = (byte)(x2 >> 8);
+			Output[5] = (byte)(x2 & 0xFFu);
+			Output[6] = (byte)(x4 >> 8);
+			Output[7] = (byte)(x4 & 0xFFu);
 		}
 
 		/// <summary>
