@@ -198,82 +198,82 @@ namespace SBIDEA
 		/// </summary>
 		public static bool EncryptCBC(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] array = new byte[8];
-			byte[] array2;
-			uint num = (uint)((Chunk != null) ? Chunk.Length : 0);
-			if (num == 0)
+			byte[] block = new byte[8];
+			byte[] encrypted;
+			uint inSize = (uint)((Chunk != null) ? Chunk.Length : 0);
+			if (inSize == 0)
 			{
 				OutSize = 0u;
 				return true;
 			}
 			// Only whole blocks produce output; the rest stays in Tail. TailLen 3 plus 10 new
 			// bytes gives 13, so 8 bytes out and 5 held.
-			uint num2 = (Context.TailLen + num) / 8u * 8u;
-			if (num2 > OutSize)
+			uint outLen = (Context.TailLen + inSize) / 8u * 8u;
+			if (outLen > OutSize)
 			{
-				OutSize = num2;
+				OutSize = outLen;
 				return false;
 			}
-			int num3 = 0;
-			int num4 = 0;
+			int inPos = 0;
+			int outPos = 0;
 			if (OutBuf != null)
 			{
-				if (OutBuf.Length != num2)
+				if (OutBuf.Length != outLen)
 				{
-					OutBuf = new byte[num2];
+					OutBuf = new byte[outLen];
 				}
 			}
 			else
 			{
-				OutBuf = new byte[num2];
+				OutBuf = new byte[outLen];
 			}
 			if (Context.TailLen > 0)
 			{
-				uint num5 = 8u - Context.TailLen;
+				uint fill = 8u - Context.TailLen;
 				// When the new bytes still do not fill Tail they are only appended, and no output
 				// is produced.
-				if (num5 > num)
+				if (fill > inSize)
 				{
-					SBUtils.__Global.Move(Chunk, num3, Context.Tail, (int)Context.TailLen, (int)num);
-					Context.TailLen += num;
-					num = 0u;
+					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)inSize);
+					Context.TailLen += inSize;
+					inSize = 0u;
 				}
 				else
 				{
-					SBUtils.__Global.Move(Chunk, num3, Context.Tail, (int)Context.TailLen, (int)num5);
-					num -= num5;
+					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)fill);
+					inSize -= fill;
 					for (int i = 0; i <= 7; i++)
 					{
-						array[i] = (byte)(Context.Tail[i] ^ Context.Vector[i]);
+						block[i] = (byte)(Context.Tail[i] ^ Context.Vector[i]);
 					}
-					Encrypt(array, Context.ExpandedKey, out array2);
+					Encrypt(block, Context.ExpandedKey, out encrypted);
 					// Each ciphertext block becomes the vector chained into the next block.
-					Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
-					SBUtils.__Global.Move(array2, 0, OutBuf, num4, 8);
-					num4 += 8;
-					num3 += (int)num5;
+					Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
+					SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, 8);
+					outPos += 8;
+					inPos += (int)fill;
 					Context.TailLen = 0u;
 				}
 			}
-			while (num >= 8)
+			while (inSize >= 8)
 			{
 				for (int j = 0; j <= 7; j++)
 				{
-					array[j] = (byte)(Chunk[num3 + j] ^ Context.Vector[j]);
+					block[j] = (byte)(Chunk[inPos + j] ^ Context.Vector[j]);
 				}
-				num3 += 8;
-				Encrypt(array, Context.ExpandedKey, out array2);
-				Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
-				SBUtils.__Global.Move(array2, 0, OutBuf, num4, 8);
-				num4 += 8;
-				num -= 8;
+				inPos += 8;
+				Encrypt(block, Context.ExpandedKey, out encrypted);
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
+				SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, 8);
+				outPos += 8;
+				inSize -= 8;
 			}
-			if (num > 0)
+			if (inSize > 0)
 			{
-				SBUtils.__Global.Move(Chunk, num3, Context.Tail, 0, (int)num);
-				Context.TailLen = num;
+				SBUtils.__Global.Move(Chunk, inPos, Context.Tail, 0, (int)inSize);
+				Context.TailLen = inSize;
 			}
-			OutSize = num2;
+			OutSize = outLen;
 			return true;
 		}
 
@@ -283,44 +283,44 @@ namespace SBIDEA
 		/// </summary>
 		public static bool EncryptCBC(ref TIDEAContext Context, byte[] Chunk, uint InSize, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] array = new byte[8];
-			byte[] array2;
+			byte[] block = new byte[8];
+			byte[] encrypted;
 			uint inSize = InSize;
 			if (InSize == 0)
 			{
 				OutSize = 0u;
 				return true;
 			}
-			uint num = (Context.TailLen + inSize) / 8u * 8u;
-			if (num > OutSize)
+			uint outLen = (Context.TailLen + inSize) / 8u * 8u;
+			if (outLen > OutSize)
 			{
-				OutSize = num;
+				OutSize = outLen;
 				return false;
 			}
-			int num2 = 0;
-			int num3 = 0;
+			int inPos = 0;
+			int outPos = 0;
 			if (Context.TailLen > 0)
 			{
-				uint num4 = 8u - Context.TailLen;
-				if (num4 > inSize)
+				uint fill = 8u - Context.TailLen;
+				if (fill > inSize)
 				{
-					SBUtils.__Global.Move(Chunk, num2, Context.Tail, (int)Context.TailLen, (int)inSize);
+					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)inSize);
 					Context.TailLen += inSize;
 					inSize = 0u;
 				}
 				else
 				{
-					SBUtils.__Global.Move(Chunk, num2, Context.Tail, (int)Context.TailLen, (int)num4);
-					inSize -= num4;
+					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)fill);
+					inSize -= fill;
 					for (int i = 0; i <= 7; i++)
 					{
-						array[i] = (byte)(Context.Tail[i] ^ Context.Vector[i]);
+						block[i] = (byte)(Context.Tail[i] ^ Context.Vector[i]);
 					}
-					Encrypt(array, Context.ExpandedKey, out array2);
-					Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
-					SBUtils.__Global.Move(array2, 0, OutBuf, num3, 8);
-					num3 += 8;
-					num2 += (int)num4;
+					Encrypt(block, Context.ExpandedKey, out encrypted);
+					Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
+					SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, 8);
+					outPos += 8;
+					inPos += (int)fill;
 					Context.TailLen = 0u;
 				}
 			}
@@ -328,164 +328,164 @@ namespace SBIDEA
 			{
 				for (int j = 0; j <= 7; j++)
 				{
-					array[j] = (byte)(Chunk[num2 + j] ^ Context.Vector[j]);
+					block[j] = (byte)(Chunk[inPos + j] ^ Context.Vector[j]);
 				}
-				num2 += 8;
-				Encrypt(array, Context.ExpandedKey, out array2);
-				Buffer.BlockCopy(array2, 0, Context.Vector, 0, 8);
-				SBUtils.__Global.Move(array2, 0, OutBuf, num3, 8);
-				num3 += 8;
+				inPos += 8;
+				Encrypt(block, Context.ExpandedKey, out encrypted);
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
+				SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, 8);
+				outPos += 8;
 				inSize -= 8u;
 			}
 			if (inSize > 0)
 			{
-				SBUtils.__Global.Move(Chunk, num2, Context.Tail, 0, (int)inSize);
+				SBUtils.__Global.Move(Chunk, inPos, Context.Tail, 0, (int)inSize);
 				Context.TailLen = inSize;
 			}
-			OutSize = num;
+			OutSize = outLen;
 			return true;
 		}
 
 		public static bool DecryptCBC(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] array = new byte[8];
-			int num = 0;
-			int num2 = 0;
-			uint num3 = (uint)((Chunk != null) ? Chunk.Length : 0);
-			byte[] array2;
-			if (num3 == 0)
+			byte[] block = new byte[8];
+			int inPos = 0;
+			int outPos = 0;
+			uint inSize = (uint)((Chunk != null) ? Chunk.Length : 0);
+			byte[] decrypted;
+			if (inSize == 0)
 			{
 				OutSize = 0u;
 				return true;
 			}
-			uint num4 = (Context.TailLen + num3) / 8u * 8u;
-			if (num4 > OutSize)
+			uint outLen = (Context.TailLen + inSize) / 8u * 8u;
+			if (outLen > OutSize)
 			{
-				OutSize = num4;
+				OutSize = outLen;
 				return false;
 			}
 			if (OutBuf != null)
 			{
-				if (OutBuf.Length != num4)
+				if (OutBuf.Length != outLen)
 				{
-					OutBuf = new byte[num4];
+					OutBuf = new byte[outLen];
 				}
 			}
 			else
 			{
-				OutBuf = new byte[num4];
+				OutBuf = new byte[outLen];
 			}
 			if (Context.TailLen > 0)
 			{
-				uint num5 = 8u - Context.TailLen;
-				if (num5 > num3)
+				uint fill = 8u - Context.TailLen;
+				if (fill > inSize)
 				{
-					SBUtils.__Global.Move(Chunk, num, Context.Tail, (int)Context.TailLen, (int)num3);
-					Context.TailLen += num3;
-					num3 = 0u;
-				}
-				else
-				{
-					SBUtils.__Global.Move(Chunk, num, Context.Tail, (int)Context.TailLen, (int)num5);
-					num += (int)num5;
-					num3 -= num5;
-					// The ciphertext is saved before decrypting, because the next block chains
-					// with this ciphertext rather than with the plaintext.
-					Buffer.BlockCopy(Context.Tail, 0, array, 0, 8);
-					Decrypt(Context.Tail, Context.ExpandedKey, out array2);
-					for (int i = 0; i <= 7; i++)
-					{
-						OutBuf[num2 + i] = (byte)(array2[i] ^ Context.Vector[i]);
-					}
-					num2 += 8;
-					Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
-					Context.TailLen = 0u;
-				}
-			}
-			while (num3 >= 8)
-			{
-				SBUtils.__Global.Move(Chunk, num, array, 0, 8);
-				Decrypt(array, Context.ExpandedKey, out array2);
-				for (int j = 0; j <= 7; j++)
-				{
-					OutBuf[j + num2] = (byte)(array2[j] ^ Context.Vector[j]);
-				}
-				num2 += 8;
-				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
-				num += 8;
-				num3 -= 8;
-			}
-			if (num3 > 0)
-			{
-				SBUtils.__Global.Move(Chunk, num, Context.Tail, 0, (int)num3);
-				Context.TailLen = num3;
-			}
-			OutSize = num4;
-			return true;
-		}
-
-		public static bool DecryptCBC(ref TIDEAContext Context, byte[] Chunk, uint InSize, ref byte[] OutBuf, ref uint OutSize)
-		{
-			byte[] array = new byte[8];
-			int num = 0;
-			int num2 = 0;
-			uint inSize = InSize;
-			byte[] array2;
-			if (InSize == 0)
-			{
-				OutSize = 0u;
-				return true;
-			}
-			uint num3 = (Context.TailLen + inSize) / 8u * 8u;
-			if (num3 > OutSize)
-			{
-				OutSize = num3;
-				return false;
-			}
-			if (Context.TailLen > 0)
-			{
-				uint num4 = 8u - Context.TailLen;
-				if (num4 > inSize)
-				{
-					SBUtils.__Global.Move(Chunk, num, Context.Tail, (int)Context.TailLen, (int)inSize);
+					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)inSize);
 					Context.TailLen += inSize;
 					inSize = 0u;
 				}
 				else
 				{
-					SBUtils.__Global.Move(Chunk, num, Context.Tail, (int)Context.TailLen, (int)num4);
-					num += (int)num4;
-					inSize -= num4;
-					Buffer.BlockCopy(Context.Tail, 0, array, 0, 8);
-					Decrypt(Context.Tail, Context.ExpandedKey, out array2);
+					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)fill);
+					inPos += (int)fill;
+					inSize -= fill;
+					// The ciphertext is saved before decrypting, because the next block chains
+					// with this ciphertext rather than with the plaintext.
+					Buffer.BlockCopy(Context.Tail, 0, block, 0, 8);
+					Decrypt(Context.Tail, Context.ExpandedKey, out decrypted);
 					for (int i = 0; i <= 7; i++)
 					{
-						OutBuf[num2 + i] = (byte)(array2[i] ^ Context.Vector[i]);
+						OutBuf[outPos + i] = (byte)(decrypted[i] ^ Context.Vector[i]);
 					}
-					num2 += 8;
-					Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+					outPos += 8;
+					Buffer.BlockCopy(block, 0, Context.Vector, 0, 8);
 					Context.TailLen = 0u;
 				}
 			}
 			while (inSize >= 8)
 			{
-				SBUtils.__Global.Move(Chunk, num, array, 0, 8);
-				Decrypt(array, Context.ExpandedKey, out array2);
+				SBUtils.__Global.Move(Chunk, inPos, block, 0, 8);
+				Decrypt(block, Context.ExpandedKey, out decrypted);
 				for (int j = 0; j <= 7; j++)
 				{
-					OutBuf[j + num2] = (byte)(array2[j] ^ Context.Vector[j]);
+					OutBuf[j + outPos] = (byte)(decrypted[j] ^ Context.Vector[j]);
 				}
-				num2 += 8;
-				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
-				num += 8;
+				outPos += 8;
+				Buffer.BlockCopy(block, 0, Context.Vector, 0, 8);
+				inPos += 8;
+				inSize -= 8;
+			}
+			if (inSize > 0)
+			{
+				SBUtils.__Global.Move(Chunk, inPos, Context.Tail, 0, (int)inSize);
+				Context.TailLen = inSize;
+			}
+			OutSize = outLen;
+			return true;
+		}
+
+		public static bool DecryptCBC(ref TIDEAContext Context, byte[] Chunk, uint InSize, ref byte[] OutBuf, ref uint OutSize)
+		{
+			byte[] block = new byte[8];
+			int inPos = 0;
+			int outPos = 0;
+			uint inSize = InSize;
+			byte[] decrypted;
+			if (InSize == 0)
+			{
+				OutSize = 0u;
+				return true;
+			}
+			uint outLen = (Context.TailLen + inSize) / 8u * 8u;
+			if (outLen > OutSize)
+			{
+				OutSize = outLen;
+				return false;
+			}
+			if (Context.TailLen > 0)
+			{
+				uint fill = 8u - Context.TailLen;
+				if (fill > inSize)
+				{
+					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)inSize);
+					Context.TailLen += inSize;
+					inSize = 0u;
+				}
+				else
+				{
+					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)fill);
+					inPos += (int)fill;
+					inSize -= fill;
+					Buffer.BlockCopy(Context.Tail, 0, block, 0, 8);
+					Decrypt(Context.Tail, Context.ExpandedKey, out decrypted);
+					for (int i = 0; i <= 7; i++)
+					{
+						OutBuf[outPos + i] = (byte)(decrypted[i] ^ Context.Vector[i]);
+					}
+					outPos += 8;
+					Buffer.BlockCopy(block, 0, Context.Vector, 0, 8);
+					Context.TailLen = 0u;
+				}
+			}
+			while (inSize >= 8)
+			{
+				SBUtils.__Global.Move(Chunk, inPos, block, 0, 8);
+				Decrypt(block, Context.ExpandedKey, out decrypted);
+				for (int j = 0; j <= 7; j++)
+				{
+					OutBuf[j + outPos] = (byte)(decrypted[j] ^ Context.Vector[j]);
+				}
+				outPos += 8;
+				Buffer.BlockCopy(block, 0, Context.Vector, 0, 8);
+				inPos += 8;
 				inSize -= 8u;
 			}
 			if (inSize > 0)
 			{
-				SBUtils.__Global.Move(Chunk, num, Context.Tail, 0, (int)inSize);
+				SBUtils.__Global.Move(Chunk, inPos, Context.Tail, 0, (int)inSize);
 				Context.TailLen = inSize;
 			}
-			OutSize = num3;
+			OutSize = outLen;
 			return true;
 		}
 
