@@ -47,37 +47,37 @@ namespace SBIDEA
 		public static void ExpandKeyForDecryption(ushort[] CipherKey, out ushort[] DecipherKey)
 		{
 			DecipherKey = new ushort[TIDEAExpandedKeyLength];
-			ushort num = Invert(CipherKey[0]);
+			ushort word = Invert(CipherKey[0]);
 			// Subtracting from 0x10000 and truncating gives the additive inverse; 0 maps to 0 and
 			// 5 maps to 65531.
-			ushort num2 = (ushort)(0x10000 - CipherKey[1]);
-			ushort num3 = (ushort)(0x10000 - CipherKey[2]);
+			ushort add1 = (ushort)(0x10000 - CipherKey[1]);
+			ushort add2 = (ushort)(0x10000 - CipherKey[2]);
 			DecipherKey[51] = Invert(CipherKey[3]);
-			DecipherKey[50] = num3;
-			DecipherKey[49] = num2;
-			DecipherKey[48] = num;
-			int num4 = 4;
+			DecipherKey[50] = add2;
+			DecipherKey[49] = add1;
+			DecipherKey[48] = word;
+			int src = 4;
 			// Walks the output from the last round toward the first, six words per round, while
-			// num4 walks the input forward.
+			// src walks the input forward.
 			for (int i = 42; i >= 0; i -= 6)
 			{
-				num = CipherKey[num4];
-				DecipherKey[i + 5] = CipherKey[num4 + 1];
-				DecipherKey[i + 4] = num;
-				num = Invert(CipherKey[num4 + 2]);
-				num2 = (ushort)(0x10000 - CipherKey[num4 + 3]);
-				num3 = (ushort)(0x10000 - CipherKey[num4 + 4]);
-				DecipherKey[i + 3] = Invert(CipherKey[num4 + 5]);
-				DecipherKey[i + 2] = num2;
-				DecipherKey[i + 1] = num3;
-				DecipherKey[i] = num;
-				num4 += 6;
+				word = CipherKey[src];
+				DecipherKey[i + 5] = CipherKey[src + 1];
+				DecipherKey[i + 4] = word;
+				word = Invert(CipherKey[src + 2]);
+				add1 = (ushort)(0x10000 - CipherKey[src + 3]);
+				add2 = (ushort)(0x10000 - CipherKey[src + 4]);
+				DecipherKey[i + 3] = Invert(CipherKey[src + 5]);
+				DecipherKey[i + 2] = add1;
+				DecipherKey[i + 1] = add2;
+				DecipherKey[i] = word;
+				src += 6;
 			}
 			// The two additive keys of the first output round are swapped back, because the loop
 			// stored every round's pair swapped to match the middle-round word exchange.
-			num = DecipherKey[2];
+			word = DecipherKey[2];
 			DecipherKey[2] = DecipherKey[1];
-			DecipherKey[1] = num;
+			DecipherKey[1] = word;
 		}
 
 		/// <summary>
