@@ -656,22 +656,22 @@ namespace SBIDEA
 		/// </summary>
 		internal static ushort Multiply(ushort X, ushort Y)
 		{
-			uint num = (uint)(X * Y);
-			if (num == 0)
+			uint product = (uint)(X * Y);
+			if (product == 0)
 			{
 				// A zero product means one operand is 0, which stands for 65536, so the result is
 				// 1 minus the other operand modulo 65537.
 				return (ushort)(65537 - X - Y);
 			}
-			ushort num2 = (ushort)(num >> 16);
-			ushort num3 = (ushort)((num << 16) >> 16);
+			ushort high = (ushort)(product >> 16);
+			ushort low = (ushort)((product << 16) >> 16);
 			// Uses 2^16 ≡ -1 modulo 65537: low minus high, plus 1 when the subtraction wrapped.
-			num2 = (ushort)(num3 - num2);
-			if (num3 < num2)
+			high = (ushort)(low - high);
+			if (low < high)
 			{
-				num2++;
+				high++;
 			}
-			return num2;
+			return high;
 		}
 
 		/// <summary>
@@ -686,24 +686,24 @@ namespace SBIDEA
 			}
 			else
 			{
-				ushort num = 1;
-				ushort num2 = (ushort)(65537 / X);
-				ushort num3 = (ushort)(65537 % X);
-				while (num3 != 1)
+				ushort coef0 = 1;
+				ushort coef1 = (ushort)(65537 / X);
+				ushort y = (ushort)(65537 % X);
+				while (y != 1)
 				{
-					ushort num4 = (ushort)(X / num3);
-					X = (ushort)(X % num3);
-					num = (ushort)(num + num2 * num4);
+					ushort quotient = (ushort)(X / y);
+					X = (ushort)(X % y);
+					coef0 = (ushort)(coef0 + coef1 * quotient);
 					if (X == 1)
 					{
-						return num;
+						return coef0;
 					}
-					num4 = (ushort)(num3 / X);
-					num3 = (ushort)(num3 % X);
-					num2 = (ushort)(num2 + num * num4);
+					quotient = (ushort)(y / X);
+					y = (ushort)(y % X);
+					coef1 = (ushort)(coef1 + coef0 * quotient);
 				}
 				// Returns the negated coefficient, reduced modulo 65536.
-				return (ushort)(1 - num2);
+				return (ushort)(1 - coef1);
 			}
 		}
 	}
