@@ -517,14 +517,14 @@ namespace SBIDEA
 				OutSize = 0u;
 				return false;
 			}
-			for (uint num = 0u; num < n; num += 8)
+			for (uint pos = 0u; pos < n; pos += 8)
 			{
 				// BitConverter uses machine byte order for both reading and writing, so the xor is
 				// bytewise and no layout issue arises.
-				long value = BitConverter.ToInt64(Chunk, (int)num);
+				long value = BitConverter.ToInt64(Chunk, (int)pos);
 				long value2 = value ^ BitConverter.ToInt64(Context.Vector, 0);
 				Context.Vector = BitConverter.GetBytes(value2);
-				SBUtils.__Global.Move(Context.Vector, 0, OutBuf, (int)num, 8);
+				SBUtils.__Global.Move(Context.Vector, 0, OutBuf, (int)pos, 8);
 				// The ciphertext block is encrypted to form the keystream for the next block.
 				Encrypt(Context.Vector, Context.ExpandedKey, out Context.Vector);
 			}
@@ -534,25 +534,25 @@ namespace SBIDEA
 
 		public static bool DecryptCFB(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] array;
+			byte[] encrypted;
 			uint n = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (n % 8 != 0 || OutSize < n)
 			{
 				OutSize = 0u;
 				return false;
 			}
-			uint num = 0u;
-			while (num < n)
+			uint pos = 0u;
+			while (pos < n)
 			{
-				long value = BitConverter.ToInt64(Chunk, (int)num);
+				long value = BitConverter.ToInt64(Chunk, (int)pos);
 				long value2 = value ^ BitConverter.ToInt64(Context.Vector, 0);
-				SBUtils.__Global.Move(BitConverter.GetBytes(value2), 0, OutBuf, (int)num, 8);
+				SBUtils.__Global.Move(BitConverter.GetBytes(value2), 0, OutBuf, (int)pos, 8);
 				// The next keystream comes from the received ciphertext, so it is kept before the
 				// vector is overwritten.
 				Context.Vector = BitConverter.GetBytes(value);
-				Encrypt(Context.Vector, Context.ExpandedKey, out array);
-				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
-				num += 8;
+				Encrypt(Context.Vector, Context.ExpandedKey, out encrypted);
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
+				pos += 8;
 			}
 			OutSize = n;
 			return true;
@@ -577,63 +577,63 @@ namespace SBIDEA
 		/// </summary>
 		public static bool EncryptCFB8(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] array;
-			uint num = (uint)((Chunk != null) ? Chunk.Length : 0);
-			if (OutSize < num)
+			byte[] encrypted;
+			uint len = (uint)((Chunk != null) ? Chunk.Length : 0);
+			if (OutSize < len)
 			{
 				OutSize = 0u;
 				return false;
 			}
-			for (uint num2 = 0u; num2 < num; num2++)
+			for (uint pos = 0u; pos < len; pos++)
 			{
-				OutBuf[num2] = (byte)(Chunk[num2] ^ Context.Vector[0]);
+				OutBuf[pos] = (byte)(Chunk[pos] ^ Context.Vector[0]);
 				for (int i = 0; i <= 6; i++)
 				{
 					Context.Vector[i] = Context.Vector[i + 1];
 				}
-				Context.Vector[7] = OutBuf[num2];
+				Context.Vector[7] = OutBuf[pos];
 				Context.BytesLeft--;
 				if (Context.BytesLeft != 0)
 				{
 					continue;
 				}
-				Encrypt(Context.Vector, Context.ExpandedKey, out array);
-				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+				Encrypt(Context.Vector, Context.ExpandedKey, out encrypted);
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
 				Context.BytesLeft = 8;
 			}
-			OutSize = num;
+			OutSize = len;
 			return true;
 		}
 
 		public static bool DecryptCFB8(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] array;
-			uint num = (uint)((Chunk != null) ? Chunk.Length : 0);
-			if (OutSize < num)
+			byte[] encrypted;
+			uint len = (uint)((Chunk != null) ? Chunk.Length : 0);
+			if (OutSize < len)
 			{
 				OutSize = 0u;
 				return false;
 			}
-			for (uint num2 = 0u; num2 < num; num2++)
+			for (uint pos = 0u; pos < len; pos++)
 			{
-				OutBuf[num2] = (byte)(Chunk[num2] ^ Context.Vector[0]);
+				OutBuf[pos] = (byte)(Chunk[pos] ^ Context.Vector[0]);
 				for (int i = 0; i <= 6; i++)
 				{
 					Context.Vector[i] = Context.Vector[i + 1];
 				}
 				// Decryption feeds back the incoming ciphertext byte, which keeps its vector in
 				// step with the encrypting side.
-				Context.Vector[7] = Chunk[num2];
+				Context.Vector[7] = Chunk[pos];
 				Context.BytesLeft--;
 				if (Context.BytesLeft != 0)
 				{
 					continue;
 				}
-				Encrypt(Context.Vector, Context.ExpandedKey, out array);
-				Buffer.BlockCopy(array, 0, Context.Vector, 0, 8);
+				Encrypt(Context.Vector, Context.ExpandedKey, out encrypted);
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
 				Context.BytesLeft = 8;
 			}
-			OutSize = num;
+			OutSize = len;
 			return true;
 		}
 
