@@ -24,16 +24,16 @@ namespace SBIDEA
 
 	internal static class TIDEABuffer
 	{
-		public static byte[] d;
+		public static byte[] Value;
 	}
 
 	internal static class TIDEAExpandedKey
 	{
-		public static ushort[] e;
+		public static ushort[] Value;
 	}
 
 	internal static class TIDEAKey
 	{
-		public static byte[] f;
+		public static byte[] Value;
 	}
 }
