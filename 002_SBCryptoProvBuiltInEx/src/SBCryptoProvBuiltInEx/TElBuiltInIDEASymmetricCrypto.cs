@@ -19,23 +19,23 @@ namespace SBCryptoProvBuiltInEx
 
 		protected override void SetKeyMaterial(TElCustomCryptoKey Material)
 		{
-            int i;
-            if (Material.IV != null) i = Material.IV.Length;
+            int ivLength;
+            if (Material.IV != null) ivLength = Material.IV.Length;
             else
             {
-                i = 0;
+                ivLength = 0;
             }
             // The IV may be absent (a null IV counts as length 0) or exactly one 8-byte block; any
             // other length is rejected.
-            if (!((i == 0) || (i == 8))) throw new EElSymmetricCryptoError("Invalid key material");
-            int j;
-            if (Material.Value != null) j = Material.Value.Length;
+            if (!((ivLength == 0) || (ivLength == 8))) throw new EElSymmetricCryptoError("Invalid key material");
+            int keyLength;
+            if (Material.Value != null) keyLength = Material.Value.Length;
             else
             {
-                j = 0;
+                keyLength = 0;
             }
             // The key must be exactly 16 bytes. A null value counts as length 0 and is rejected.
-            if (j != 16) throw new EElSymmetricCryptoError("Invalid key material");
+            if (keyLength != 16) throw new EElSymmetricCryptoError("Invalid key material");
 			// The base class is called only after both checks pass, so rejected material never
 			// replaces the current key material.
 			base.SetKeyMaterial(Material);
@@ -46,20 +46,20 @@ namespace SBCryptoProvBuiltInEx
 		  	// The block is copied into scratch buffers, so the IDEA routine always sees a block
 		  	// starting at offset 0. The caller must have 8 readable bytes from Index and 8
 		  	// writable bytes from OutIndex.
-		  	byte[] b1 = new byte[8];
-		  	byte[] b2;
-		  	SBUtils.__Global.Move(Buffer, Index, b1, 0, 8);
-		  	SBIDEA.__Global.Encrypt(b1, FKey, out b2);
-		  	SBUtils.__Global.Move(b2, 0, OutBuffer, OutIndex, 8);
+		  	byte[] block = new byte[8];
+		  	byte[] encrypted;
+		  	SBUtils.__Global.Move(Buffer, Index, block, 0, 8);
+		  	SBIDEA.__Global.Encrypt(block, FKey, out encrypted);
+		  	SBUtils.__Global.Move(encrypted, 0, OutBuffer, OutIndex, 8);
 		}
 
 		protected override void DecryptBlock(byte[] Buffer, int Index, ref byte[] OutBuffer, int OutIndex)
 		{
-		  	byte[] b1 = new byte[8];
-		  	byte[] b2;
-		  	SBUtils.__Global.Move(Buffer, Index, b1, 0, 8);
-		  	SBIDEA.__Global.Decrypt(b1, FKey, out b2);
-		  	SBUtils.__Global.Move(b2, 0, OutBuffer, OutIndex, 8);
+		  	byte[] block = new byte[8];
+		  	byte[] decrypted;
+		  	SBUtils.__Global.Move(Buffer, Index, block, 0, 8);
+		  	SBIDEA.__Global.Decrypt(block, FKey, out decrypted);
+		  	SBUtils.__Global.Move(decrypted, 0, OutBuffer, OutIndex, 8);
 		}
 
 		public TElBuiltInIDEASymmetricCrypto(int AlgID, [Optional, DefaultParameterValue(TSBBuiltInSymmetricCryptoMode.cmDefault)] TSBBuiltInSymmetricCryptoMode Mode)
@@ -108,9 +108,9 @@ namespace SBCryptoProvBuiltInEx
 		  	{
 		    	case TSBBuiltInSymmetricCryptoMode.cmECB:
 		    	case TSBBuiltInSymmetricCryptoMode.cmCBC:
-		      		ushort[] w;
-		      		SBIDEA.__Global.ExpandKeyForDecryption(FKey, out w);
-		      		FKey = w;
+		      		ushort[] decryptKey;
+		      		SBIDEA.__Global.ExpandKeyForDecryption(FKey, out decryptKey);
+		      		FKey = decryptKey;
 		    		break;
 		  	}
 		}
