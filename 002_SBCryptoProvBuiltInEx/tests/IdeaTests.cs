@@ -22,11 +22,11 @@ namespace SBCryptoProvBuiltInEx.Tests
 		[Fact]
 		public void PublishedVectorThroughSBIDEA()
 		{
-			SBIDEA.__Global.ExpandKeyForEncryption(Key, out ushort[] Ek);
-			SBIDEA.__Global.Encrypt(Plain, Ek, out byte[] Out);
+			SBIDEA.__Global.ExpandKeyForEncryption(Key, out ushort[] EncryptKey);
+			SBIDEA.__Global.Encrypt(Plain, EncryptKey, out byte[] Out);
 			Assert.Equal(Cipher, Out);
-			SBIDEA.__Global.ExpandKeyForDecryption(Ek, out ushort[] Dk);
-			SBIDEA.__Global.Decrypt(Out, Dk, out byte[] Back);
+			SBIDEA.__Global.ExpandKeyForDecryption(EncryptKey, out ushort[] DecryptKey);
+			SBIDEA.__Global.Decrypt(Out, DecryptKey, out byte[] Back);
 			Assert.Equal(Plain, Back);
 		}
 
