@@ -51,7 +51,7 @@ Partial Friend Class ServerConnection
    Private Sub rHX51QJ6B(ByVal bytes As Byte())
       bytes = Convert.FromBase64String(System.Text.Encoding.ASCII.GetString(bytes))
       If Server.ConnectionHandler.UseCompression = True Then bytes = App.Compression.StringCodec.Decompress(bytes)
-      Dim data As Object = Compression2.Compressor.Deserialize(bytes)
+      Dim data As Object = Serialization.Formats.MessageSerializer.Deserialize(bytes)
       RaiseEvent MessageReceived(Me, data)
       If TypeOf data Is VisualCron.MessageClass Then
          ServerMessaging.MessageDispatcher.DispatchMessage(DirectCast(data, VisualCron.MessageClass), Server)

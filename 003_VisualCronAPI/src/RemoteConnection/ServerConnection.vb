@@ -255,7 +255,7 @@ Partial Friend Class ServerConnection
    ''' </summary>
    Friend Sub SendMessage(ByVal data As Object, Optional ByVal Compress As Boolean = False)
 
-      Dim bytes As Byte() = Compression2.Compressor.Csbm9hMq0(data)
+      Dim bytes As Byte() = Serialization.Formats.MessageSerializer.Serialize(data)
       If Server.ConnectionHandler.UseCompression = True And Compress = False Then bytes = App.Compression.StringCodec.Compress(bytes)
       bytes = System.Text.Encoding.ASCII.GetBytes(Convert.ToBase64String(bytes))
 

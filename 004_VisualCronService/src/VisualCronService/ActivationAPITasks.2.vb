@@ -168,11 +168,11 @@ Partial Public Class MessageAPI
 
     ''' <summary>The API's own serializer, so both sides speak alike.</summary>
     Public Shared Function Serialize(ByVal msg As MessageClass) As Byte()
-        Return Global.Compression2.Compressor.Csbm9hMq0(msg)
+        Return Global.Serialization.Formats.MessageSerializer.Serialize(msg)
     End Function
 
     Public Shared Function Deserialize(ByVal row As Byte()) As MessageClass
-        Return DirectCast(Global.Compression2.Compressor.Deserialize(row), MessageClass)
+        Return DirectCast(Global.Serialization.Formats.MessageSerializer.Deserialize(row), MessageClass)
     End Function
 
     ''' <summary>A serialized message as a frame: GZip (when asked), Base64, one 0x00 byte.</summary>

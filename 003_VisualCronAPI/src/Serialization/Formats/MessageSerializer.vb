@@ -1,12 +1,12 @@
 Imports System.IO
 Imports System.Runtime.Serialization.Formatters.Binary
 
-Namespace Compression2
+Namespace Serialization.Formats
 
     ''' <summary>Turns a message object into the bytes sent over the wire, and back.</summary>
-    Friend NotInheritable Class Compressor
+    Friend NotInheritable Class MessageSerializer
 
-        Friend Shared Function Csbm9hMq0(ByVal obj As Object) As Byte()
+        Friend Shared Function Serialize(ByVal obj As Object) As Byte()
             Using ms As New MemoryStream
                 Dim bf As New BinaryFormatter
                 bf.Serialize(ms, obj)
