@@ -1,9 +1,9 @@
-Namespace WmOU8tPSKloY0j3ENt
+Namespace Helpers
 
     ''' <summary>Gives the text of a stored credential part (user name, password, domain).</summary>
     Friend NotInheritable Class ByteTextConverter
 
-        Friend Shared Function Qd5X6iwHs(ByVal b As Byte()) As String
+        Friend Shared Function GetString(ByVal b As Byte()) As String
             Return Helpers.ByteConverter.GetString(b)
         End Function
     End Class

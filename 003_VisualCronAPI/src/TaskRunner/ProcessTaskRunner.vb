@@ -1,7 +1,7 @@
 Imports System.Threading
 
 Imports App.ProcessCapture
-Imports WmOU8tPSKloY0j3ENt
+Imports Helpers
 
 Namespace TaskRunner
     Partial Class ProcessTaskRunner
@@ -38,7 +38,7 @@ Namespace TaskRunner
                 If Server.Credentials.Contains(Username) = True Then
                     Dim Credential As VisualCron.NetworkCredentialClass = Server.Credentials.Get(Username)
                     MyClass._impersonation = New VisualCronAPI.ImpersonationClass()
-                    MyClass._impersonation.Impersonate(ByteTextConverter.Qd5X6iwHs(Credential.UserName), ByteTextConverter.Qd5X6iwHs(Credential.PassWord), ByteTextConverter.Qd5X6iwHs(Credential.Domain), True, False, False)
+                    MyClass._impersonation.Impersonate(ByteTextConverter.GetString(Credential.UserName), ByteTextConverter.GetString(Credential.PassWord), ByteTextConverter.GetString(Credential.Domain), True, False, False)
                     If MyClass._impersonation.IsLoggedOn = False Then
                         CurrentTask.Stats.ExitCode = 77777
                         Dim ErrorMessage As String = StringDecoder.v("SQBtAHAAZQByAHMAbwBuAGEAdABpAG8AbgAgAGYAYQBpAGwAZQBkACAAaQBuACAAdABhAHMAawAuAA==")
