@@ -37,7 +37,7 @@ Partial Friend Class ServerConnection
    End Sub
 
    ''' <summary>Closes the secured stream.</summary>
-   Private Sub ak()
+   Private Sub CloseSecureStream()
       If SecureStream IsNot Nothing Then
          SecureStream.Close()
          SecureStream = Nothing
@@ -48,7 +48,7 @@ Partial Friend Class ServerConnection
    ''' One whole frame from the server (Base64 text without its 0x00 end): decoded, unpacked (when
    ''' the connection uses compression), turned back into its object and handed on.
    ''' </summary>
-   Private Sub rHX51QJ6B(ByVal bytes As Byte())
+   Private Sub HandleFrame(ByVal bytes As Byte())
       bytes = Convert.FromBase64String(System.Text.Encoding.ASCII.GetString(bytes))
       If Server.ConnectionHandler.UseCompression = True Then bytes = App.Compression.StringCodec.Decompress(bytes)
       Dim data As Object = Serialization.Formats.MessageSerializer.Deserialize(bytes)

@@ -108,7 +108,7 @@ Partial Friend Class ServerConnection
       PingTimer.Stop()
 
       VisualCronAPI.LogAPI.WriteLogEntry(VisualCronAPI.LogAPI.LogEventType.Information, StringDecoder.v("UwBvAGMAawBlAHQAIABkAGkAcwBjAG8AbgBuAGUAYwB0AGUAZAA="))
-      ak()
+      CloseSecureStream()
 
       Try
 
@@ -197,7 +197,7 @@ Partial Friend Class ServerConnection
                         totalLength += part.Length
                      Next
                      parts.Clear()
-                     rHX51QJ6B(message)
+                     HandleFrame(message)
                      offset = i + 1
                   End If
                Next
