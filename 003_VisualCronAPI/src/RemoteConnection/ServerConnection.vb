@@ -183,9 +183,9 @@ Partial Friend Class ServerConnection
                offset = 0
                For i As Integer = 0 To bytesRead - 1
                   If receiveBuffer(i) = terminator Then
-                     Dim byte_messsage As Byte() = New Byte(i - offset - 1) {}
-                     Array.Copy(receiveBuffer, offset, byte_messsage, 0, byte_messsage.Length)
-                     parts.Add(byte_messsage)
+                     Dim piece As Byte() = New Byte(i - offset - 1) {}
+                     Array.Copy(receiveBuffer, offset, piece, 0, piece.Length)
+                     parts.Add(piece)
                      totalLength = 0
                      For Each part As Byte() In parts
                         totalLength += part.Length
