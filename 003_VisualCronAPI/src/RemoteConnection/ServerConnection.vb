@@ -253,10 +253,10 @@ Partial Friend Class ServerConnection
    ''' <summary>
    ''' Send data
    ''' </summary>
-   Friend Sub SendMessage(ByVal data As Object, Optional ByVal Compress As Boolean = False)
+   Friend Sub SendMessage(ByVal data As Object, Optional ByVal SkipCompression As Boolean = False)
 
       Dim bytes As Byte() = Serialization.Formats.MessageSerializer.Serialize(data)
-      If Server.ConnectionHandler.UseCompression = True And Compress = False Then bytes = App.Compression.StringCodec.Compress(bytes)
+      If Server.ConnectionHandler.UseCompression = True And SkipCompression = False Then bytes = App.Compression.StringCodec.Compress(bytes)
       bytes = System.Text.Encoding.ASCII.GetBytes(Convert.ToBase64String(bytes))
 
       If ReadThread Is Nothing Then
