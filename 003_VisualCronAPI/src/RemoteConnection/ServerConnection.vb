@@ -162,7 +162,6 @@ Partial Friend Class ServerConnection
       Dim sendBuffer As Byte() = New Byte(8192) {}
       Dim terminator As Byte = &H0
       Dim message As Byte() = Nothing
-      Dim temp As Byte() = Nothing
       Dim hasData As Boolean = False
       Dim bytesRead As Integer = -1
 
@@ -301,9 +300,9 @@ Partial Friend Class ServerConnection
    ''' Ping timer
    ''' </summary>
    Private Sub PingTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles PingTimer.Elapsed
-      Dim message As New VisualCron.MessageClass, obj_ping As New VisualCron.PingClass
+      Dim message As New VisualCron.MessageClass
       message.MessageType = VisualCron.MessageClass.MType.Ping
-      message.Ping = obj_ping
+      message.Ping = New VisualCron.PingClass
       SendMessage(message, False)
    End Sub
 
