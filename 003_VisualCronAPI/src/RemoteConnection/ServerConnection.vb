@@ -68,17 +68,15 @@ Partial Friend Class ServerConnection
 
       Select Case ex.ErrorCode
 
-         Case 0
+         Case SocketError.Success
             If Not Tcp.Connected Then
                RaiseEvent Disconnected(Me)
             End If
 
-         ' Host not found
-         Case 11001
+         Case SocketError.HostNotFound
             VisualCronAPI.ExceptionHandler.RaiseException(ex)
 
-         ' Connection refused
-         Case 10061
+         Case SocketError.ConnectionRefused
             VisualCronAPI.ExceptionHandler.RaiseException(ex)
 
          Case Else
