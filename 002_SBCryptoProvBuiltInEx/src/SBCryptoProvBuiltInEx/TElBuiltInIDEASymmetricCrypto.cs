@@ -27,7 +27,7 @@ namespace SBCryptoProvBuiltInEx
             }
             // The IV may be absent (a null IV counts as length 0) or exactly one 8-byte block; any
             // other length is rejected.
-            if (!((ivLength == 0) || (ivLength == 8))) throw new EElSymmetricCryptoError("Invalid key material");
+            if (!((ivLength == 0) || (ivLength == SBIDEA.__Global.TIDEABufferSize))) throw new EElSymmetricCryptoError("Invalid key material");
             int keyLength;
             if (Material.Value != null) keyLength = Material.Value.Length;
             else
@@ -46,20 +46,20 @@ namespace SBCryptoProvBuiltInEx
 		  	// The block is copied into scratch buffers, so the IDEA routine always sees a block
 		  	// starting at offset 0. The caller must have 8 readable bytes from Index and 8
 		  	// writable bytes from OutIndex.
-		  	byte[] block = new byte[8];
+		  	byte[] block = new byte[SBIDEA.__Global.TIDEABufferSize];
 		  	byte[] encrypted;
-		  	SBUtils.__Global.Move(Buffer, Index, block, 0, 8);
+		  	SBUtils.__Global.Move(Buffer, Index, block, 0, SBIDEA.__Global.TIDEABufferSize);
 		  	SBIDEA.__Global.Encrypt(block, FKey, out encrypted);
-		  	SBUtils.__Global.Move(encrypted, 0, OutBuffer, OutIndex, 8);
+		  	SBUtils.__Global.Move(encrypted, 0, OutBuffer, OutIndex, SBIDEA.__Global.TIDEABufferSize);
 		}
 
 		protected override void DecryptBlock(byte[] Buffer, int Index, ref byte[] OutBuffer, int OutIndex)
 		{
-		  	byte[] block = new byte[8];
+		  	byte[] block = new byte[SBIDEA.__Global.TIDEABufferSize];
 		  	byte[] decrypted;
-		  	SBUtils.__Global.Move(Buffer, Index, block, 0, 8);
+		  	SBUtils.__Global.Move(Buffer, Index, block, 0, SBIDEA.__Global.TIDEABufferSize);
 		  	SBIDEA.__Global.Decrypt(block, FKey, out decrypted);
-		  	SBUtils.__Global.Move(decrypted, 0, OutBuffer, OutIndex, 8);
+		  	SBUtils.__Global.Move(decrypted, 0, OutBuffer, OutIndex, SBIDEA.__Global.TIDEABufferSize);
 		}
 
 		public TElBuiltInIDEASymmetricCrypto(int AlgID, [Optional, DefaultParameterValue(TSBBuiltInSymmetricCryptoMode.cmDefault)] TSBBuiltInSymmetricCryptoMode Mode)
@@ -68,7 +68,7 @@ namespace SBCryptoProvBuiltInEx
 		  	// Only the IDEA identifier is accepted. It fixes an 8-byte block and a 16-byte key.
 		  	if (AlgID == SB_ALGORITHM_CNT_IDEA)
 		  	{
-		    	FBlockSize=8;
+		    	FBlockSize=SBIDEA.__Global.TIDEABufferSize;
 		    	FKeySize=16;
 		  	}
 		  	else
@@ -159,13 +159,13 @@ namespace SBCryptoProvBuiltInEx
 			{
 				// The same lengths are returned whatever OID or ID is passed.
 				KeyLen = 16;
-				BlockLen = 8;
+				BlockLen = SBIDEA.__Global.TIDEABufferSize;
 			}
 
 			protected internal override void GetDefaultKeyAndBlockLengths(int AlgID, ref int KeyLen, ref int BlockLen)
 			{
 				KeyLen = 16;
-				BlockLen = 8;
+				BlockLen = SBIDEA.__Global.TIDEABufferSize;
 			}
 
 			protected internal override bool IsAlgorithmSupported(byte[] AlgOID) => false;

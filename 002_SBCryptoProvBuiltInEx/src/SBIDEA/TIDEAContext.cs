@@ -16,9 +16,9 @@ namespace SBIDEA
 		{
 		  	// The expanded key holds 52 16-bit subkeys: 6 for each of 8 rounds plus 4 for the
 		  	// output transform. Vector and Tail each hold one 8-byte block.
-		  	ExpandedKey = new ushort[52];
-		  	Vector = new byte[8];
-		  	Tail = new byte[8];
+		  	ExpandedKey = new ushort[__Global.TIDEAExpandedKeyLength];
+		  	Vector = new byte[__Global.TIDEABufferSize];
+		  	Tail = new byte[__Global.TIDEABufferSize];
 		}
 	}
 

@@ -86,7 +86,7 @@ namespace SBIDEA
 		/// </summary>
 		public static void Encrypt(byte[] Input, ushort[] Key, out byte[] Output)
 		{
-			Output = new byte[8];
+			Output = new byte[TIDEABufferSize];
 			ushort x1 = (ushort)((Input[0] << 8) | Input[1]);
 			ushort x2 = (ushort)((Input[2] << 8) | Input[3]);
 			ushort x3 = (ushort)((Input[4] << 8) | Input[5]);
@@ -157,16 +157,16 @@ namespace SBIDEA
 			{
 				Context.ExpandedKey = new ushort[TIDEAExpandedKeyLength];
 			}
-			if (Context.Vector == null || Context.Vector.Length != 8)
+			if (Context.Vector == null || Context.Vector.Length != TIDEABufferSize)
 			{
-				Context.Vector = new byte[8];
+				Context.Vector = new byte[TIDEABufferSize];
 			}
-			if (Context.Tail == null || Context.Tail.Length != 8)
+			if (Context.Tail == null || Context.Tail.Length != TIDEABufferSize)
 			{
-				Context.Tail = new byte[8];
+				Context.Tail = new byte[TIDEABufferSize];
 			}
 			ExpandKeyForEncryption(Key, out Context.ExpandedKey);
-			Buffer.BlockCopy(InitVector, 0, Context.Vector, 0, 8);
+			Buffer.BlockCopy(InitVector, 0, Context.Vector, 0, TIDEABufferSize);
 			Context.TailLen = 0u;
 		}
 
@@ -176,19 +176,19 @@ namespace SBIDEA
 			{
 				Context.ExpandedKey = new ushort[TIDEAExpandedKeyLength];
 			}
-			if (Context.Vector == null || Context.Vector.Length != 8)
+			if (Context.Vector == null || Context.Vector.Length != TIDEABufferSize)
 			{
-				Context.Vector = new byte[8];
+				Context.Vector = new byte[TIDEABufferSize];
 			}
-			if (Context.Tail == null || Context.Tail.Length != 8)
+			if (Context.Tail == null || Context.Tail.Length != TIDEABufferSize)
 			{
-				Context.Tail = new byte[8];
+				Context.Tail = new byte[TIDEABufferSize];
 			}
 			// The decryption schedule is derived from the encryption one, so both expansions must
 			// run, in this order.
 			ExpandKeyForEncryption(Key, out var ExpandedKey);
 			ExpandKeyForDecryption(ExpandedKey, out Context.ExpandedKey);
-			Buffer.BlockCopy(InitVector, 0, Context.Vector, 0, 8);
+			Buffer.BlockCopy(InitVector, 0, Context.Vector, 0, TIDEABufferSize);
 			Context.TailLen = 0u;
 		}
 
@@ -198,7 +198,7 @@ namespace SBIDEA
 		/// </summary>
 		public static bool EncryptCBC(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] block = new byte[8];
+			byte[] block = new byte[TIDEABufferSize];
 			byte[] encrypted;
 			uint inSize = (uint)((Chunk != null) ? Chunk.Length : 0);
 			if (inSize == 0)
@@ -208,7 +208,7 @@ namespace SBIDEA
 			}
 			// Only whole blocks produce output; the rest stays in Tail. TailLen 3 plus 10 new
 			// bytes gives 13, so 8 bytes out and 5 held.
-			uint outLen = (Context.TailLen + inSize) / 8u * 8u;
+			uint outLen = (Context.TailLen + inSize) / TIDEABufferSize * TIDEABufferSize;
 			if (outLen > OutSize)
 			{
 				OutSize = outLen;
@@ -229,7 +229,7 @@ namespace SBIDEA
 			}
 			if (Context.TailLen > 0)
 			{
-				uint fill = 8u - Context.TailLen;
+				uint fill = TIDEABufferSize - Context.TailLen;
 				// When the new bytes still do not fill Tail they are only appended, and no output
 				// is produced.
 				if (fill > inSize)
@@ -248,25 +248,25 @@ namespace SBIDEA
 					}
 					Encrypt(block, Context.ExpandedKey, out encrypted);
 					// Each ciphertext block becomes the vector chained into the next block.
-					Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
-					SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, 8);
-					outPos += 8;
+					Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, TIDEABufferSize);
+					SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, TIDEABufferSize);
+					outPos += TIDEABufferSize;
 					inPos += (int)fill;
 					Context.TailLen = 0u;
 				}
 			}
-			while (inSize >= 8)
+			while (inSize >= TIDEABufferSize)
 			{
 				for (int j = 0; j <= 7; j++)
 				{
 					block[j] = (byte)(Chunk[inPos + j] ^ Context.Vector[j]);
 				}
-				inPos += 8;
+				inPos += TIDEABufferSize;
 				Encrypt(block, Context.ExpandedKey, out encrypted);
-				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
-				SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, 8);
-				outPos += 8;
-				inSize -= 8;
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, TIDEABufferSize);
+				SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, TIDEABufferSize);
+				outPos += TIDEABufferSize;
+				inSize -= TIDEABufferSize;
 			}
 			if (inSize > 0)
 			{
@@ -283,7 +283,7 @@ namespace SBIDEA
 		/// </summary>
 		public static bool EncryptCBC(ref TIDEAContext Context, byte[] Chunk, uint InSize, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] block = new byte[8];
+			byte[] block = new byte[TIDEABufferSize];
 			byte[] encrypted;
 			uint inSize = InSize;
 			if (InSize == 0)
@@ -291,7 +291,7 @@ namespace SBIDEA
 				OutSize = 0u;
 				return true;
 			}
-			uint outLen = (Context.TailLen + inSize) / 8u * 8u;
+			uint outLen = (Context.TailLen + inSize) / TIDEABufferSize * TIDEABufferSize;
 			if (outLen > OutSize)
 			{
 				OutSize = outLen;
@@ -301,7 +301,7 @@ namespace SBIDEA
 			int outPos = 0;
 			if (Context.TailLen > 0)
 			{
-				uint fill = 8u - Context.TailLen;
+				uint fill = TIDEABufferSize - Context.TailLen;
 				if (fill > inSize)
 				{
 					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)inSize);
@@ -317,25 +317,25 @@ namespace SBIDEA
 						block[i] = (byte)(Context.Tail[i] ^ Context.Vector[i]);
 					}
 					Encrypt(block, Context.ExpandedKey, out encrypted);
-					Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
-					SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, 8);
-					outPos += 8;
+					Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, TIDEABufferSize);
+					SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, TIDEABufferSize);
+					outPos += TIDEABufferSize;
 					inPos += (int)fill;
 					Context.TailLen = 0u;
 				}
 			}
-			while (inSize >= 8)
+			while (inSize >= TIDEABufferSize)
 			{
 				for (int j = 0; j <= 7; j++)
 				{
 					block[j] = (byte)(Chunk[inPos + j] ^ Context.Vector[j]);
 				}
-				inPos += 8;
+				inPos += TIDEABufferSize;
 				Encrypt(block, Context.ExpandedKey, out encrypted);
-				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
-				SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, 8);
-				outPos += 8;
-				inSize -= 8u;
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, TIDEABufferSize);
+				SBUtils.__Global.Move(encrypted, 0, OutBuf, outPos, TIDEABufferSize);
+				outPos += TIDEABufferSize;
+				inSize -= TIDEABufferSize;
 			}
 			if (inSize > 0)
 			{
@@ -348,7 +348,7 @@ namespace SBIDEA
 
 		public static bool DecryptCBC(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] block = new byte[8];
+			byte[] block = new byte[TIDEABufferSize];
 			int inPos = 0;
 			int outPos = 0;
 			uint inSize = (uint)((Chunk != null) ? Chunk.Length : 0);
@@ -358,7 +358,7 @@ namespace SBIDEA
 				OutSize = 0u;
 				return true;
 			}
-			uint outLen = (Context.TailLen + inSize) / 8u * 8u;
+			uint outLen = (Context.TailLen + inSize) / TIDEABufferSize * TIDEABufferSize;
 			if (outLen > OutSize)
 			{
 				OutSize = outLen;
@@ -377,7 +377,7 @@ namespace SBIDEA
 			}
 			if (Context.TailLen > 0)
 			{
-				uint fill = 8u - Context.TailLen;
+				uint fill = TIDEABufferSize - Context.TailLen;
 				if (fill > inSize)
 				{
 					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)inSize);
@@ -391,29 +391,29 @@ namespace SBIDEA
 					inSize -= fill;
 					// The ciphertext is saved before decrypting, because the next block chains
 					// with this ciphertext rather than with the plaintext.
-					Buffer.BlockCopy(Context.Tail, 0, block, 0, 8);
+					Buffer.BlockCopy(Context.Tail, 0, block, 0, TIDEABufferSize);
 					Decrypt(Context.Tail, Context.ExpandedKey, out decrypted);
 					for (int i = 0; i <= 7; i++)
 					{
 						OutBuf[outPos + i] = (byte)(decrypted[i] ^ Context.Vector[i]);
 					}
-					outPos += 8;
-					Buffer.BlockCopy(block, 0, Context.Vector, 0, 8);
+					outPos += TIDEABufferSize;
+					Buffer.BlockCopy(block, 0, Context.Vector, 0, TIDEABufferSize);
 					Context.TailLen = 0u;
 				}
 			}
-			while (inSize >= 8)
+			while (inSize >= TIDEABufferSize)
 			{
-				SBUtils.__Global.Move(Chunk, inPos, block, 0, 8);
+				SBUtils.__Global.Move(Chunk, inPos, block, 0, TIDEABufferSize);
 				Decrypt(block, Context.ExpandedKey, out decrypted);
 				for (int j = 0; j <= 7; j++)
 				{
 					OutBuf[j + outPos] = (byte)(decrypted[j] ^ Context.Vector[j]);
 				}
-				outPos += 8;
-				Buffer.BlockCopy(block, 0, Context.Vector, 0, 8);
-				inPos += 8;
-				inSize -= 8;
+				outPos += TIDEABufferSize;
+				Buffer.BlockCopy(block, 0, Context.Vector, 0, TIDEABufferSize);
+				inPos += TIDEABufferSize;
+				inSize -= TIDEABufferSize;
 			}
 			if (inSize > 0)
 			{
@@ -426,7 +426,7 @@ namespace SBIDEA
 
 		public static bool DecryptCBC(ref TIDEAContext Context, byte[] Chunk, uint InSize, ref byte[] OutBuf, ref uint OutSize)
 		{
-			byte[] block = new byte[8];
+			byte[] block = new byte[TIDEABufferSize];
 			int inPos = 0;
 			int outPos = 0;
 			uint inSize = InSize;
@@ -436,7 +436,7 @@ namespace SBIDEA
 				OutSize = 0u;
 				return true;
 			}
-			uint outLen = (Context.TailLen + inSize) / 8u * 8u;
+			uint outLen = (Context.TailLen + inSize) / TIDEABufferSize * TIDEABufferSize;
 			if (outLen > OutSize)
 			{
 				OutSize = outLen;
@@ -444,7 +444,7 @@ namespace SBIDEA
 			}
 			if (Context.TailLen > 0)
 			{
-				uint fill = 8u - Context.TailLen;
+				uint fill = TIDEABufferSize - Context.TailLen;
 				if (fill > inSize)
 				{
 					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)inSize);
@@ -456,29 +456,29 @@ namespace SBIDEA
 					SBUtils.__Global.Move(Chunk, inPos, Context.Tail, (int)Context.TailLen, (int)fill);
 					inPos += (int)fill;
 					inSize -= fill;
-					Buffer.BlockCopy(Context.Tail, 0, block, 0, 8);
+					Buffer.BlockCopy(Context.Tail, 0, block, 0, TIDEABufferSize);
 					Decrypt(Context.Tail, Context.ExpandedKey, out decrypted);
 					for (int i = 0; i <= 7; i++)
 					{
 						OutBuf[outPos + i] = (byte)(decrypted[i] ^ Context.Vector[i]);
 					}
-					outPos += 8;
-					Buffer.BlockCopy(block, 0, Context.Vector, 0, 8);
+					outPos += TIDEABufferSize;
+					Buffer.BlockCopy(block, 0, Context.Vector, 0, TIDEABufferSize);
 					Context.TailLen = 0u;
 				}
 			}
-			while (inSize >= 8)
+			while (inSize >= TIDEABufferSize)
 			{
-				SBUtils.__Global.Move(Chunk, inPos, block, 0, 8);
+				SBUtils.__Global.Move(Chunk, inPos, block, 0, TIDEABufferSize);
 				Decrypt(block, Context.ExpandedKey, out decrypted);
 				for (int j = 0; j <= 7; j++)
 				{
 					OutBuf[j + outPos] = (byte)(decrypted[j] ^ Context.Vector[j]);
 				}
-				outPos += 8;
-				Buffer.BlockCopy(block, 0, Context.Vector, 0, 8);
-				inPos += 8;
-				inSize -= 8u;
+				outPos += TIDEABufferSize;
+				Buffer.BlockCopy(block, 0, Context.Vector, 0, TIDEABufferSize);
+				inPos += TIDEABufferSize;
+				inSize -= TIDEABufferSize;
 			}
 			if (inSize > 0)
 			{
@@ -512,19 +512,19 @@ namespace SBIDEA
 		public static bool EncryptCFB(ref TIDEAContext Context, byte[] Chunk, ref byte[] OutBuf, ref uint OutSize)
 		{
 			uint n = (uint)((Chunk != null) ? Chunk.Length : 0);
-			if (n % 8 != 0 || OutSize < n)
+			if (n % TIDEABufferSize != 0 || OutSize < n)
 			{
 				OutSize = 0u;
 				return false;
 			}
-			for (uint pos = 0u; pos < n; pos += 8)
+			for (uint pos = 0u; pos < n; pos += TIDEABufferSize)
 			{
 				// BitConverter uses machine byte order for both reading and writing, so the xor is
 				// bytewise and no layout issue arises.
 				long value = BitConverter.ToInt64(Chunk, (int)pos);
 				long value2 = value ^ BitConverter.ToInt64(Context.Vector, 0);
 				Context.Vector = BitConverter.GetBytes(value2);
-				SBUtils.__Global.Move(Context.Vector, 0, OutBuf, (int)pos, 8);
+				SBUtils.__Global.Move(Context.Vector, 0, OutBuf, (int)pos, TIDEABufferSize);
 				// The ciphertext block is encrypted to form the keystream for the next block.
 				Encrypt(Context.Vector, Context.ExpandedKey, out Context.Vector);
 			}
@@ -536,7 +536,7 @@ namespace SBIDEA
 		{
 			byte[] encrypted;
 			uint n = (uint)((Chunk != null) ? Chunk.Length : 0);
-			if (n % 8 != 0 || OutSize < n)
+			if (n % TIDEABufferSize != 0 || OutSize < n)
 			{
 				OutSize = 0u;
 				return false;
@@ -546,13 +546,13 @@ namespace SBIDEA
 			{
 				long value = BitConverter.ToInt64(Chunk, (int)pos);
 				long value2 = value ^ BitConverter.ToInt64(Context.Vector, 0);
-				SBUtils.__Global.Move(BitConverter.GetBytes(value2), 0, OutBuf, (int)pos, 8);
+				SBUtils.__Global.Move(BitConverter.GetBytes(value2), 0, OutBuf, (int)pos, TIDEABufferSize);
 				// The next keystream comes from the received ciphertext, so it is kept before the
 				// vector is overwritten.
 				Context.Vector = BitConverter.GetBytes(value);
 				Encrypt(Context.Vector, Context.ExpandedKey, out encrypted);
-				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
-				pos += 8;
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, TIDEABufferSize);
+				pos += TIDEABufferSize;
 			}
 			OutSize = n;
 			return true;
@@ -561,13 +561,13 @@ namespace SBIDEA
 		public static void InitializeEncryptionCFB8(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
 		{
 			InitializeEncryptionCFB(ref Context, Key, InitVector);
-			Context.BytesLeft = 8;
+			Context.BytesLeft = TIDEABufferSize;
 		}
 
 		public static void InitializeDecryptionCFB8(ref TIDEAContext Context, byte[] Key, byte[] InitVector)
 		{
 			InitializeDecryptionCFB(ref Context, Key, InitVector);
-			Context.BytesLeft = 8;
+			Context.BytesLeft = TIDEABufferSize;
 		}
 
 		/// <summary>
@@ -598,8 +598,8 @@ namespace SBIDEA
 					continue;
 				}
 				Encrypt(Context.Vector, Context.ExpandedKey, out encrypted);
-				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
-				Context.BytesLeft = 8;
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, TIDEABufferSize);
+				Context.BytesLeft = TIDEABufferSize;
 			}
 			OutSize = len;
 			return true;
@@ -630,8 +630,8 @@ namespace SBIDEA
 					continue;
 				}
 				Encrypt(Context.Vector, Context.ExpandedKey, out encrypted);
-				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, 8);
-				Context.BytesLeft = 8;
+				Buffer.BlockCopy(encrypted, 0, Context.Vector, 0, TIDEABufferSize);
+				Context.BytesLeft = TIDEABufferSize;
 			}
 			OutSize = len;
 			return true;
