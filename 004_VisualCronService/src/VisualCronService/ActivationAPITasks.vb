@@ -687,7 +687,7 @@ Partial Public Class JobProcessClass
             r.Show(j)
         End If
         If j.PlayReminderSound Then
-            Using s As New aq.SoundNotificationClass(j)
+            Using s As New SoundNotificationClass(j)
                 s.PlayNotification()
             End Using
         End If

@@ -1,13 +1,13 @@
-Namespace aq
+Namespace VisualCronService
 Friend Class SoundNotificationClass
     Implements IDisposable
 
     ''' <summary>
     ''' The job whose reminder sound (ReminderSound, a wav file) plays.
     ''' </summary>
-    Private Job As VisualCronService.Job
+    Private Job As Job
 
-    Public Sub New(ByVal j As VisualCronService.Job)
+    Public Sub New(ByVal j As Job)
         Job = j
     End Sub
 
@@ -55,10 +55,10 @@ Friend Class SoundNotificationClass
 #End Region
 
     Public Sub PlayNotification()
-        VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Trying run Notification (Sound)", Job.Id)
+        LogAPI.Log(LogAPI.EventType.Info, "Trying run Notification (Sound)", Job.Id)
         Dim result As Integer
         Dim filepath As String = Job.ReminderSound
-        VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Trying to play sound: " & Job.Name & "(" & filepath & ")", Job.Id)
+        LogAPI.Log(LogAPI.EventType.Info, "Trying to play sound: " & Job.Name & "(" & filepath & ")", Job.Id)
         result = PlaySoundFile(filepath)
     End Sub
 
@@ -70,7 +70,7 @@ Friend Class SoundNotificationClass
             Dim j As PlaySoundFlags = PlaySoundFlags.Async Or PlaySoundFlags.FileName
             Return PlaySound(filepath, x, j)
         Catch ex As Exception
-            VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Err, "Can't play file, error: " & ex.ToString, Job.Id)
+            LogAPI.Log(LogAPI.EventType.Err, "Can't play file, error: " & ex.ToString, Job.Id)
         End Try
         ' This is reached only after an exception. Otherwise PlaySound's own result is returned.
         Return -1
