@@ -6,7 +6,7 @@ Namespace TextAtoms
     ''' </summary>
     Friend Shared AtomType As Integer = AtomBase.LookupProperty("text")
     <System.ComponentModel.Category("Settings"), System.ComponentModel.Description("Create a string atom.")> Public Sub New()
-        AtomHandle = bb.AtomInterop.NewAtomFromType(2)
+        AtomHandle = NativeAtomInterop.AtomInterop.NewAtomFromType(2)
     End Sub
     ''' <summary>
     ''' Wraps an existing native atom handle instead of creating a new atom.
@@ -15,8 +15,8 @@ Namespace TextAtoms
         MyBase.New(inAtom)
     End Sub
     <System.ComponentModel.Category("Settings"), System.ComponentModel.Description("Create a string atom from a string.")> Public Sub New(ByVal value As String)
-        AtomHandle = bb.AtomInterop.NewAtomFromType(2)
-        bb.AtomInterop.SetPropString(Me.AtomHandle, AtomType, 0, value)
+        AtomHandle = NativeAtomInterop.AtomInterop.NewAtomFromType(2)
+        NativeAtomInterop.AtomInterop.SetPropString(Me.AtomHandle, AtomType, 0, value)
         ' Keeps this object reachable until the native call returns, so it cannot be collected
         ' while AtomHandle is still in use.
         GC.KeepAlive(Me)
@@ -25,12 +25,12 @@ Namespace TextAtoms
         Get
             ' The result is held in a local so the KeepAlive below still runs after the native
             ' read.
-            Dim result As String = bb.AtomInterop.GetPropString(Me.AtomHandle, AtomType, 0)
+            Dim result As String = NativeAtomInterop.AtomInterop.GetPropString(Me.AtomHandle, AtomType, 0)
             GC.KeepAlive(Me)
             Return result
         End Get
         Set(ByVal value As String)
-            bb.AtomInterop.SetPropString(Me.AtomHandle, AtomType, 0, value)
+            NativeAtomInterop.AtomInterop.SetPropString(Me.AtomHandle, AtomType, 0, value)
             GC.KeepAlive(Me)
         End Set
     End Property

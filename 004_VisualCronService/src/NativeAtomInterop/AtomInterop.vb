@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-Namespace bb
+Namespace NativeAtomInterop
 ''' <summary>
 ''' All members are shared pass-throughs to Engine.dll. Handles are plain IntPtr with no SafeHandle
 ''' or finalizer, so nothing here releases an atom; release happens only through DeleteAtom. The
