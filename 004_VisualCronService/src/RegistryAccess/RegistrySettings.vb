@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-Namespace d0cdUGg8qnd5KIE8gdM
+Namespace RegistryAccess
     ''' <summary>
     ''' Reads and writes the application's settings in the registry.
     ''' </summary>
