@@ -23,7 +23,7 @@ Namespace Reminders
         ''' <summary>
         ''' Flashes the window as the info says.
         ''' </summary>
-        Public Shared Function tk(ByRef info As FlashWindowInfo) As Boolean
+        Public Shared Function Flash(ByRef info As FlashWindowInfo) As Boolean
             Return FlashWindowEx(info)
         End Function
     End Structure

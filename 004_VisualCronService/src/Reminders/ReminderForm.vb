@@ -35,7 +35,7 @@ Namespace Reminders
             ' reminderNotification must also be set before the form loads.
             If reminderNotification.FlashWindow = True Then
                 Dim flashInfo As New FlashWindowInfo(Me.Handle, VisualCronService.FlashWindowFlags.FLASHW_ALL, 7)
-                FlashWindowInfo.tk(flashInfo)
+                FlashWindowInfo.Flash(flashInfo)
             End If
         End Sub
 #End Region
