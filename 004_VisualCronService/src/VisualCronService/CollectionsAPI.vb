@@ -81,7 +81,7 @@ End Class
 Partial Public Class ConditionsAPI
 
     Public Shared Sub Load()
-        SyncLock _steConditions
+        SyncLock ConditionsLock
             ConditionSets.Clear()
             For Each cs As ConditionSetClass In MessageAPI.LoadFile(Of ConditionSetClass)(ConditionsFile)
                 ConditionSets(cs.Id) = cs
@@ -91,13 +91,13 @@ Partial Public Class ConditionsAPI
     End Sub
 
     Public Shared Function GetAll() As List(Of ConditionSetClass)
-        SyncLock _steConditions
+        SyncLock ConditionsLock
             Return New List(Of ConditionSetClass)(ConditionSets.Values)
         End SyncLock
     End Function
 
     Public Shared Function AddUpdate(ByVal cs As ConditionSetClass) As ConditionSetClass
-        SyncLock _steConditions
+        SyncLock ConditionsLock
             ConditionSets(cs.Id) = cs
             MessageAPI.SaveFile(ConditionsFile, ConditionSets.Values)
         End SyncLock
@@ -106,7 +106,7 @@ Partial Public Class ConditionsAPI
     End Function
 
     Public Shared Function Remove(ByVal d As ConditionSetDeleteClass) As Boolean
-        SyncLock _steConditions
+        SyncLock ConditionsLock
             If Not ConditionSets.Remove(d.Id) Then Return False
             MessageAPI.SaveFile(ConditionsFile, ConditionSets.Values)
         End SyncLock

@@ -316,7 +316,7 @@ Partial Public Class ConditionsAPI
 
     Shared ConditionSets As New Dictionary(Of String, ConditionSetClass)
     Shared Conditions As New ArrayList
-    Shared _steConditions, _arrConditions As New Object
+    Shared ConditionsLock, _arrConditions As New Object
 
 #End Region
 
