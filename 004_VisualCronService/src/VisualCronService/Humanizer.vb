@@ -330,7 +330,7 @@ Public Class ImpersonationClass
 
 #Region "Fields"
 
-    Private oWIC As System.Security.Principal.WindowsImpersonationContext
+    Private impersonationContext As System.Security.Principal.WindowsImpersonationContext
 
     Public IsLoggedOn As Boolean
     Private isProfileLoaded As Boolean
