@@ -56,18 +56,18 @@ Partial Public Class ProcessTaskExecuteClass
         End If
         psi.RedirectStandardOutput = j.RedirectOutput
         psi.RedirectStandardError = j.RedirectOutput
-        Dim impModal As VisualCronAPI.ImpersonationClass = Nothing
+        Dim impersonation As VisualCronAPI.ImpersonationClass = Nothing
         If j.UseCredentials Then
             ' Windows: LogonUser as the job's user (its profile loaded when LogonType is WithProfile).
-            impModal = New VisualCronAPI.ImpersonationClass
-            impModal.Impersonate(ByteText(j.UserName), ByteText(j.PassWord), j.Domain, True, j.LogonType = JobAPI.LogonTypes.WithProfile, False)
+            impersonation = New VisualCronAPI.ImpersonationClass
+            impersonation.Impersonate(ByteText(j.UserName), ByteText(j.PassWord), j.Domain, True, j.LogonType = JobAPI.LogonTypes.WithProfile, False)
         End If
         stpWatch = Stopwatch.StartNew
         Try
             ExecuteProcess = Process.Start(psi)
         Finally
-            If impModal IsNot Nothing Then
-                impModal.UndoImpersonation()
+            If impersonation IsNot Nothing Then
+                impersonation.UndoImpersonation()
             End If
         End Try
         LogAPI.Log(LogAPI.EventType.Info, "Started process: " & j.CmdLine & " " & j.Arguments, j.Id)
@@ -452,7 +452,7 @@ Partial Public Class ProcessTaskCopyFilesClass
     Private TaskTimer As System.Threading.Timer
     Private TimeOutCallBack As System.Threading.TimerCallback
     Private _timeout As System.TimeSpan
-    Private impModal As ImpersonationClass
+    Private impersonation As ImpersonationClass
     Private CurrentFile As String
     Private stpWatch As System.Diagnostics.Stopwatch
     Private OutputLog As System.Text.StringBuilder
