@@ -142,8 +142,8 @@ Partial Module Main
     ''' Only logs the exception and its inner exception.
     ''' </summary>
     Public Sub ThreadException(ByVal sender As [Object], ByVal e As UnhandledExceptionEventArgs)
-        Dim exoc As Exception = CType(e.ExceptionObject, Exception)
-        LogAPI.Log(LogAPI.EventType.Err, "Global threadexception: " & exoc.ToString & ", source: " & exoc.Source.ToString & ", inner exception: " & If(exoc.InnerException Is Nothing, "", exoc.InnerException.ToString) & ", sender: " & sender.GetType.ToString, Nothing)
+        Dim ex As Exception = CType(e.ExceptionObject, Exception)
+        LogAPI.Log(LogAPI.EventType.Err, "Global threadexception: " & ex.ToString & ", source: " & ex.Source.ToString & ", inner exception: " & If(ex.InnerException Is Nothing, "", ex.InnerException.ToString) & ", sender: " & sender.GetType.ToString, Nothing)
     End Sub
 
     Public Sub Startup()
