@@ -253,17 +253,16 @@ Partial Module Main
     End Sub
 
     Private Sub AddStatusCodes()
-        ' STATUS order decides meaning: 0 is inactive, 1 is active and 2 is executing, whatever
-        ' the variable names.
-        Dim s1 As New StatusCodeClass
-        Dim s2 As New StatusCodeClass
-        Dim s3 As New StatusCodeClass
-        s1.Status = B.GetWord("STS_INACTIVE", 65535)
-        STATUS(0) = s1
-        s3.Status = B.GetWord("STS_ACTIVE", 65535)
-        STATUS(1) = s3
-        s2.Status = B.GetWord("STS_EXECUTING", 65535)
-        STATUS(2) = s2
+        ' STATUS order decides meaning: 0 is inactive, 1 is active and 2 is executing.
+        Dim inactive As New StatusCodeClass
+        Dim executing As New StatusCodeClass
+        Dim active As New StatusCodeClass
+        inactive.Status = B.GetWord("STS_INACTIVE", 65535)
+        STATUS(0) = inactive
+        active.Status = B.GetWord("STS_ACTIVE", 65535)
+        STATUS(1) = active
+        executing.Status = B.GetWord("STS_EXECUTING", 65535)
+        STATUS(2) = executing
     End Sub
 
 End Module
