@@ -25,7 +25,7 @@ Public Class ServiceTests
         Try
             Assert.True(File.Exists(JobsFile))
             Assert.Contains("0 job(s) were loaded", LogSince(from))
-            Assert.Equal("N/A", Main.B.GetWord("LBL_NOTAVAILABLE"))
+            Assert.Equal("N/A", Main.Translation.GetWord("LBL_NOTAVAILABLE"))
             Assert.Equal("January", Main.MONTHS(0).Name)
             Assert.Equal("Monday", Main.DAYS(0).Name)
             Assert.Equal("Active", Main.STATUS(1).Status)
@@ -120,7 +120,7 @@ Public Class ServiceTests
         Dim port As Integer = CleanFolder()
         Dim from As Integer = LogCount()
         Dim h As New Host
-        Main.B = New VisualCronAPI.Babel.Functions
+        Main.Translation = New VisualCronAPI.Babel.Functions
         h.StartAsHost()
         Assert.True(WaitFor(Function() LogSince(from).Contains("Server listening on 127.0.0.1:" & port), 30), LogSince(from))
         h.StopAsHost()

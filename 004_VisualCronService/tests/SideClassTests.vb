@@ -13,7 +13,7 @@ Public Class SideClassTests
 
     ' Runs the service's start (no socket server) and stops its threads again; returns the new log lines.
     Private Shared Function RunStartup() As String
-        Main.B = New VisualCronAPI.Babel.Functions
+        Main.Translation = New VisualCronAPI.Babel.Functions
         JobAPI.Jobs.Clear()
         SettingsAPI.NetworkCredentials.Clear()
         Dim from As Integer = LogAPI.ArrLog.Count

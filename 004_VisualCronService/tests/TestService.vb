@@ -45,7 +45,7 @@ Public Module TestService
     ''' in a new process (Babel can't load the same words twice); the caller stops it.
     ''' </summary>
     Public Function StartedService(Optional ByVal seconds As Integer = 15) As Thread
-        Main.B = New VisualCronAPI.Babel.Functions
+        Main.Translation = New VisualCronAPI.Babel.Functions
         Dim from As Integer = LogCount()
         Dim t As New Thread(AddressOf Main.StartService)
         t.IsBackground = True

@@ -25,11 +25,11 @@ Namespace Reminders
 #Region "Events"
 
         Private Sub ReminderForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-            Me.Text = VisualCronService.Main.B.GetWord("LBL_NOTIFICATIONPOPUP", 65535)
+            Me.Text = VisualCronService.Main.Translation.GetWord("LBL_NOTIFICATIONPOPUP", 65535)
             ' Stamped with the load time, formatted for the user's current culture.
-            Me.lblDateTime.Text = VisualCronService.Main.B.GetWord("LBL_DATETIME", 65535) + ": " + DateTime.Now.ToString(CultureInfo.CurrentCulture)
+            Me.lblDateTime.Text = VisualCronService.Main.Translation.GetWord("LBL_DATETIME", 65535) + ": " + DateTime.Now.ToString(CultureInfo.CurrentCulture)
             ' reminderJob must be set before the form loads, or this line throws.
-            Me.lblJobName.Text = VisualCronService.Main.B.GetWord("LBL_JOBNAME", 65535) + ": " + Me.reminderJob.Name
+            Me.lblJobName.Text = VisualCronService.Main.Translation.GetWord("LBL_JOBNAME", 65535) + ": " + Me.reminderJob.Name
             Me.txtReminderMessage.Text = reminderMessage
 
             ' reminderNotification must also be set before the form loads.

@@ -948,7 +948,7 @@ Namespace VisualCronService
         ' (year 1, midnight) itself rather than its text. When they match, the
         ' not-available text is returned instead of a date.
         If DateCreated = Date.MinValue Then
-            strDate = Main.B.GetWord("LBL_NOTAVAILABLE", 65535)
+            strDate = Main.Translation.GetWord("LBL_NOTAVAILABLE", 65535)
         Else
             ' Any other value is formatted with CStr, so the text follows the current culture.
             strDate = CStr(DateCreated)
@@ -960,7 +960,7 @@ Namespace VisualCronService
         ' Same test as in GetCreatedDate, applied to the last run time, so a job that has never
         ' run shows the not-available text.
         If DateLastExecution = Date.MinValue Then
-            strDate = Main.B.GetWord("LBL_NOTAVAILABLE", 65535)
+            strDate = Main.Translation.GetWord("LBL_NOTAVAILABLE", 65535)
         Else
             strDate = CStr(DateLastExecution)
         End If
@@ -971,7 +971,7 @@ Namespace VisualCronService
         ' A count of 0 shows the not-available text rather than "0", so a job with no runs is not
         ' shown as having a count.
         If NoExecutes = 0 Then
-            strNoExecutes = Main.B.GetWord("LBL_NOTAVAILABLE", 65535)
+            strNoExecutes = Main.Translation.GetWord("LBL_NOTAVAILABLE", 65535)
         Else
             strNoExecutes = NoExecutes.ToString
         End If
@@ -982,11 +982,11 @@ Namespace VisualCronService
         ' The test uses the rounded property, not the raw field. For example, a run of 0.004
         ' seconds rounds to 0 and shows as not available, just like a job that never ran.
         If ExecutionTime = 0 Then
-            strTime = Main.B.GetWord("LBL_NOTAVAILABLE", 65535)
+            strTime = Main.Translation.GetWord("LBL_NOTAVAILABLE", 65535)
         Else
             ' Gives the rounded number, a space, and then the short seconds text. ToString uses
             ' the current culture's decimal separator, for example 1.23 or 1,23.
-            strTime = ExecutionTime.ToString + " " + Main.B.GetWord("DTE_SECONDS_SHORT", 65535)
+            strTime = ExecutionTime.ToString + " " + Main.Translation.GetWord("DTE_SECONDS_SHORT", 65535)
         End If
         Return strTime
     End Function

@@ -5,7 +5,7 @@ Namespace VisualCronService
 Partial Module Main
     Public Delegate Sub StartupDelegate()
 
-    Public B As New Babel.Functions
+    Public Translation As New Babel.Functions
     Public TimePutter As New clsTimePutter()
     Public ThreadTimePicker As Thread
     Public ThreadTimePutter As Thread
@@ -47,94 +47,94 @@ Partial Module Main
     Public Sub InitDays()
         Dim d As New DayClass
         d.Id = 1
-        d.Name = B.GetWord("DTE_MONDAY", 65535)
+        d.Name = Translation.GetWord("DTE_MONDAY", 65535)
         DAYS(0) = d
         Dim d2 As New DayClass
         d2.Id = 2
-        d2.Name = B.GetWord("DTE_TUESDAY", 65535)
+        d2.Name = Translation.GetWord("DTE_TUESDAY", 65535)
         DAYS(1) = d2
         Dim d3 As New DayClass
         d3.Id = 3
-        d3.Name = B.GetWord("DTE_WEDNESDAY", 65535)
+        d3.Name = Translation.GetWord("DTE_WEDNESDAY", 65535)
         DAYS(2) = d3
         Dim d4 As New DayClass
         d4.Id = 4
-        d4.Name = B.GetWord("DTE_THURSDAY", 65535)
+        d4.Name = Translation.GetWord("DTE_THURSDAY", 65535)
         DAYS(3) = d4
         Dim d5 As New DayClass
         d5.Id = 5
-        d5.Name = B.GetWord("DTE_FRIDAY", 65535)
+        d5.Name = Translation.GetWord("DTE_FRIDAY", 65535)
         DAYS(4) = d5
         Dim d6 As New DayClass
         d6.Id = 6
-        d6.Name = B.GetWord("DTE_SATURDAY", 65535)
+        d6.Name = Translation.GetWord("DTE_SATURDAY", 65535)
         DAYS(5) = d6
         Dim d0 As New DayClass
         d0.Id = 0
-        d0.Name = B.GetWord("DTE_SUNDAY", 65535)
+        d0.Name = Translation.GetWord("DTE_SUNDAY", 65535)
         DAYS(6) = d0
     End Sub
 
     Public Sub InitMonths()
         Dim m1 As New MonthClass
         m1.Id = 1
-        m1.Name = B.GetWord("DTE_JANUARY", 65535)
-        m1.ShortName = B.GetWord("DTE_JANUARY_SHORT", 65535)
+        m1.Name = Translation.GetWord("DTE_JANUARY", 65535)
+        m1.ShortName = Translation.GetWord("DTE_JANUARY_SHORT", 65535)
         MONTHS(0) = m1
         Dim m2 As New MonthClass
         m2.Id = 2
-        m2.Name = B.GetWord("DTE_FEBRUARY", 65535)
-        m2.ShortName = B.GetWord("DTE_FEBRUARY_SHORT", 65535)
+        m2.Name = Translation.GetWord("DTE_FEBRUARY", 65535)
+        m2.ShortName = Translation.GetWord("DTE_FEBRUARY_SHORT", 65535)
         MONTHS(1) = m2
         Dim m3 As New MonthClass
         m3.Id = 3
-        m3.Name = B.GetWord("DTE_MARS", 65535)
-        m3.ShortName = B.GetWord("DTE_MARS_SHORT", 65535)
+        m3.Name = Translation.GetWord("DTE_MARS", 65535)
+        m3.ShortName = Translation.GetWord("DTE_MARS_SHORT", 65535)
         MONTHS(2) = m3
         Dim m4 As New MonthClass
         m4.Id = 4
-        m4.Name = B.GetWord("DTE_APRIL", 65535)
-        m4.ShortName = B.GetWord("DTE_APRIL_SHORT", 65535)
+        m4.Name = Translation.GetWord("DTE_APRIL", 65535)
+        m4.ShortName = Translation.GetWord("DTE_APRIL_SHORT", 65535)
         MONTHS(3) = m4
         Dim m5 As New MonthClass
         m5.Id = 5
-        m5.Name = B.GetWord("DTE_MAY", 65535)
-        m5.ShortName = B.GetWord("DTE_MAY_SHORT", 65535)
+        m5.Name = Translation.GetWord("DTE_MAY", 65535)
+        m5.ShortName = Translation.GetWord("DTE_MAY_SHORT", 65535)
         MONTHS(4) = m5
         Dim m6 As New MonthClass
         m6.Id = 6
-        m6.Name = B.GetWord("DTE_JUNE", 65535)
-        m6.ShortName = B.GetWord("DTE_JUNE_SHORT", 65535)
+        m6.Name = Translation.GetWord("DTE_JUNE", 65535)
+        m6.ShortName = Translation.GetWord("DTE_JUNE_SHORT", 65535)
         MONTHS(5) = m6
         Dim m7 As New MonthClass
         m7.Id = 7
-        m7.Name = B.GetWord("DTE_JULY", 65535)
-        m7.ShortName = B.GetWord("DTE_JULY_SHORT", 65535)
+        m7.Name = Translation.GetWord("DTE_JULY", 65535)
+        m7.ShortName = Translation.GetWord("DTE_JULY_SHORT", 65535)
         MONTHS(6) = m7
         Dim m8 As New MonthClass
         m8.Id = 8
-        m8.Name = B.GetWord("DTE_AUGUST", 65535)
-        m8.ShortName = B.GetWord("DTE_AUGUST_SHORT", 65535)
+        m8.Name = Translation.GetWord("DTE_AUGUST", 65535)
+        m8.ShortName = Translation.GetWord("DTE_AUGUST_SHORT", 65535)
         MONTHS(7) = m8
         Dim m9 As New MonthClass
         m9.Id = 9
-        m9.Name = B.GetWord("DTE_SEPTEMBER", 65535)
-        m9.ShortName = B.GetWord("DTE_SEPTEMBER_SHORT", 65535)
+        m9.Name = Translation.GetWord("DTE_SEPTEMBER", 65535)
+        m9.ShortName = Translation.GetWord("DTE_SEPTEMBER_SHORT", 65535)
         MONTHS(8) = m9
         Dim m10 As New MonthClass
         m10.Id = 10
-        m10.Name = B.GetWord("DTE_OCTOBER", 65535)
-        m10.ShortName = B.GetWord("DTE_OCTOBER_SHORT", 65535)
+        m10.Name = Translation.GetWord("DTE_OCTOBER", 65535)
+        m10.ShortName = Translation.GetWord("DTE_OCTOBER_SHORT", 65535)
         MONTHS(9) = m10
         Dim m11 As New MonthClass
         m11.Id = 11
-        m11.Name = B.GetWord("DTE_NOVEMBER", 65535)
-        m11.ShortName = B.GetWord("DTE_NOVEMBER_SHORT", 65535)
+        m11.Name = Translation.GetWord("DTE_NOVEMBER", 65535)
+        m11.ShortName = Translation.GetWord("DTE_NOVEMBER_SHORT", 65535)
         MONTHS(10) = m11
         Dim m12 As New MonthClass
         m12.Id = 12
-        m12.Name = B.GetWord("DTE_DECEMBER", 65535)
-        m12.ShortName = B.GetWord("DTE_DECEMBER_SHORT", 65535)
+        m12.Name = Translation.GetWord("DTE_DECEMBER", 65535)
+        m12.ShortName = Translation.GetWord("DTE_DECEMBER_SHORT", 65535)
         MONTHS(11) = m12
     End Sub 'InitMonths
 
@@ -177,8 +177,8 @@ Partial Module Main
 
         ' A language load failure is only logged, and startup continues.
         Try
-            B.StartupPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c) & IO.Path.DirectorySeparatorChar
-            p = B.LoadProject("vc_lang.xml")
+            Translation.StartupPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c) & IO.Path.DirectorySeparatorChar
+            p = Translation.LoadProject("vc_lang.xml")
         Catch ex As Exception
             LogAPI.Log(LogAPI.EventType.Err, "Could not load language project file: " & ex.ToString, Nothing)
         End Try
@@ -186,7 +186,7 @@ Partial Module Main
         LogAPI.Log(LogAPI.EventType.Debug, "Loading language", Nothing)
 
         Try
-            B.LoadLanguages(SettingsAPI.ServerLanguageId)
+            Translation.LoadLanguages(SettingsAPI.ServerLanguageId)
         Catch ex As Exception
             LogAPI.Log(LogAPI.EventType.Err, "Could not load languagefile: " & ex.ToString, Nothing)
         End Try
@@ -257,11 +257,11 @@ Partial Module Main
         Dim inactive As New StatusCodeClass
         Dim executing As New StatusCodeClass
         Dim active As New StatusCodeClass
-        inactive.Status = B.GetWord("STS_INACTIVE", 65535)
+        inactive.Status = Translation.GetWord("STS_INACTIVE", 65535)
         STATUS(0) = inactive
-        active.Status = B.GetWord("STS_ACTIVE", 65535)
+        active.Status = Translation.GetWord("STS_ACTIVE", 65535)
         STATUS(1) = active
-        executing.Status = B.GetWord("STS_EXECUTING", 65535)
+        executing.Status = Translation.GetWord("STS_EXECUTING", 65535)
         STATUS(2) = executing
     End Sub
 
