@@ -26,9 +26,9 @@ Friend Class TaskRunner
     'Constructor
     Public Sub New(ByVal server As VisualCronAPI.Server, _
     ByVal job As JobClass, _
-    ByVal task As TaskClass, ByVal trid As String)
+    ByVal task As TaskClass, ByVal triggerId As String)
         Me.Server = server
-        Me.TriggerId = trid
+        Me.TriggerId = triggerId
     End Sub
 
     ''' <summary>

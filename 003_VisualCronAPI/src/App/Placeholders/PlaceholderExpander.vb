@@ -14,11 +14,11 @@ Namespace App.Placeholders
 		Friend _taskRunId As String = String.Empty
 		Private _variableRegex As Regex
 		Private _functionCallRegex As Regex
-		Public Sub New(ByVal s As VisualCronAPI.Server, ByVal j As JobClass, ByVal t As TaskClass, ByVal trid As String)
+		Public Sub New(ByVal s As VisualCronAPI.Server, ByVal j As JobClass, ByVal t As TaskClass, ByVal taskRunId As String)
 			Me._server = s
 			Me._job = j
 			Me._task = t
-			Me._taskRunId = trid
+			Me._taskRunId = taskRunId
 			Me._variableRegex = New Regex(StringDecoder.v(""))
 			Me._functionCallRegex = New Regex(StringDecoder.v(""))
 		End Sub
