@@ -309,14 +309,14 @@ Module NextExecutionTime
                 Return False
             End If
         Else
-            Dim i2 As Integer
+            Dim weekdayIndex As Integer
             ' DayOfWeek gives Sunday as 0, so Sunday moves to the end and Wednesday (3) maps to 2.
             If d.DayOfWeek = DayOfWeek.Sunday Then
-                i2 = 6
+                weekdayIndex = 6
             Else
-                i2 = d.DayOfWeek - 1
+                weekdayIndex = d.DayOfWeek - 1
             End If
-            If j.Days(i2) = True Then
+            If j.Days(weekdayIndex) = True Then
                 Return True
             Else
                 Return False
