@@ -9,7 +9,7 @@ Module NextExecutionTime
     Public Function CalcNextExecution(dteStarted As Date, ByRef j As Job) As Date
         Dim dteCurrent As Date = dteStarted
         Dim dteRealTime As Date = dteStarted
-        Dim blnTrig As Boolean
+        Dim restarted As Boolean
         LogAPI.Log(LogAPI.EventType.Debug, "Calculating next execution for job: " & j.Name, j.Id)
         ' Starting one second later keeps a job due exactly at dteStarted from being picked again.
         ' dteRealTime stays fixed and tells whether a unit is still the current one.
@@ -61,13 +61,13 @@ Module NextExecutionTime
 
             'Begin year
             If YearOK(dteCurrent, j) = False Then
-                ' blnTrig is never reset, so the whole search allows only one of these restarts; a
+                ' restarted is never reset, so the whole search allows only one of these restarts; a
                 ' second one gives up.
-                If blnTrig = True Then
+                If restarted = True Then
                     'Error
                     Return Date.MinValue
                 End If
-                blnTrig = True
+                restarted = True
                 dteCurrent = dteCurrent.AddYears(1)
                 dteCurrent = New Date(dteCurrent.Year, 1, 1, 0, 0, 0)
                 GoTo 1
@@ -109,11 +109,11 @@ Module NextExecutionTime
             ' Stepping days can cross into a month or year the pattern rejects. In that case the
             ' search restarts from the first of the next month.
             If YearOK(dteCurrent, j) = False Or MonthOK(dteCurrent, j) = False Then
-                If blnTrig = True Then
+                If restarted = True Then
                     'Error
                     Return Date.MinValue
                 End If
-                blnTrig = True
+                restarted = True
                 dteCurrent = dteCurrent.AddMonths(1)
                 dteCurrent = New Date(dteCurrent.Year, dteCurrent.Month, 1, 0, 0, 0)
                 GoTo 1
@@ -152,11 +152,11 @@ Module NextExecutionTime
                 End While
             End If
             If YearOK(dteCurrent, j) = False Or MonthOK(dteCurrent, j) = False Or DayOK(dteCurrent, j) = False Then
-                If blnTrig = True Then
+                If restarted = True Then
                     'Error
                     Return Date.MinValue
                 End If
-                blnTrig = True
+                restarted = True
                 dteCurrent = dteCurrent.AddDays(1)
                 dteCurrent = New Date(dteCurrent.Year, dteCurrent.Month, dteCurrent.Day, 1, 0, 0)
                 GoTo 1
@@ -194,11 +194,11 @@ Module NextExecutionTime
                 End While
             End If
             If YearOK(dteCurrent, j) = False Or MonthOK(dteCurrent, j) = False Or DayOK(dteCurrent, j) = False Or HourOK(dteCurrent, j) = False Then
-                If blnTrig = True Then
+                If restarted = True Then
                     'Error
                     Return Date.MinValue
                 End If
-                blnTrig = True
+                restarted = True
                 dteCurrent = dteCurrent.AddHours(1)
                 dteCurrent = New Date(dteCurrent.Year, dteCurrent.Month, dteCurrent.Day, dteCurrent.Hour, 0, 0)
                 GoTo 1
@@ -238,11 +238,11 @@ Module NextExecutionTime
                 End While
             End If
             If YearOK(dteCurrent, j) = False Or MonthOK(dteCurrent, j) = False Or DayOK(dteCurrent, j) = False Or HourOK(dteCurrent, j) = False Or MinuteOK(dteCurrent, j) = False Then
-                If blnTrig = True Then
+                If restarted = True Then
                     'Error
                     Return Date.MinValue
                 End If
-                blnTrig = True
+                restarted = True
                 dteCurrent = dteCurrent.AddMinutes(1)
                 dteCurrent = New Date(dteCurrent.Year, dteCurrent.Month, dteCurrent.Day, dteCurrent.Hour, dteCurrent.Minute, 0)
                 GoTo 1
