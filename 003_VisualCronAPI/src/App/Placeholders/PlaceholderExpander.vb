@@ -49,16 +49,14 @@ Namespace App.Placeholders
 		End Function
 
 		Private Function ExtractVariableName(ByVal c As String) As String
-			Dim i As String = c
-			Dim start As Integer = i.IndexOf(StringDecoder.v("KAA="))
+			Dim start As Integer = c.IndexOf(StringDecoder.v("KAA="))
 			Return c.Substring(start + 1, c.Length - start - 3)
 		End Function
 
 		Private Function SplitFunctionArguments(ByVal c As String) As String()
 			Dim separator As String = StringDecoder.v("LAA=")
-			Dim r As String = c
 
-			If r.Contains(StringDecoder.v("fAA=")) Then
+			If c.Contains(StringDecoder.v("fAA=")) Then
 				separator = StringDecoder.v("fAA=")
 			End If
 
