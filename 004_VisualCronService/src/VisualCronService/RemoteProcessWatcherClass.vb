@@ -91,11 +91,11 @@ Retry:
     ''' loop there.
     ''' </summary>
     Private Sub watcher_EventArrived(ByVal sender As Object, ByVal e As System.Management.EventArrivedEventArgs)
-        Dim I As System.Management.ManagementBaseObject = e.NewEvent
+        Dim stopEvent As System.Management.ManagementBaseObject = e.NewEvent
         Console.WriteLine("ExitedCODE" & reResult.ProcessId.ToString)
 
-        reResult.ExitCode = BitConverter.ToInt32(BitConverter.GetBytes(CUInt(I.Item("ExitStatus"))), 0)
-        reResult.SessionId = CInt(I.Item("SessionID"))
+        reResult.ExitCode = BitConverter.ToInt32(BitConverter.GetBytes(CUInt(stopEvent.Item("ExitStatus"))), 0)
+        reResult.SessionId = CInt(stopEvent.Item("SessionID"))
         EventReceived = True
     End Sub
 
