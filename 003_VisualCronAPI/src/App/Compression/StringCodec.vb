@@ -40,24 +40,20 @@ Namespace App.Compression
         End Function
 
         Public Shared Function Compress(ByVal c As Byte()) As Byte()
-            Dim memoryStream As Stream = New MemoryStream()
-            Dim buffer As Byte() = c
-            Dim flag As Boolean = True
+            Dim memoryStream As New MemoryStream()
             ' The True flag leaves memoryStream open, so ToArray can still read it after zipStream
             ' is closed.
-            Dim zipStream As Stream = New GZipStream(memoryStream, CompressionMode.Compress, flag)
-            zipStream.Write(buffer, 0, c.Length)
+            Dim zipStream As Stream = New GZipStream(memoryStream, CompressionMode.Compress, True)
+            zipStream.Write(c, 0, c.Length)
             ' GZip writes its final block and footer only on close, so Close must come before
             ' ToArray.
             zipStream.Close()
-            Return DirectCast(memoryStream, MemoryStream).ToArray()
+            Return memoryStream.ToArray()
         End Function
 
         Public Shared Function Decompress(ByVal c As Byte()) As Byte()
-            Dim memoryStream As Stream = New MemoryStream()
-            Dim stream As Stream = New MemoryStream(c)
-            Dim flag As Boolean = True
-            Dim zipStream As Stream = New GZipStream(stream, CompressionMode.Decompress, flag)
+            Dim memoryStream As New MemoryStream()
+            Dim zipStream As Stream = New GZipStream(New MemoryStream(c), CompressionMode.Decompress, True)
             ' The upper bound is 4096, so the buffer holds 4097 bytes.
             Dim buffer As Byte() = New Byte(4096) {}
 
@@ -69,7 +65,7 @@ Namespace App.Compression
             End While
 
             zipStream.Close()
-            Return DirectCast(memoryStream, MemoryStream).ToArray()
+            Return memoryStream.ToArray()
         End Function
 
     End Class
