@@ -15,10 +15,10 @@ Namespace App.Compression
         ''' DecodeFromCompressedBase64 undoes these steps in reverse order.
         ''' </summary>
         Public Shared Function CompressToBase64(ByVal c As String) As String
-            Return Convert.ToBase64String(GetUnicodeBytes(c))
+            Return Convert.ToBase64String(CompressUnicode(c))
         End Function
 
-        Public Shared Function GetUnicodeBytes(ByVal c As String) As Byte()
+        Public Shared Function CompressUnicode(ByVal c As String) As Byte()
             Return Compress(Encoding.Unicode.GetBytes(c))
         End Function
 
