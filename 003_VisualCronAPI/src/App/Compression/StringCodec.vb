@@ -14,24 +14,24 @@ Namespace App.Compression
         ''' Output is Base64 of the GZip-compressed UTF-16 little-endian bytes.
         ''' DecodeFromCompressedBase64 undoes these steps in reverse order.
         ''' </summary>
-        Public Shared Function CompressToBase64(ByVal c As String) As String
-            Return Convert.ToBase64String(CompressUnicode(c))
+        Public Shared Function CompressToBase64(ByVal text As String) As String
+            Return Convert.ToBase64String(CompressUnicode(text))
         End Function
 
-        Public Shared Function CompressUnicode(ByVal c As String) As Byte()
-            Return Compress(Encoding.Unicode.GetBytes(c))
+        Public Shared Function CompressUnicode(ByVal text As String) As Byte()
+            Return Compress(Encoding.Unicode.GetBytes(text))
         End Function
 
-        Public Shared Function DecodeFromCompressedBase64(ByVal c As String) As String
+        Public Shared Function DecodeFromCompressedBase64(ByVal text As String) As String
             Dim result As String = String.Empty
 
             ' Empty input goes to the exception handler before any decoding is tried.
-            If c = String.Empty Then
+            If text = String.Empty Then
                 ExceptionHandler.RaiseException(New ArgumentNullException(StringDecoder.v("cwB0AHIAaQBuAGcAVABvAEQAZQBjAG8AbQBwAHIAZQBzAHMA"), StringDecoder.v("WQBvAHUAIAB0AHIAaQBlAGQAIAB0AG8AIAB1AHMAZQAgAGEAbgAgAGUAbQBwAHQAeQAgAHMAdAByAGkAbgBnAA==")))
             End If
 
             Try
-                result = Encoding.Unicode.GetString(Decompress(Convert.FromBase64String(c.Trim)))
+                result = Encoding.Unicode.GetString(Decompress(Convert.FromBase64String(text.Trim)))
             Catch ex As NullReferenceException
                 Return ex.Message
             End Try
@@ -39,21 +39,21 @@ Namespace App.Compression
             Return result
         End Function
 
-        Public Shared Function Compress(ByVal c As Byte()) As Byte()
+        Public Shared Function Compress(ByVal bytes As Byte()) As Byte()
             Dim memoryStream As New MemoryStream()
             ' The True flag leaves memoryStream open, so ToArray can still read it after zipStream
             ' is closed.
             Dim zipStream As Stream = New GZipStream(memoryStream, CompressionMode.Compress, True)
-            zipStream.Write(c, 0, c.Length)
+            zipStream.Write(bytes, 0, bytes.Length)
             ' GZip writes its final block and footer only on close, so Close must come before
             ' ToArray.
             zipStream.Close()
             Return memoryStream.ToArray()
         End Function
 
-        Public Shared Function Decompress(ByVal c As Byte()) As Byte()
+        Public Shared Function Decompress(ByVal bytes As Byte()) As Byte()
             Dim memoryStream As New MemoryStream()
-            Dim zipStream As Stream = New GZipStream(New MemoryStream(c), CompressionMode.Decompress, True)
+            Dim zipStream As Stream = New GZipStream(New MemoryStream(bytes), CompressionMode.Decompress, True)
             ' The upper bound is 4096, so the buffer holds 4097 bytes.
             Dim buffer As Byte() = New Byte(4096) {}
 
