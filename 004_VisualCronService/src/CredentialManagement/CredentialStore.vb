@@ -28,16 +28,16 @@ Namespace CredentialManagement
                 Reader = New System.IO.StreamReader(PathT, New System.Text.UTF8Encoding())
                 ' Only the array type matters here, since it tells the serializer to read a list
                 ' of credentials; Deserialize replaces this one-element array.
-                Dim urls(0) As VisualCron.NetworkCredentialClass
+                Dim loaded(0) As VisualCron.NetworkCredentialClass
                 ' The serializer type must stay the same array type that SaveCredentialsFile
                 ' writes, or the saved file will not load back.
-                xmlSerializer = New System.Xml.Serialization.XmlSerializer(urls.GetType)
+                xmlSerializer = New System.Xml.Serialization.XmlSerializer(loaded.GetType)
                 Try
                     'Deserialize
-                    urls = xmlSerializer.Deserialize(Reader)
+                    loaded = xmlSerializer.Deserialize(Reader)
                     Reader.Close()
                     'Loop credentials
-                    For Each e In urls
+                    For Each e In loaded
                         'Add credential
                         SaveCredential(e, OverwriteEnabledValues, Nothing, String.Empty)
                     Next
