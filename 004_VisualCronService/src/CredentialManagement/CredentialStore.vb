@@ -197,13 +197,13 @@ Namespace CredentialManagement
             'Log event
             VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Info, "Saving Credentials", Nothing)
             'Initialize
-            Dim Schedules((Credentials.Count - 1)) As VisualCron.NetworkCredentialClass
+            Dim stored((Credentials.Count - 1)) As VisualCron.NetworkCredentialClass
             ' The array is sized from Count and filled in the dictionary's order. With 3
-            ' credentials it is Schedules(2), filled at 0, 1 and 2. With none, Count - 1 is -1,
+            ' credentials it is stored(2), filled at 0, 1 and 2. With none, Count - 1 is -1,
             ' which gives an empty array.
             Dim i As Integer = 0
             For Each e As VisualCron.NetworkCredentialClass In Credentials.Values
-                Schedules(i) = e
+                stored(i) = e
                 i += 1
             Next
 
@@ -215,10 +215,10 @@ Namespace CredentialManagement
 
             'Set writer and serializer
             Writer = New System.Xml.XmlTextWriter(path2, New System.Text.UTF8Encoding())
-            xmlSerializer = New System.Xml.Serialization.XmlSerializer(Schedules.GetType)
+            xmlSerializer = New System.Xml.Serialization.XmlSerializer(stored.GetType)
             'Serialize 
             Try
-                xmlSerializer.Serialize(Writer, Schedules)
+                xmlSerializer.Serialize(Writer, stored)
             Catch ex As Exception
                 ' The error is logged, not rethrown, so callers cannot tell that the save failed.
                 VisualCronService.LogAPI.Log(VisualCronService.LogAPI.EventType.Err, "Error saving network credentials: " & ex.ToString, Nothing)
