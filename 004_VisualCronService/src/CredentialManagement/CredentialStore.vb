@@ -207,14 +207,13 @@ Namespace CredentialManagement
                 i += 1
             Next
 
-            Dim path2 As String = PathT
             ' XmlTextWriter creates the file, or empties an existing one, before anything is
             ' written.
             Dim Writer As System.Xml.XmlTextWriter
             Dim xmlSerializer As System.Xml.Serialization.XmlSerializer
 
             'Set writer and serializer
-            Writer = New System.Xml.XmlTextWriter(path2, New System.Text.UTF8Encoding())
+            Writer = New System.Xml.XmlTextWriter(PathT, New System.Text.UTF8Encoding())
             xmlSerializer = New System.Xml.Serialization.XmlSerializer(stored.GetType)
             'Serialize 
             Try
