@@ -58,18 +58,18 @@ Namespace VisualCronAPI
         Friend Sub AddOrUpdateException(ByVal c As VisualCron.TimeExceptionClass)
             Try
                 'Get collection
-                Dim ttec = GetCollections().Item(c.CollectionId)
-                If DoTimeExceptionExist(ttec, c) Then
+                Dim collection = GetCollections().Item(c.CollectionId)
+                If DoTimeExceptionExist(collection, c) Then
                     'Look for same
-                    Dim t = [Get](c.Id, ttec.Id)
+                    Dim t = [Get](c.Id, collection.Id)
                     If Not t Is Nothing Then
                         SyncLock (_syncRoot)
-                            GetCollections()(ttec.Id).TimeExceptions(ttec.TimeExceptions.IndexOf(t)) = c
+                            GetCollections()(collection.Id).TimeExceptions(collection.TimeExceptions.IndexOf(t)) = c
                         End SyncLock
                     End If
                     RaiseEvent EventOnTimeExceptionUpdated(c)
                 Else
-                    GetCollections()(ttec.Id).TimeExceptions.Add(c)
+                    GetCollections()(collection.Id).TimeExceptions.Add(c)
                     RaiseEvent EventOnTimeExceptionAdded(c)
                 End If
             Catch ex As Exception
@@ -152,12 +152,12 @@ Namespace VisualCronAPI
             Dim t As VisualCron.TimeExceptionClass = Nothing
             Dim found As Boolean = False
             Try
-                Dim ttecc As VisualCron.TimeExceptionCollectionClass = GetCollections()(teccId)
-                For i As Integer = 0 To ttecc.TimeExceptions.Count - 1
-                    t = ttecc.TimeExceptions.Item(i)
+                Dim collection As VisualCron.TimeExceptionCollectionClass = GetCollections()(teccId)
+                For i As Integer = 0 To collection.TimeExceptions.Count - 1
+                    t = collection.TimeExceptions.Item(i)
                     If t.Id = id Then
                         SyncLock (_syncRoot)
-                            ttecc.TimeExceptions.Remove(t)
+                            collection.TimeExceptions.Remove(t)
                         End SyncLock
                         found = True
                         Exit For
