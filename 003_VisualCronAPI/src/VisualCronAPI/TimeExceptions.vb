@@ -214,8 +214,7 @@ Namespace VisualCronAPI
                 If GetCollections().ContainsKey(timeExceptionCollectionId) Then
                     Return GetCollections()(timeExceptionCollectionId)
                 Else
-                    Dim icce As New TimeExceptionCollectionNotFoundException(timeExceptionCollectionId)
-                    ExceptionHandler.RaiseException(icce)
+                    ExceptionHandler.RaiseException(New TimeExceptionCollectionNotFoundException(timeExceptionCollectionId))
                 End If
             End If
             Return Nothing
