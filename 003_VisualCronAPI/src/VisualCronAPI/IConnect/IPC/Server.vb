@@ -43,11 +43,8 @@ Namespace VisualCronAPI.IConnect.IPC
             Return False
         End Function
         Private Sub EnvelopeHandler_On_Envelope(ByVal env As Envelope)
-            Dim envClient As Client = Nothing
             If Clients.ContainsKey(env.Sender.Id) = False Then
-                envClient = AddClient(env.Sender)
-            Else
-                envClient = Clients(env.Sender.Id)
+                AddClient(env.Sender)
             End If
             RaiseEvent EventOnNewServerMessage(env.Sender, env.Message)
         End Sub
