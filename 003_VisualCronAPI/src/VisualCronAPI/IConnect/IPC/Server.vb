@@ -52,7 +52,7 @@ Namespace VisualCronAPI.IConnect.IPC
             If ServerChannel IsNot Nothing Then
                 ChannelServices.UnregisterChannel(ServerChannel)
             End If
-            Me.DisconnectClient()
+            Me.DisconnectClients()
         End Sub
     End Class
 End Namespace

@@ -17,7 +17,7 @@ Namespace VisualCronAPI.IConnect.IPC
         End Sub
 
         ''' <summary>Disconnects every client that has called in, and forgets them.</summary>
-        Private Sub DisconnectClient()
+        Private Sub DisconnectClients()
             RemoveHandler Global.VisualCronAPI.IConnect.EnvelopeHandler.EnvelopeReceived, AddressOf EnvelopeHandler_On_Envelope
             For Each c As Client In New List(Of Client)(Clients.Values)
                 c.Disconnect()
