@@ -6,7 +6,7 @@ Namespace VisualCronAPI.Babel
 		Private _LanguageSystem As VisualCronAPI.Babel.Language = New VisualCronAPI.Babel.Language
 		Private _LanguageTemp As VisualCronAPI.Babel.Language = New VisualCronAPI.Babel.Language
 		Private Words_TagToWord As Hashtable = New Hashtable()
-		Private Words_WordToTag As Hashtable = New Hashtable()
+		Private BackupWords_TagToWord As Hashtable = New Hashtable()
 		Private encBabel As System.Text.Encoding
 		Private encDefault As System.Text.Encoding = System.Text.Encoding.Unicode
 		Private _LeftToRight As Boolean
@@ -226,7 +226,7 @@ Namespace VisualCronAPI.Babel
 				'**
 				For i As Integer = 0 To LanguageTemp.Words.Count - 1
 					w = CType(LanguageTemp.Words(i), VisualCronAPI.Babel.Word)
-					Words_WordToTag.Add(w.Tag, w)
+					BackupWords_TagToWord.Add(w.Tag, w)
 				Next
 
 				LanguageTemp.Words.Clear()
@@ -247,7 +247,7 @@ Namespace VisualCronAPI.Babel
 			word = CType(Words_TagToWord.Item(Tag), VisualCronAPI.Babel.Word)
 
 			If word Is Nothing Then
-				word = CType(Words_WordToTag.Item(Tag), VisualCronAPI.Babel.Word)
+				word = CType(BackupWords_TagToWord.Item(Tag), VisualCronAPI.Babel.Word)
 				bolTags = False
 			End If
 
