@@ -73,13 +73,9 @@ Namespace VisualCronAPI.Babel
 
 			Dim strPath As String = GetBasePath()
 
-			strPath = strPath.ToString
-
 			Dim sr As System.IO.StreamReader = New System.IO.StreamReader((strPath & StringDecoder.v("XABsAGEAbgBnAFwA") & strFileName))
 
-			Dim objData As VisualCronAPI.Babel.Project = CurrentProject
-
-			Dim s As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(objData.GetType())
+			Dim s As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(GetType(VisualCronAPI.Babel.Project))
 
 			Try
 				Me.CurrentProject = DirectCast(s.Deserialize(sr), VisualCronAPI.Babel.Project)
@@ -100,7 +96,7 @@ Namespace VisualCronAPI.Babel
 
 			'Read xml configuration file
 
-			Dim objLanguage As Babel.Lang = New Lang
+			Dim objLanguage As Babel.Lang
 
 			For i As Integer = 0 To CurrentProject.AvailLang.Count - 1
 				objLanguage = CType(CurrentProject.AvailLang(i), Babel.Lang)
@@ -123,13 +119,9 @@ Namespace VisualCronAPI.Babel
 
 			Dim strPath As String = GetBasePath()
 
-			strPath = strPath.ToString
-
 			Dim sr As System.IO.StreamReader = New System.IO.StreamReader((strPath & StringDecoder.v("XABsAGEAbgBnAFwA") & objLang.FileName))
 
-			Dim objData As VisualCronAPI.Babel.Language = LanguageSystem
-
-			Dim s As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(objData.GetType())
+			Dim s As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(GetType(VisualCronAPI.Babel.Language))
 
 			' If reading fails, the previous LanguageSystem stays in place with its words already
 			' cleared, and IsLeftToRight keeps its old value. A missing file throws before this
@@ -161,9 +153,7 @@ Namespace VisualCronAPI.Babel
 
 			Dim sr As System.IO.StreamReader = New System.IO.StreamReader((strPath & StringDecoder.v("XABsAGEAbgBnAFwA") & objLang.FileName))
 
-			Dim objData As VisualCronAPI.Babel.Language = LanguageSystem
-
-			Dim s As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(objData.GetType())
+			Dim s As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(GetType(VisualCronAPI.Babel.Language))
 
 			Try
 				Me.LanguageTemp = DirectCast(s.Deserialize(sr), VisualCronAPI.Babel.Language)
