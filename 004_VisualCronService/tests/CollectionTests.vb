@@ -40,7 +40,7 @@ Public Class CollectionTests
     End Sub
 
     Private Shared Function StoreFiles() As String()
-        Return {Base & "\jobs.xml", Base & "\settings\timeexceptions.xml", Field(GetType(PermissionsAPI), "NotificationFileSet"),
+        Return {Base & "\jobs.xml", Base & "\settings\timeexceptions.xml", Field(GetType(PermissionsAPI), "UsersFile"),
                 Field(GetType(ConditionsAPI), "ConditionsFile"), Field(GetType(NotificationsAPI), "NotificationFileSet"),
                 Field(GetType(CertificatesAPI), "CertificatesFile"), Field(GetType(PGPKeyRingsAPI), "KeyRingsFile")}
     End Function

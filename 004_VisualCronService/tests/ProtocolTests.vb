@@ -30,7 +30,7 @@ Public Class ProtocolTests
     End Sub
 
     Private Shared Function PermissionsAPI_UsersFile() As String
-        Return CStr(GetType(PermissionsAPI).GetField("NotificationFileSet", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing))
+        Return CStr(GetType(PermissionsAPI).GetField("UsersFile", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing))
     End Function
 
     Private Function Remote(Optional ByVal passWord As String = "") As Connection

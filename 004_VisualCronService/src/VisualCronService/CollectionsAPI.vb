@@ -165,7 +165,7 @@ Partial Public Class PermissionsAPI
                 u.PassWord = Users(u.Id).PassWord
             End If
             Users(u.Id) = u
-            MessageAPI.SaveFile(NotificationFileSet, Users.Values)
+            MessageAPI.SaveFile(UsersFile, Users.Values)
         End SyncLock
         Dim c As SecUserClass = WithoutPassWord(u)
         MessageAPI.PushToAll(c)
@@ -175,7 +175,7 @@ Partial Public Class PermissionsAPI
     Public Shared Function Remove(ByVal d As UserDeleteClass) As Boolean
         SyncLock Users
             If Not Users.Remove(d.Id) Then Return False
-            MessageAPI.SaveFile(NotificationFileSet, Users.Values)
+            MessageAPI.SaveFile(UsersFile, Users.Values)
         End SyncLock
         MessageAPI.PushToAll(d)
         Return True

@@ -5,15 +5,15 @@ Namespace VisualCronService
 Partial Public Class PermissionsAPI
 
     ''' <summary>
-    ''' Reads the users file (NotificationFileSet: an XML array of SecUserClass, name and password
+    ''' Reads the users file (UsersFile: an XML array of SecUserClass, name and password
     ''' as UTF-16 bytes). Without the file the server has one user: the API's default user name
     ''' (Connection.UserName as the API gives it) with an empty password.
     ''' </summary>
     Public Shared Sub LoadUsers()
         SyncLock Users
             Users.Clear()
-            If File.Exists(NotificationFileSet) Then
-                For Each u As SecUserClass In MessageAPI.LoadFile(Of SecUserClass)(NotificationFileSet)
+            If File.Exists(UsersFile) Then
+                For Each u As SecUserClass In MessageAPI.LoadFile(Of SecUserClass)(UsersFile)
                     Users(u.Id) = u
                 Next
             Else
