@@ -173,12 +173,11 @@ Partial Module Main
 
 
         'Load language
-        Dim p As New Babel.Project
 
         ' A language load failure is only logged, and startup continues.
         Try
             Translation.StartupPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c) & IO.Path.DirectorySeparatorChar
-            p = Translation.LoadProject("vc_lang.xml")
+            Translation.LoadProject("vc_lang.xml")
         Catch ex As Exception
             LogAPI.Log(LogAPI.EventType.Err, "Could not load language project file: " & ex.ToString, Nothing)
         End Try
