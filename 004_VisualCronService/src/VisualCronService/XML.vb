@@ -88,8 +88,7 @@ Module XML
         Dim TimeExceptionCollection(TimeExceptionsAPI.TimeExceptionSet.Count - 1) As TimeExceptionCollectionClass
         i = 0
         For Each de As DictionaryEntry In TimeExceptionsAPI.TimeExceptionSet
-            Dim t As TimeExceptionCollectionClass = CType(de.Value, TimeExceptionCollectionClass)
-            TimeExceptionCollection(i) = t
+            TimeExceptionCollection(i) = CType(de.Value, TimeExceptionCollectionClass)
             i = i + 1
         Next
         Dim w As New XmlTextWriter(System.AppDomain.CurrentDomain.BaseDirectory.ToString & "\settings\timeexceptions.xml", xmlEncoding)
@@ -110,8 +109,7 @@ Module XML
             ' below.
             Dim writer As New XmlTextWriter(stream, Nothing)
             serializer.Serialize(writer, serializableObject)
-            Dim returnValue As String = System.Text.Encoding.UTF8.GetString(stream.ToArray)
-            Return returnValue
+            Return System.Text.Encoding.UTF8.GetString(stream.ToArray)
         End Function
 
         ''' <summary>
@@ -120,15 +118,13 @@ Module XML
         Public Shared Function XmlDeSerialize(ByVal xmlString As String, ByVal serializableObject As Object) As Object
             Dim serializer As New XmlSerializer(serializableObject.GetType)
             Dim stream As New MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlString))
-            Dim returnValue As Object = serializer.Deserialize(stream)
-            Return returnValue
+            Return serializer.Deserialize(stream)
         End Function
 
         Public Shared Function XmlDeSerialize(ByVal xmlString As String, ByVal objectType As Type) As Object
             Dim serializer As New XmlSerializer(objectType)
             Dim stream As New MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlString))
-            Dim returnValue As Object = serializer.Deserialize(stream)
-            Return returnValue
+            Return serializer.Deserialize(stream)
         End Function
     End Class
 End Module
