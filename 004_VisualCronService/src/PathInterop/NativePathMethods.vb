@@ -24,7 +24,7 @@ Namespace PathInterop
 
             Dim longName As StringBuilder = New StringBuilder(curr)
 
-            Dim cap As UInt32 = UInt32.Parse(CStr(longName.Capacity))
+            Dim cap As UInt32 = CUInt(longName.Capacity)
 
             'get long path 
             Dim res As UInt32 = GetLongPathName(shortName, longName, cap)
@@ -37,7 +37,7 @@ Namespace PathInterop
             ' retry.
             If res > cap Then
                 Dim newCapacity As Integer = longName.EnsureCapacity(CInt(res))
-                cap = UInt32.Parse(CStr(newCapacity))
+                cap = CUInt(newCapacity)
 
                 'get long path 
                 res = GetLongPathName(shortName, longName, cap)
