@@ -56,19 +56,16 @@ Friend Class SoundNotificationClass
 
     Public Sub PlayNotification()
         LogAPI.Log(LogAPI.EventType.Info, "Trying run Notification (Sound)", Job.Id)
-        Dim result As Integer
         Dim filepath As String = Job.ReminderSound
         LogAPI.Log(LogAPI.EventType.Info, "Trying to play sound: " & Job.Name & "(" & filepath & ")", Job.Id)
-        result = PlaySoundFile(filepath)
+        PlaySoundFile(filepath)
     End Sub
 
     Private Function PlaySoundFile(ByVal filepath As String) As Integer
         Try
-            Dim x As IntPtr = IntPtr.Zero
             ' Async makes PlaySound return as soon as playback starts, so the job does not wait
             ' for the sound to finish. FileName makes the first argument a file path.
-            Dim j As PlaySoundFlags = PlaySoundFlags.Async Or PlaySoundFlags.FileName
-            Return PlaySound(filepath, x, j)
+            Return PlaySound(filepath, IntPtr.Zero, PlaySoundFlags.Async Or PlaySoundFlags.FileName)
         Catch ex As Exception
             LogAPI.Log(LogAPI.EventType.Err, "Can't play file, error: " & ex.ToString, Job.Id)
         End Try
