@@ -16,10 +16,9 @@ Namespace RegistryAccess
         ''' </param>
         Public Sub WriteRegistryValue(ByVal key As String, ByVal value As Object)
             Try
-                Dim MpKey As RegistryKey = Registry.LocalMachine
                 ' OpenSubKey returns Nothing when the subkey does not exist, so it is created
                 ' before the value is written.
-                Dim settingsKey As RegistryKey = MpKey.OpenSubKey("Software\V-C", True)
+                Dim settingsKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\V-C", True)
                 If IsNothing(settingsKey) Then
                     settingsKey = Registry.LocalMachine.CreateSubKey("Software\V-C")
                     settingsKey.SetValue(key, value)
@@ -47,8 +46,7 @@ Namespace RegistryAccess
         ''' </returns>
         Public Function ReadRegistryValue(ByVal Key As String, ByVal RegValue As Object) As Object
             Try
-                Dim MpKey As RegistryKey = Registry.LocalMachine
-                Dim settingsKey As RegistryKey = MpKey.OpenSubKey("Software\V-C", False)
+                Dim settingsKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\V-C", False)
                 If Not IsNothing(settingsKey) Then
                     ' GetValue returns RegValue only when the subkey exists but the named value is
                     ' missing.
