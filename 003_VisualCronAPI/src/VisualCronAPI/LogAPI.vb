@@ -12,7 +12,7 @@ Public Class LogAPI
     ''' </summary>
     Private Shared logFolder As String = AppDomain.CurrentDomain.BaseDirectory & StringDecoder.v("LwBsAG8AZwAvAA==")
     Private Shared isLogCreated As Boolean = False
-    Private Shared objWriteEvent As Object = New Object()
+    Private Shared WriteLock As Object = New Object()
 
     ''' <summary>
     ''' Create log directory if it doesnt exist.
@@ -52,7 +52,7 @@ Public Class LogAPI
         ' The lock lets only one thread open and append to the file at a time, so concurrent
         ' messages do not clash on the same file.
         If Client._logToFile = True AndAlso isLogCreated Then
-            SyncLock (objWriteEvent)
+            SyncLock (WriteLock)
                 ' A failed write is reported on the console and swallowed. Subscribers and the
                 ' console have already received the message.
                 Try
