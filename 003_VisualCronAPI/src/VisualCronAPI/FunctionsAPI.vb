@@ -7,7 +7,7 @@ Public Class FunctionsAPI
   ''' <summary>
   ''' Any of these characters makes Match use wildcard matching instead of a plain comparison.
   ''' </summary>
-  Private Shared protected_chars() As Char = New Char() {"*"c, "?"c}
+  Private Shared WildcardChars() As Char = New Char() {"*"c, "?"c}
 
   ''' <summary>
   ''' Checks if a string contains the characters * or ?
@@ -52,7 +52,7 @@ Public Class FunctionsAPI
 
     ' if there are no wildcards in the pattern then
     ' we can just compare the strings
-    If pattern.IndexOfAny(protected_chars) = -1 Then
+    If pattern.IndexOfAny(WildcardChars) = -1 Then
       Return s = pattern
     End If
 
