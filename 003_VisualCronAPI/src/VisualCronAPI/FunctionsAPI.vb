@@ -64,10 +64,8 @@ Public Class FunctionsAPI
       If pattern.Chars(j) <> s.Chars(i) AndAlso pattern.Chars(j) <> "?"c Then
         Return False
       End If
-      ' Math.Min returns the value before the increment, so each such line works as a
-      ' post-increment.
-      System.Math.Min(System.Threading.Interlocked.Increment(i), i - 1)
-      System.Math.Min(System.Threading.Interlocked.Increment(j), j - 1)
+      i += 1
+      j += 1
     End While
 
     ' Reached only when the pattern has no '*', so a match also needs s to be used up.
@@ -88,8 +86,8 @@ Public Class FunctionsAPI
         ' Remembers where to retry if the text after this '*' later fails to match.
         cp = i + 1
       ElseIf j < pattern.Length AndAlso (pattern.Chars(j) = s.Chars(i) OrElse pattern.Chars(j) = "?"c) Then
-        System.Math.Min(System.Threading.Interlocked.Increment(j), j - 1)
-        System.Math.Min(System.Threading.Interlocked.Increment(i), i - 1)
+        j += 1
+        i += 1
       Else
         ' Backtracking: the last '*' takes one more character of s, and matching restarts just
         ' after it. For "a*c" and "abbc", the '*' takes "b", then "bb", then 'c' matches.
@@ -100,7 +98,7 @@ Public Class FunctionsAPI
 
     ' Trailing '*'s can match nothing, so they are skipped once s is used up.
     While j < pattern.Length AndAlso pattern.Chars(j) = "*"c
-      System.Math.Min(System.Threading.Interlocked.Increment(j), j - 1)
+      j += 1
     End While
 
     Return j >= pattern.Length

@@ -87,8 +87,7 @@ Public Class PdhCategory
                 End If
             End If
 
-            ' Only advances i by one; the Max result is discarded.
-            System.Math.Max(System.Threading.Interlocked.Increment(i), i - 1)
+            i += 1
         End While
         Return list
     End Function
@@ -129,7 +128,7 @@ Public Class PdhCategory
                     Exit While
                 End If
             End If
-            System.Math.Max(System.Threading.Interlocked.Increment(i), i - 1)
+            i += 1
         End While
 
 
@@ -147,7 +146,7 @@ Public Class PdhCategory
                         Exit While
                     End If
                 End If
-                System.Math.Max(System.Threading.Interlocked.Increment(i), i - 1)
+                i += 1
             End While
         End If
 
