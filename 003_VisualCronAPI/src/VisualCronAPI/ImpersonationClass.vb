@@ -21,7 +21,7 @@ Public Class ImpersonationClass
             ' separator and user name, nothing is signed in or impersonated. IsLoggedOn then stays
             ' False, and UndoImpersonation has nothing to reverse.
             If Current_WindowsPrincipal.IsInRole(strDomain + StringDecoder.v("XAA=") + strUserName) = True Then
-                LogAPI.WriteLogEntry(4, StringDecoder.v("SQBtAHAAZQByAHMAbwBuAGEAdABpAG8AbgAgAHcAYQBzACAAcwBrAGkAcABwAGUAZAAgAGIAZQBjAGEAdQBzAGUAIAB0AGgAZQAgAGMAdQByAHIAZQBuAHQAIAB1AHMAZQByACAAaQBzACAAYQBsAHIAZQBhAGQAeQAgAHQAaABlACAAcwBwAGUAYwBpAGYAaQBlAGQAIAB1AHMAZQByAC4A"))
+                LogAPI.WriteLogEntry(LogAPI.LogEventType.Information, StringDecoder.v("SQBtAHAAZQByAHMAbwBuAGEAdABpAG8AbgAgAHcAYQBzACAAcwBrAGkAcABwAGUAZAAgAGIAZQBjAGEAdQBzAGUAIAB0AGgAZQAgAGMAdQByAHIAZQBuAHQAIAB1AHMAZQByACAAaQBzACAAYQBsAHIAZQBhAGQAeQAgAHQAaABlACAAcwBwAGUAYwBpAGYAaQBlAGQAIAB1AHMAZQByAC4A"))
                 Exit Sub
             End If
 
@@ -70,7 +70,7 @@ Public Class ImpersonationClass
                     End If
                 End If
 
-                LogAPI.WriteLogEntry(1, StringDecoder.v("SQBtAHAAZQByAHMAbwBuAGEAdABlAGQAIABhAHMAOgAgAA==") + tempWindowsIdentity.Name)
+                LogAPI.WriteLogEntry(LogAPI.LogEventType.Debug, StringDecoder.v("SQBtAHAAZQByAHMAbwBuAGEAdABlAGQAIABhAHMAOgAgAA==") + tempWindowsIdentity.Name)
                 If SuppressFlow = True Then
                     ' SuppressFlow throws InvalidOperationException if flow is already suppressed,
                     ' so the call is skipped in that case.
@@ -87,7 +87,7 @@ Public Class ImpersonationClass
                 ' overwrite the last error.
                 Dim ErrorCode As Integer = Marshal.GetLastWin32Error
                 ErrorMessage += ExitCodes.GetDescription(ErrorCode)
-                LogAPI.WriteLogEntry(1, ErrorMessage)
+                LogAPI.WriteLogEntry(LogAPI.LogEventType.Debug, ErrorMessage)
             End If
 
         Catch ex As Exception
