@@ -53,12 +53,10 @@ Public Class ImpersonationClass
                     Me.Impersonation_Token = Me.Worker_Thread_Token
                 End If
                 If DoLogonUser Then
-                    Dim Profile_Name As String
                     Dim pi As New PROFILEINFO
                     ' This runs after Impersonate, so GetCurrent returns the impersonated account
                     ' rather than the service account.
-                    Profile_Name = System.Security.Principal.WindowsIdentity.GetCurrent.Name
-                    pi.UserName = Profile_Name
+                    pi.UserName = System.Security.Principal.WindowsIdentity.GetCurrent.Name
                     ' LoadUserProfile requires Size to hold the marshalled structure size before
                     ' the call.
                     pi.Size = Marshal.SizeOf(pi)
@@ -93,7 +91,7 @@ Public Class ImpersonationClass
         Catch ex As Exception
             ' Every failure is only logged as a warning. Callers learn the outcome only through
             ' IsLoggedOn.
-            LogAPI.WriteLogEntry(LogAPI.LogEventType.Warning, StringDecoder.v("VQBuAGgAYQBuAGQAbABlAGQAIABJAG0AcABlAHIAcwBvAG4AYQB0AGkAbwBuACAAZQByAHIAbwByADoAIAA=") + ex.Message.ToString)
+            LogAPI.WriteLogEntry(LogAPI.LogEventType.Warning, StringDecoder.v("VQBuAGgAYQBuAGQAbABlAGQAIABJAG0AcABlAHIAcwBvAG4AYQB0AGkAbwBuACAAZQByAHIAbwByADoAIAA=") + ex.Message)
 
         End Try
     End Sub
@@ -131,7 +129,7 @@ Public Class ImpersonationClass
                 Me.Flow_Control.Undo()
             End If
         Catch ex As Exception
-            LogAPI.WriteLogEntry(LogAPI.LogEventType.Warning, StringDecoder.v("VQBuAGgAYQBuAGQAbABlAGQAIABVAG4AZABvAEkAbQBwAGUAcgBzAG8AbgBhAHQAaQBvAG4AIABlAHIAcgBvAHIAOgAgAA==") + ex.Message.ToString)
+            LogAPI.WriteLogEntry(LogAPI.LogEventType.Warning, StringDecoder.v("VQBuAGgAYQBuAGQAbABlAGQAIABVAG4AZABvAEkAbQBwAGUAcgBzAG8AbgBhAHQAaQBvAG4AIABlAHIAcgBvAHIAOgAgAA==") + ex.Message)
         End Try
     End Sub
 
