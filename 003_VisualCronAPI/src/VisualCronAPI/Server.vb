@@ -269,14 +269,14 @@ Namespace VisualCronAPI
             ' The message sent asks for the opposite of the current ServerOn setting.
             If Settings.ServerOn Then Xml.Message = Boolean.FalseString Else Xml.Message = Boolean.TrueString
 
-            Dim MessageClass As New MessageClass
-            MessageClass.XMLCommand = Xml
-            MessageClass.MessageType = VisualCron.MessageClass.MType.XmlEncodedMessage
+            Dim Message As New MessageClass
+            Message.XMLCommand = Xml
+            Message.MessageType = VisualCron.MessageClass.MType.XmlEncodedMessage
 
             ' The id is read before sending so the reply can be matched to it in WaitForReply.
-            Dim MessageID As String = MessageClass.SetId
+            Dim MessageID As String = Message.SetId
 
-            If Send(MessageClass) Then
+            If Send(Message) Then
                 Return DirectCast(WaitForReply(MessageID), Boolean)
             End If
         End If
