@@ -261,10 +261,8 @@ Namespace VisualCronAPI
         ' permission, or if Send fails, the function returns False, the default for Boolean.
         If Permissions.HasPermission(_loggedUser.Sec.ServerSettings.Edit) Then
             Dim Xml As New VisualCron.XMLCommandClass
-            Dim Command As String = "UwBFAFIAVgBFAFIAUwBUAEEAVABVAFMAUgBFAFEA"
 
-
-            Xml.Command = StringDecoder.Decode(Command)
+            Xml.Command = StringDecoder.Decode("UwBFAFIAVgBFAFIAUwBUAEEAVABVAFMAUgBFAFEA")
 
             ' The message sent asks for the opposite of the current ServerOn setting.
             If Settings.ServerOn Then Xml.Message = Boolean.FalseString Else Xml.Message = Boolean.TrueString
@@ -361,10 +359,8 @@ Namespace VisualCronAPI
 
     Friend Function GetServerSettings() As VisualCron.ServerSettingsClass
         Dim Xml As New VisualCron.XMLCommandClass
-        Dim Command As String = "UwBFAFIAVgBFAFIAUwBFAFQAVABJAE4ARwBTAFIARQBRAA=="
 
-
-        Xml.Command = StringDecoder.Decode(Command)
+        Xml.Command = StringDecoder.Decode("UwBFAFIAVgBFAFIAUwBFAFQAVABJAE4ARwBTAFIARQBRAA==")
 
         Dim Message As New MessageClass
         Message.MessageType = VisualCron.MessageClass.MType.XmlEncodedMessage
