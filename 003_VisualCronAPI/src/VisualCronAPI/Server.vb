@@ -313,7 +313,7 @@ Namespace VisualCronAPI
             End If
         End If
 
-        Return 1
+        Return PingClass.EnumPingResult.Failed
     End Function
 
     Friend Function Login() As LoginResultClass.ResultT
