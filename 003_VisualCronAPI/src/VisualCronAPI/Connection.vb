@@ -90,7 +90,7 @@ Public Class Connection
         End Set
     End Property
     Private m_ChannelHandle As RemoteConnection.ServerConnection = Nothing
-    Private m_ClientType As ClientConnectionClass.ClientT = 0
+    Private m_ClientType As ClientConnectionClass.ClientT = ClientConnectionClass.ClientT.TrayClient
     Public Property ClientType() As ClientConnectionClass.ClientT
         Get
             Return Me.m_ClientType
