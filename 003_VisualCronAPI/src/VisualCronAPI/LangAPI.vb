@@ -22,13 +22,9 @@ Public Class LangAPI
     ''' </summary>
     Public Shared Function GetYesNo(ByVal bolValue As Boolean) As String
         If bolValue Then
-
-            Dim encoded As String = "TQBTAEcAXwBZAEUAUwA="
-            Return LangAPI.Translate(StringDecoder.v(encoded))
+            Return LangAPI.Translate(StringDecoder.v("TQBTAEcAXwBZAEUAUwA="))
         Else
-
-            Dim encoded As String = "TQBTAEcAXwBOAE8A"
-            Return LangAPI.Translate(StringDecoder.v(encoded))
+            Return LangAPI.Translate(StringDecoder.v("TQBTAEcAXwBOAE8A"))
         End If
     End Function
     Public Shared Sub LoadLanguages(ByVal intLangId As Integer)
@@ -39,9 +35,7 @@ Public Class LangAPI
     ''' which project later lookups see.
     ''' </summary>
     Public Shared Sub LoadProject()
-
-        Dim encoded As String = "dgBjAF8AbABhAG4AZwAuAHgAbQBsAA=="
-        _babelProject = _babelFunctions.LoadProject(StringDecoder.v(encoded))
+        _babelProject = _babelFunctions.LoadProject(StringDecoder.v("dgBjAF8AbABhAG4AZwAuAHgAbQBsAA=="))
     End Sub
     ''' <summary>
     ''' Takes the language id from the server's settings, so currentServer and its Settings must not
@@ -60,13 +54,9 @@ Public Class LangAPI
     Friend Shared Function JobStatusText(ByVal status As VisualCron.JobStatsClass.StatusT) As String
         Select Case status
             Case JobStatsClass.StatusT.Running
-
-                Dim encoded As String = "TABCAEwAXwBSAFUATgBOAEkATgBHAA=="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBSAFUATgBOAEkATgBHAA=="))
             Case JobStatsClass.StatusT.Waiting
-
-                Dim encoded As String = "UwBUAFMAXwBXAEEASQBUAEkATgBHAA=="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("UwBUAFMAXwBXAEEASQBUAEkATgBHAA=="))
         End Select
         Return StringDecoder.v("VQBuAGsAbgBvAHcAbgAgAHMAdABhAHQAdQBzAHQAeQBwAGUA")
     End Function
@@ -77,13 +67,9 @@ Public Class LangAPI
     Friend Shared Function TaskStatusText(ByVal status As VisualCron.TaskStatsClass.TaskStatusT) As String
         Select Case status
             Case TaskStatsClass.TaskStatusT.Running
-
-                Dim encoded As String = "TABCAEwAXwBSAFUATgBOAEkATgBHAA=="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBSAFUATgBOAEkATgBHAA=="))
             Case TaskStatsClass.TaskStatusT.Waiting
-
-                Dim encoded As String = "UwBUAFMAXwBXAEEASQBUAEkATgBHAA=="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("UwBUAFMAXwBXAEEASQBUAEkATgBHAA=="))
         End Select
         Return StringDecoder.v("VQBuAGsAbgBvAHcAbgAgAHMAdABhAHQAdQBzAHQAeQBwAGUA")
     End Function
@@ -94,13 +80,9 @@ Public Class LangAPI
     Friend Shared Function ArchiveActionText(ByVal archiveAction As VisualCron.TaskArchiveClass.ArchiveActionT) As String
         Select Case archiveAction
             Case TaskArchiveClass.ArchiveActionT.CompressFiles
-
-                Dim encoded As String = "TABCAEwAXwBDAE8ATQBQAFIARQBTAFMA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBDAE8ATQBQAFIARQBTAFMA"))
             Case TaskArchiveClass.ArchiveActionT.ExtractArchive
-
-                Dim encoded As String = "TABCAEwAXwBFAFgAVABSAEEAQwBUAA=="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBFAFgAVABSAEEAQwBUAA=="))
         End Select
         Return StringDecoder.v("VQBuAGsAbgBvAHcAbgAgAHQAYQBzAGsAbQBlAHQAaABvAGQAdAB5AHAAZQA=")
     End Function
@@ -111,21 +93,13 @@ Public Class LangAPI
     Friend Shared Function CompressionLevelText(ByVal level As VisualCron.TaskArchiveClass.CompressionLevelT) As String
         Select Case level
             Case TaskArchiveClass.CompressionLevelT.CompressionHigh
-
-                Dim encoded As String = "TABCAEwAXwBDAE8ATQBQAFIARQBTAFMASABJAEcASAA="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBDAE8ATQBQAFIARQBTAFMASABJAEcASAA="))
             Case TaskArchiveClass.CompressionLevelT.CompressionLow
-
-                Dim encoded As String = "TABCAEwAXwBDAE8ATQBQAFIARQBTAFMATABPAFcA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBDAE8ATQBQAFIARQBTAFMATABPAFcA"))
             Case TaskArchiveClass.CompressionLevelT.CompressionNone
-
-                Dim encoded As String = "TABCAEwAXwBDAE8ATQBQAFIARQBTAFMATgBPAE4ARQA="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBDAE8ATQBQAFIARQBTAFMATgBPAE4ARQA="))
             Case TaskArchiveClass.CompressionLevelT.CompressionNormal
-
-                Dim encoded As String = "TABCAEwAXwBDAE8ATQBQAFIARQBTAFMATgBPAFIATQBBAEwA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBDAE8ATQBQAFIARQBTAFMATgBPAFIATQBBAEwA"))
         End Select
         Return StringDecoder.v("VQBuAGsAbgBvAHcAbgAgAGMAbwBtAHAAcgBlAHMAcwBpAG8AbgAgAGwAZQB2AGUAbAA=")
     End Function
@@ -136,13 +110,9 @@ Public Class LangAPI
     Friend Shared Function CommandTypeText(ByVal commandType As System.Data.CommandType) As String
         Select Case commandType
             Case System.Data.CommandType.StoredProcedure
-
-                Dim encoded As String = "TABCAEwAXwBTAFQATwBSAEUARABQAFIATwBDAEUARABVAFIARQA="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBTAFQATwBSAEUARABQAFIATwBDAEUARABVAFIARQA="))
             Case System.Data.CommandType.Text
-
-                Dim encoded As String = "TABCAEwAXwBTAFEATABUAEUAWABUAA=="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABCAEwAXwBTAFEATABUAEUAWABUAA=="))
             Case System.Data.CommandType.TableDirect
                 Return ""
         End Select
@@ -154,13 +124,9 @@ Public Class LangAPI
     Friend Shared Function LogonTypeText(ByVal logonType As VisualCron.TaskExecuteClass.LogonT) As String
         Select Case logonType
             Case TaskExecuteClass.LogonT.LogonNetworkCredentials
-
-                Dim encoded As String = "TABUAF8ATgBFAFQAVwBPAFIASwBDAFIARQBEAE8ATgBMAFkA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABUAF8ATgBFAFQAVwBPAFIASwBDAFIARQBEAE8ATgBMAFkA"))
             Case TaskExecuteClass.LogonT.LogonWithProfile
-
-                Dim encoded As String = "TABUAF8AVwBJAFQASABQAFIATwBGAEkATABFAA=="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("TABUAF8AVwBJAFQASABQAFIATwBGAEkATABFAA=="))
         End Select
         Return ""
     End Function
@@ -170,41 +136,23 @@ Public Class LangAPI
     Friend Shared Function FtpCommandText(ByVal ftpCommand As VisualCron.FTPCommandClass.FTPCommandT) As String
         Select Case ftpCommand
             Case FTPCommandClass.FTPCommandT.ChangeFolder
-
-                Dim encoded As String = "QwBUAF8AQwBIAEEATgBHAEUARgBPAEwARABFAFIA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("QwBUAF8AQwBIAEEATgBHAEUARgBPAEwARABFAFIA"))
             Case FTPCommandClass.FTPCommandT.CreateFolder
-
-                Dim encoded As String = "QwBUAF8AQwBSAEUAQQBUAEUARgBPAEwARABFAFIA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("QwBUAF8AQwBSAEUAQQBUAEUARgBPAEwARABFAFIA"))
             Case FTPCommandClass.FTPCommandT.Custom
-
-                Dim encoded As String = "QwBUAF8AQwBVAFMAVABPAE0AQwBPAE0ATQBBAE4ARAA="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("QwBUAF8AQwBVAFMAVABPAE0AQwBPAE0ATQBBAE4ARAA="))
             Case FTPCommandClass.FTPCommandT.DeleteFile
-
-                Dim encoded As String = "QwBUAF8ARABFAEwARQBUAEUARgBJAEwARQA="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("QwBUAF8ARABFAEwARQBUAEUARgBJAEwARQA="))
             Case FTPCommandClass.FTPCommandT.DeleteFolder
-
-                Dim encoded As String = "QwBUAF8ARABFAEwARQBUAEUARgBPAEwARABFAFIA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("QwBUAF8ARABFAEwARQBUAEUARgBPAEwARABFAFIA"))
             Case FTPCommandClass.FTPCommandT.Download
-
-                Dim encoded As String = "QwBUAF8ARABPAFcATgBMAE8AQQBEAA=="
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("QwBUAF8ARABPAFcATgBMAE8AQQBEAA=="))
             Case FTPCommandClass.FTPCommandT.RenameFile
-
-                Dim encoded As String = "QwBUAF8AUgBFAE4AQQBNAEUARgBPAEwARABFAFIA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("QwBUAF8AUgBFAE4AQQBNAEUARgBPAEwARABFAFIA"))
             Case FTPCommandClass.FTPCommandT.RenameFolder
-
-                Dim encoded As String = "QwBUAF8AUgBFAE4AQQBNAEUARgBPAEwARABFAFIA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("QwBUAF8AUgBFAE4AQQBNAEUARgBPAEwARABFAFIA"))
             Case FTPCommandClass.FTPCommandT.Upload
-
-                Dim encoded As String = "QwBUAF8AVQBQAEwATwBBAEQA"
-                Return LangAPI.Translate(StringDecoder.v(encoded))
+                Return LangAPI.Translate(StringDecoder.v("QwBUAF8AVQBQAEwATwBBAEQA"))
         End Select
         Return ""
     End Function
@@ -215,17 +163,11 @@ Public Class LangAPI
     Friend Shared Function ArchiveTypeText(ByVal archiveType As VisualCron.TaskArchiveClass.ArchiveT) As String
         Select Case archiveType
             Case TaskArchiveClass.ArchiveT.Zip
-
-                Dim encoded As String = "VABhAHIA"
-                Return StringDecoder.v(encoded)
+                Return StringDecoder.v("VABhAHIA")
             Case TaskArchiveClass.ArchiveT.ZipGZip
-
-                Dim encoded As String = "VABhAHIAKwBHAFoAaQBwAA=="
-                Return StringDecoder.v(encoded)
+                Return StringDecoder.v("VABhAHIAKwBHAFoAaQBwAA==")
             Case TaskArchiveClass.ArchiveT.GZip
-
-                Dim encoded As String = "WgBpAHAA"
-                Return StringDecoder.v(encoded)
+                Return StringDecoder.v("WgBpAHAA")
         End Select
         Return StringDecoder.v("VQBuAGsAbgBvAHcAbgAgAGEAcgBjAGgAaQB2AGUAdAB5AHAAZQA=")
     End Function
