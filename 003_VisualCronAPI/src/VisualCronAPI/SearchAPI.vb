@@ -6,8 +6,6 @@ Public Class SearchAPI
         Dim sOption As SearchOption = SearchOption.TopDirectoryOnly
         If ff.IncludeSubFolders = True Then sOption = SearchOption.AllDirectories
 
-        Dim strIncludeFiles As String = ff.IncludeFileMask
-
         ' The OS applies the include mask first. The regex and wildcard checks below only narrow
         ' that result. With AllDirectories, subfolder paths are included too.
         Dim strListfiles() As String = Directory.GetFiles(ff.SourceFolder, ff.IncludeFileMask, sOption)
@@ -16,13 +14,13 @@ Public Class SearchAPI
             If ff.IncludeFileMaskIsRegEx = True Then
                 ' The pattern is unanchored and tested against the full path, so a match anywhere
                 ' in the path counts.
-                If RegExpIsMatch(strFile, strIncludeFiles) = True Then
+                If RegExpIsMatch(strFile, ff.IncludeFileMask) = True Then
                     lst.Add(strFile)
                 Else
                     GoTo nextfile
                 End If
             ElseIf ff.CaseSensitive = True Then
-                If FunctionsAPI.Match(strIncludeFiles, strFile, ff.CaseSensitive) = True Then
+                If FunctionsAPI.Match(ff.IncludeFileMask, strFile, ff.CaseSensitive) = True Then
                     lst.Add(strFile)
                 Else
                     GoTo nextfile
