@@ -26,7 +26,7 @@ Public Class ExitCodes
   ''' </remarks>
   Public Shared Sub Load()
 
-    Dim path As String = AppDomain.CurrentDomain.BaseDirectory.ToString + StringDecoder.v("ZABhAHQAYQBcAEUAeABpAHQAQwBvAGQAZQBzAC4AeABtAGwA")
+    Dim path As String = AppDomain.CurrentDomain.BaseDirectory + StringDecoder.v("ZABhAHQAYQBcAEUAeABpAHQAQwBvAGQAZQBzAC4AeABtAGwA")
     ' A missing file is ignored and leaves the data unchanged.
     If System.IO.File.Exists(path) Then
       ' Only FormatException is swallowed; other read errors reach the caller.
