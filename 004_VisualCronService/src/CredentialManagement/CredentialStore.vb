@@ -5,7 +5,7 @@ Namespace CredentialManagement
     Friend Class CredentialStore
         Public Shared Credentials As Dictionary(Of String, VisualCron.NetworkCredentialClass) = New Dictionary(Of String, VisualCron.NetworkCredentialClass)
         Public Shared SyncRoot As Object = New Object
-        Public Shared SettingsPath As String = AppDomain.CurrentDomain.BaseDirectory.ToString & "\settings\networkcredentials.xml"
+        Public Shared SettingsPath As String = AppDomain.CurrentDomain.BaseDirectory & "\settings\networkcredentials.xml"
 
         ''' <summary>
         ''' An empty path means SettingsPath. A missing file is only logged, so Credentials stays as

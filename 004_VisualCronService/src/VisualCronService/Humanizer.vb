@@ -308,7 +308,7 @@ Partial Public Class ConditionsAPI
 
 #Region "Fields"
 
-    Shared ConditionsFile As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory.ToString, Humanizer("΍ҩִϊϪɰҹؕՃ˷̜͗ϼ"))
+    Shared ConditionsFile As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory, Humanizer("΍ҩִϊϪɰҹؕՃ˷̜͗ϼ"))
 
 #End Region
 
@@ -396,7 +396,7 @@ Public Class JobAPI
 
     Public Shared JobLock As Object = New Object
     Shared SaveJobLock As New Object
-    Public Shared JobFilePath As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory.ToString, Humanizer("ϖԖ˂ΈؓҶʦΰϨ̴Ёԝ"))
+    Public Shared JobFilePath As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory, Humanizer("ϖԖ˂ΈؓҶʦΰϨ̴Ёԝ"))
     Shared DSJobs As New DataSet
 
 #End Region

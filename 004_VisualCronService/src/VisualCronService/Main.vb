@@ -197,7 +197,7 @@ Partial Module Main
 
         Try
             ' The time exceptions file is optional; when it is missing, the set stays empty.
-            If File.Exists(AppDomain.CurrentDomain.BaseDirectory.ToString & "\settings\timeexceptions.xml") Then
+            If File.Exists(AppDomain.CurrentDomain.BaseDirectory & "\settings\timeexceptions.xml") Then
                 XML.LoadTimeExceptions()
             End If
         Catch ex As Exception
@@ -223,7 +223,7 @@ Partial Module Main
         Try
             ' When jobs.xml is missing, it is first written from the current job set, so LoadJobs
             ' has a file to read.
-            If Not File.Exists(AppDomain.CurrentDomain.BaseDirectory.ToString & "\jobs.xml") Then
+            If Not File.Exists(AppDomain.CurrentDomain.BaseDirectory & "\jobs.xml") Then
                 XML.SaveJobs()
             End If
             XML.LoadJobs()

@@ -22,7 +22,7 @@ Partial Public Class NotificationsAPI
 #Region "Fields"
 
     Shared NotificationsList As New ArrayList
-    Shared NotificationFileSet As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory.ToString, Humanizer("ԌΣҪ͝ΏӁԑɇՑΜϼΔ͕ÇҕɉԼхҗͷϤִݎՌˆҊƪҗɧѕۏӚǲĉΉ"))
+    Shared NotificationFileSet As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory, Humanizer("ԌΣҪ͝ΏӁԑɇՑΜϼΔ͕ÇҕɉԼхҗͷϤִݎՌˆҊƪҗɧѕۏӚǲĉΉ"))
 
 #End Region
 
@@ -47,7 +47,7 @@ Partial Public Class PermissionsAPI
 #Region "Properties"
 
     Shared PermissionsList As New ArrayList
-    Shared UsersFile As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory.ToString, Humanizer("ḧ԰ͧǭǘ҉̄έلԪ"))
+    Shared UsersFile As String = String.Concat(AppDomain.CurrentDomain.BaseDirectory, Humanizer("ḧ԰ͧǭǘ҉̄έلԪ"))
     Public Shared Users As New Dictionary(Of String, SecUserClass)
 
 #End Region

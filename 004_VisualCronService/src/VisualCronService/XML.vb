@@ -28,7 +28,7 @@ Module XML
                 ReDim Preserve jobs(jobs.Length - 2)
             End If
         Next
-        Dim w As New XmlTextWriter(System.AppDomain.CurrentDomain.BaseDirectory.ToString & "\jobs.xml", xmlEncoding)
+        Dim w As New XmlTextWriter(System.AppDomain.CurrentDomain.BaseDirectory & "\jobs.xml", xmlEncoding)
         Dim s As New XmlSerializer(jobs.GetType)
         Try
             s.Serialize(w, jobs)
@@ -41,7 +41,7 @@ Module XML
 
     Public Sub LoadJobs()
         LogAPI.Log(LogAPI.EventType.Debug, "Trying to load jobs", Nothing)
-        Dim r As New StreamReader(System.AppDomain.CurrentDomain.BaseDirectory.ToString & "\jobs.xml", xmlEncoding)
+        Dim r As New StreamReader(System.AppDomain.CurrentDomain.BaseDirectory & "\jobs.xml", xmlEncoding)
         ' The one-slot array only supplies the Job() type to the serializer; the deserialized
         ' array replaces it.
         Dim joblist(0) As Job
@@ -64,7 +64,7 @@ Module XML
 
     Public Sub LoadTimeExceptions()
         LogAPI.Log(LogAPI.EventType.Debug, "Trying to load Time Exceptions", Nothing)
-        Dim r As New StreamReader(System.AppDomain.CurrentDomain.BaseDirectory.ToString & "\settings\timeexceptions.xml", xmlEncoding)
+        Dim r As New StreamReader(System.AppDomain.CurrentDomain.BaseDirectory & "\settings\timeexceptions.xml", xmlEncoding)
         Dim teclass(0) As TimeExceptionCollectionClass
         Dim s As New XmlSerializer(teclass.GetType)
         Try
@@ -91,7 +91,7 @@ Module XML
             TimeExceptionCollection(i) = CType(de.Value, TimeExceptionCollectionClass)
             i = i + 1
         Next
-        Dim w As New XmlTextWriter(System.AppDomain.CurrentDomain.BaseDirectory.ToString & "\settings\timeexceptions.xml", xmlEncoding)
+        Dim w As New XmlTextWriter(System.AppDomain.CurrentDomain.BaseDirectory & "\settings\timeexceptions.xml", xmlEncoding)
         Dim s As New XmlSerializer(TimeExceptionCollection.GetType)
         Try
             s.Serialize(w, TimeExceptionCollection)
