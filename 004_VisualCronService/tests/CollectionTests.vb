@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 Imports System.Reflection
 Imports VisualCronAPI
 
-' Issue 7: the API's collections against the service started in-process on 127.0.0.1 (a free
+' The API's collections against the service started in-process on 127.0.0.1 (a free
 ' port). Two clients are logged in: what one changes reaches the other's cache and events.
 Public Class CollectionTests
     Implements IDisposable

@@ -1,7 +1,7 @@
 Imports System.Net
 Imports System.Net.Sockets
 
-' Issue 5: the service runs its jobs when they fall due (the timer threads, JobProcessClass and the task
+' The service runs its jobs when they fall due (the timer threads, JobProcessClass and the task
 ' classes), each job kind through the code the time putter runs.
 Public Class JobRunTests
 

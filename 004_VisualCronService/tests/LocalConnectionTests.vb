@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports VisualCronAPI
 
-' Issue 8: an API client on this machine reaches the service started in-process over IPC (a Local
+' An API client on this machine reaches the service started in-process over IPC (a Local
 ' Connection). The client runs in an application domain of its own, as in a process of its own:
 ' remoting channels and the envelope event belong to a domain.
 Public Class LocalConnectionTests

@@ -6,7 +6,7 @@ Imports System.Security.Authentication
 Imports System.Security.Cryptography.X509Certificates
 Imports VisualCronAPI
 
-' Issue 6: the API (003) talks with the service started in-process on 127.0.0.1 (a free port).
+' The API (003) talks with the service started in-process on 127.0.0.1 (a free port).
 Public Class ProtocolTests
     Implements IDisposable
 
