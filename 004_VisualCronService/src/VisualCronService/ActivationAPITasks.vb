@@ -10,8 +10,6 @@ Imports System.Net.Security
 
 Imports System.IO.Compression
 
-Imports Definitions
-
 #End Region
 
 Namespace VisualCronService

@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
-Imports Definitions
 
 Namespace VisualCronService
 

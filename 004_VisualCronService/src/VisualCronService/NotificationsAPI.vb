@@ -1,5 +1,3 @@
-Imports Definitions
-
 Namespace VisualCronService
 Public Class ThreadAPI
 

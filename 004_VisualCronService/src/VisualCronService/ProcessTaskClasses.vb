@@ -4,7 +4,6 @@ Imports System.Threading
 Imports System.IO.Compression
 Imports System.Data.OleDb
 Imports System.Data.Odbc
-Imports Definitions
 
 #End Region
 

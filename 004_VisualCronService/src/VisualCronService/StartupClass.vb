@@ -1,5 +1,3 @@
-Imports Definitions
-
 Namespace VisualCronService
 ''' <summary>
 ''' Declares no members, so it adds nothing beyond a type name in this namespace.

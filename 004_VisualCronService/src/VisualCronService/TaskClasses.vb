@@ -1,6 +1,5 @@
 #Region "Imports"
 Imports System.IO.Compression
-Imports Definitions
 #End Region
 
 Namespace VisualCronService

@@ -15,7 +15,6 @@ Imports System.ComponentModel
 Imports System.ComponentModel.Design.Serialization
 Imports System.ServiceProcess
 Imports System.Web.Mail
-Imports Definitions
 
 
 Namespace VisualCronService
