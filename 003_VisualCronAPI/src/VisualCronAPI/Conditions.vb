@@ -192,9 +192,11 @@ Partial Public Class Conditions
     If Not _server.Permissions.HasPermission(_server._loggedUser.Sec.Conditions.Read) Then
       Return Nothing
     End If
-    If GetConditionSets().ContainsKey(id) Then
-      Return GetConditionSets()(id)
-    End If
+    SyncLock _syncRoot
+      If GetConditionSets().ContainsKey(id) Then
+        Return GetConditionSets()(id)
+      End If
+    End SyncLock
     ExceptionHandler.RaiseException(New ConditionSetNotFoundException( _
                                       id))
   End Function
