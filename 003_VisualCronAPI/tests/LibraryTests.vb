@@ -99,6 +99,9 @@ Public Class LibraryTests
         Assert.Equal({dir & "a.txt"}, found.ToArray())
         ff.CaseSensitive = True
         Assert.Equal(found, SearchAPI.FindFiles(ff))
+        ff.IncludeFileMaskIsRegEx = True
+        ff.IncludeFileMask = "[ab]\.txt$"
+        Assert.Equal(found, SearchAPI.FindFiles(ff))
 
         Assert.Equal(found, SearchAPI.ReplaceInFiles(found, "world", "there", Nothing, False))
         Assert.Equal("hello there", System.IO.File.ReadAllText(dir & "a.txt"))

@@ -6,9 +6,10 @@ Public Class SearchAPI
         Dim sOption As SearchOption = SearchOption.TopDirectoryOnly
         If ff.IncludeSubFolders = True Then sOption = SearchOption.AllDirectories
 
-        ' The OS applies the include mask first. The regex and wildcard checks below only narrow
-        ' that result. With AllDirectories, subfolder paths are included too.
-        Dim strListfiles() As String = Directory.GetFiles(ff.SourceFolder, ff.IncludeFileMask, sOption)
+        ' The OS applies a wildcard include mask first (a regex mask lists every file). The regex
+        ' and wildcard checks below only narrow that result. With AllDirectories, subfolder paths
+        ' are included too.
+        Dim strListfiles() As String = Directory.GetFiles(ff.SourceFolder, If(ff.IncludeFileMaskIsRegEx, "*", ff.IncludeFileMask), sOption)
         Dim lst As New List(Of String)
         For Each strFile As String In strListfiles
             If ff.IncludeFileMaskIsRegEx = True Then
