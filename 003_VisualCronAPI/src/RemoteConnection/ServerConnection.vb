@@ -177,6 +177,11 @@ Partial Friend Class ServerConnection
             ' since SSL may hold the rest already read from the socket.
             If Tcp.Available > 0 OrElse parts.Count > 0 Then
                bytesRead = SecureStream.Read(receiveBuffer, 0, receiveBuffer.Length)
+               ' No bytes: the remote side has closed the connection.
+               If bytesRead = 0 Then
+                  Disconnect(Me)
+                  Exit Sub
+               End If
                offset = 0
                For i As Integer = 0 To bytesRead - 1
                   If receiveBuffer(i) = terminator Then
