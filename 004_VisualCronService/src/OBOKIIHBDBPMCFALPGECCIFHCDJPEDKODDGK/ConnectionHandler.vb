@@ -144,9 +144,15 @@ Namespace OBOKIIHBDBPMCFALPGECCIFHCDJPEDKODDGK
           AttachTerminalEvents()
           TerminalSession.OpenConnection()
           ' Blocks the calling thread, checking every 100 ms, until TerminalReady is no longer
-          ' Nothing.
+          ' Nothing; after the connection's timeout (in seconds) it gives up with HasError set.
+          Dim readyWait As Integer = 0
           Do While TerminalReady Is Nothing
+            If readyWait >= connection.TimeOut * 1000 Then
+              HasError = True
+              Return Clients
+            End If
             Thread.Sleep(100)
+            readyWait += 100
           Loop
           ' Waits a further 500 ms after the session is ready, before any login data is sent.
           Thread.Sleep(500)
@@ -155,14 +161,14 @@ Namespace OBOKIIHBDBPMCFALPGECCIFHCDJPEDKODDGK
           ' prompt. A NewLineType other than LF or CRLF sends no credentials.
           Select Case connection.ProtocolType
             Case ConnectionClass.ProtocolT.Rsh
-              Clients.TerminalClient.RshRemoteUser = VariableText.Resolve(connection.Proxy.UserName)
+              Clients.TerminalClient.RshRemoteUser = VariableText.Resolve(connection.UserName)
               Clients.TerminalClient.RshLocalUser = VariableText.Resolve(connection.PassWord)
               Clients.TerminalClient.RshCommandLine = ""
             Case ConnectionClass.ProtocolT.Rlogin
-              Clients.TerminalClient.RloginRemoteUser = VariableText.Resolve(connection.Proxy.UserName)
+              Clients.TerminalClient.RloginRemoteUser = VariableText.Resolve(connection.UserName)
               Clients.TerminalClient.RloginLocalUser = VariableText.Resolve(connection.PassWord)
             Case ConnectionClass.ProtocolT.Rexec
-              Clients.TerminalClient.RexecRemoteUser = VariableText.Resolve(connection.Proxy.UserName)
+              Clients.TerminalClient.RexecRemoteUser = VariableText.Resolve(connection.UserName)
               Clients.TerminalClient.RexecRemotePassword = VariableText.Resolve(connection.PassWord)
               Clients.TerminalClient.RexecCommandLine = ""
             Case ConnectionClass.ProtocolT.Telnet
@@ -372,24 +378,23 @@ Namespace OBOKIIHBDBPMCFALPGECCIFHCDJPEDKODDGK
         Clients.FtpsClient.ProxySettings.Host = VariableText.Resolve(connection.Proxy.Host)
         Clients.FtpsClient.ProxySettings.Port = connection.Proxy.Port
         Clients.FtpsClient.UseProxySettingsForDataChannel = connection.Proxy.UseProxyForDataChannel
-        ' ProxyType and the proxy credentials are set only when UseCredentials is true. Otherwise
-        ' only host, port and data-channel use are set. A server type not listed here leaves
-        ' ProxyType unchanged.
+        ' The proxy credentials are set only when UseCredentials is true. A server type not
+        ' listed here leaves ProxyType unchanged.
+        Select Case connection.Proxy.ProxyServerType
+          Case ProxyClass.ProxyServerT.HTTP100
+            Clients.FtpsClient.ProxySettings.ProxyType = 0
+          Case ProxyClass.ProxyServerT.SOCKS5
+            Clients.FtpsClient.ProxySettings.ProxyType = 3
+          Case ProxyClass.ProxyServerT.SOCKS4A
+            Clients.FtpsClient.ProxySettings.ProxyType = 2
+          Case ProxyClass.ProxyServerT.HTTP1_1
+            Clients.FtpsClient.ProxySettings.ProxyType = 5
+          Case ProxyClass.ProxyServerT.HTTPS_1_1
+            Clients.FtpsClient.ProxySettings.ProxyType = 4
+          Case ProxyClass.ProxyServerT.SOCKS4
+            Clients.FtpsClient.ProxySettings.ProxyType = 1
+        End Select
         If connection.Proxy.UseCredentials Then
-          Select Case connection.Proxy.ProxyServerType
-            Case ProxyClass.ProxyServerT.HTTP100
-              Clients.FtpsClient.ProxySettings.ProxyType = 0
-            Case ProxyClass.ProxyServerT.SOCKS5
-              Clients.FtpsClient.ProxySettings.ProxyType = 3
-            Case ProxyClass.ProxyServerT.SOCKS4A
-              Clients.FtpsClient.ProxySettings.ProxyType = 2
-            Case ProxyClass.ProxyServerT.HTTP1_1
-              Clients.FtpsClient.ProxySettings.ProxyType = 5
-            Case ProxyClass.ProxyServerT.HTTPS_1_1
-              Clients.FtpsClient.ProxySettings.ProxyType = 4
-            Case ProxyClass.ProxyServerT.SOCKS4
-              Clients.FtpsClient.ProxySettings.ProxyType = 1
-          End Select
           Clients.FtpsClient.ProxySettings.Username = VariableText.Resolve(connection.Proxy.UserName)
           Clients.FtpsClient.ProxySettings.Password = VariableText.Resolve(connection.Proxy.PassWord)
         End If
