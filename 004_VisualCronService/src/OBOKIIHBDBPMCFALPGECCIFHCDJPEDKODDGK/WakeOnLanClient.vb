@@ -26,16 +26,18 @@ Friend Class WakeOnLanClient
             parts = macAddress.Split("-"c)
         End If
 
-        ' Only the first six parts are kept. Fewer than six throws IndexOutOfRangeException, and
-        ' if neither check matched, parts is Nothing and indexing it throws.
-        macParts = New String(5) {}
-        macParts(0) = parts(0)
-        macParts(1) = parts(1)
-        macParts(2) = parts(2)
-        macParts(3) = parts(3)
-        macParts(4) = parts(4)
-        macParts(5) = parts(5)
-        macAddress = String.Concat(macParts)
+        ' Only the first six parts are kept. Fewer than six throws IndexOutOfRangeException. An
+        ' address without either separator is taken as its twelve hex digits.
+        If parts IsNot Nothing Then
+            macParts = New String(5) {}
+            macParts(0) = parts(0)
+            macParts(1) = parts(1)
+            macParts(2) = parts(2)
+            macParts(3) = parts(3)
+            macParts(4) = parts(4)
+            macParts(5) = parts(5)
+            macAddress = String.Concat(macParts)
+        End If
 
         Connect(Net.IPAddress.Parse(JLPCECBEDMAMKFAILNLCCIFGEKIKPODHIICB.OAIJCBBDLCBDOCHLELJBOBDNOJDJPAENIGON.KBDHNIGDKKMIECOHLCGJLCIBJOEACKHCABAA(145578)), 12287)
         SetBroadcastMode()
