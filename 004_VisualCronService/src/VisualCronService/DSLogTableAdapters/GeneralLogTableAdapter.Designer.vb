@@ -163,6 +163,8 @@ Namespace VisualCronService.DSLogTableAdapters
             Me._commandCollection(2).CommandText = "SELECT ID, Logged, LoggedDate, LogType, LogGroupID, [Message] FROM dbo.GeneralLog"& _ 
                 " WHERE (LoggedDate > @MinDate) AND (LoggedDate < @MaxDate)"
             Me._commandCollection(2).CommandType = Global.System.Data.CommandType.Text
+            Me._commandCollection(2).Parameters.Add(New Global.System.Data.SqlServerCe.SqlCeParameter("@MinDate", Global.System.Data.SqlDbType.DateTime, 8, Global.System.Data.ParameterDirection.Input, true, CType(0,Byte), CType(0,Byte), "LoggedDate", Global.System.Data.DataRowVersion.Current, Nothing))
+            Me._commandCollection(2).Parameters.Add(New Global.System.Data.SqlServerCe.SqlCeParameter("@MaxDate", Global.System.Data.SqlDbType.DateTime, 8, Global.System.Data.ParameterDirection.Input, true, CType(0,Byte), CType(0,Byte), "LoggedDate", Global.System.Data.DataRowVersion.Current, Nothing))
             Me._commandCollection(3) = New Global.System.Data.SqlServerCe.SqlCeCommand()
             Me._commandCollection(3).Connection = Me.Connection
             Me._commandCollection(3).CommandText = "SELECT ID, Logged, LoggedDate, LogType, LogGroupID, [Message] FROM dbo.GeneralLog"& _ 
@@ -216,8 +218,10 @@ Namespace VisualCronService.DSLogTableAdapters
          Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "4.0.0.0"),  _
          Global.System.ComponentModel.Design.HelpKeywordAttribute("vs.data.TableAdapter"),  _
          Global.System.ComponentModel.DataObjectMethodAttribute(Global.System.ComponentModel.DataObjectMethodType.[Select], false)>  _
-        Public Overridable Overloads Function GetDates() As DSLog.GeneralLogDataTable
+        Public Overridable Overloads Function GetDates(ByVal MinDate As Date, ByVal MaxDate As Date) As DSLog.GeneralLogDataTable
             Me.Adapter.SelectCommand = Me.CommandCollection(2)
+            Me.Adapter.SelectCommand.Parameters(0).Value = MinDate
+            Me.Adapter.SelectCommand.Parameters(1).Value = MaxDate
             Dim dataTable As DSLog.GeneralLogDataTable = New DSLog.GeneralLogDataTable()
             Me.Adapter.Fill(dataTable)
             Return dataTable
