@@ -482,9 +482,16 @@ Public Class ReflectionHelper
             destObj = TryConvertListUInt64(srcObj)
             sucess = True
          Else
-            ' Unmatched types end up here and srcObj is ignored. The new zero-length array's
-            ' element type is typeOfData itself, not that type's element type.
-            destObj = Array.CreateInstance(typeOfData, 0)
+            ' Unmatched array types take the list's values as they are, in an array of
+            ' typeOfData's element type.
+            If srcObj IsNot Nothing Then
+               Dim items As List(Of Object) = DirectCast(srcObj, List(Of Object))
+               Dim arr As Array = Array.CreateInstance(typeOfData.GetElementType(), items.Count)
+               For index As Integer = 0 To items.Count - 1
+                  arr.SetValue(items(index), index)
+               Next
+               destObj = arr
+            End If
             sucess = True
          End If
       Catch ex As Exception
