@@ -23,7 +23,7 @@ Partial Friend Class FileRenameProcess
         For Each File As String In FilesAndFolders
             Try
                 If CreateFolder Then
-                    Continue For
+                    IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(NewPath))
                 End If
                 If Not jXMcy7PsC2ZfOS69Cem.VFlGcIPmkwTSIssAWkM.ve(NewPath) Then
                     If IO.File.Exists(NewPath) Then
