@@ -165,9 +165,10 @@ Friend Class ConnectionManager
 
     Public Shared Sub StartNotifier()
         SendRestartToAll()
-        Notifier.Stop()
+        If Notifier IsNot Nothing Then Notifier.Stop()
         Dim nv As New Notifications.ClientNotifier
         nv.Start()
+        Notifier = nv
     End Sub
 
     Public Shared Sub SendRestartToAll()
