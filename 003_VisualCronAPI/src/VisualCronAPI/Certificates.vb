@@ -174,9 +174,11 @@ Namespace VisualCronAPI
 				Return Nothing
 			End If
 
-			If GetCertificateCache().ContainsKey(certificateId) Then
-				Return GetCertificateCache()(certificateId)
-			End If
+			SyncLock _syncLock
+				If GetCertificateCache().ContainsKey(certificateId) Then
+					Return GetCertificateCache()(certificateId)
+				End If
+			End SyncLock
 			Dim ex As New CertificateNotFoundException(certificateId)
 			ExceptionHandler.RaiseException(ex)
 			Return Nothing

@@ -134,10 +134,12 @@ Namespace VisualCronAPI
 
         Public Function [Get](ByVal id As String) As VisualCron.NotificationClass
             If Me._server.Permissions.HasPermission(Me._server._loggedUser.Sec.Notifications.Read) Then
-                If Me.GetNotificationsById().ContainsKey(id) Then
-                    Return Me.GetNotificationsById()(id)
+                SyncLock _syncLock
+                    If Me.GetNotificationsById().ContainsKey(id) Then
+                        Return Me.GetNotificationsById()(id)
 
-                End If
+                    End If
+                End SyncLock
 
                 ExceptionHandler.RaiseException(New NotificationNotFoundException(id))
 

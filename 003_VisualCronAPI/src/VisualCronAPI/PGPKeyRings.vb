@@ -123,11 +123,13 @@ Namespace VisualCronAPI
     End Function
     Public Function [Get](ByVal name As String) As VisualCron.PGPKeyRingClass
         If ServerConnection.Permissions.HasPermission(ServerConnection._loggedUser.Sec.PGPKeyRings.Read) = True Then
-            If GetKeyRings().ContainsKey(name) Then
-                Return GetKeyRings().Item(name)
-            Else
-                ExceptionHandler.RaiseException(New PGPKeyRingNotFoundException(name))
-            End If
+            SyncLock SyncRoot
+                If GetKeyRings().ContainsKey(name) Then
+                    Return GetKeyRings().Item(name)
+                Else
+                    ExceptionHandler.RaiseException(New PGPKeyRingNotFoundException(name))
+                End If
+            End SyncLock
         Else
             Return Nothing
         End If
