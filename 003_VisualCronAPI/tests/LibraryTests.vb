@@ -99,6 +99,12 @@ Public Class LibraryTests
         Assert.Equal({dir & "a.txt"}, found.ToArray())
         ff.CaseSensitive = True
         Assert.Equal(found, SearchAPI.FindFiles(ff))
+        ff.IncludeFileMask = "a.t?t"
+        Assert.Equal(found, SearchAPI.FindFiles(ff))
+        ff.ExcludeFiles = True
+        ff.ExcludeFileMask = "a.txt"
+        Assert.Empty(SearchAPI.FindFiles(ff))
+        ff.ExcludeFiles = False
         ff.IncludeFileMaskIsRegEx = True
         ff.IncludeFileMask = "[ab]\.txt$"
         Assert.Equal(found, SearchAPI.FindFiles(ff))

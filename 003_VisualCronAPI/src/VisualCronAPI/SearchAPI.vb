@@ -21,7 +21,7 @@ Public Class SearchAPI
                     GoTo nextfile
                 End If
             ElseIf ff.CaseSensitive = True Then
-                If FunctionsAPI.Match(ff.IncludeFileMask, strFile, ff.CaseSensitive) = True Then
+                If FunctionsAPI.Match(ff.IncludeFileMask, Path.GetFileName(strFile), ff.CaseSensitive) = True Then
                     lst.Add(strFile)
                 Else
                     GoTo nextfile
@@ -41,7 +41,7 @@ Public Class SearchAPI
                         GoTo nextfile
                     End If
                 Else
-                    If FunctionsAPI.Match(ff.ExcludeFileMask, strFile, ff.CaseSensitive) = True Then
+                    If FunctionsAPI.Match(ff.ExcludeFileMask, Path.GetFileName(strFile), ff.CaseSensitive) = True Then
                         lst.Remove(strFile)
                         GoTo nextfile
                     End If
