@@ -72,8 +72,8 @@ Partial Friend Class FileRenameProcess
             Return
         End If
         If _taskProcess.Task.TimeOut.Use AndAlso _stopwatch.Elapsed >= TimeSpan Then
-            If _taskProcess.Task.OnError.RaiseError(OnTaskErrorClass.ErrorT.TriggerError) Then
-                _taskProcess.TPCResult.Exception = OnTaskErrorClass.ErrorT.TriggerError
+            If _taskProcess.Task.OnError.RaiseError(OnTaskErrorClass.ErrorT.TimeOut) Then
+                _taskProcess.TPCResult.Exception = OnTaskErrorClass.ErrorT.TimeOut
                 _taskProcess.Task.Stats.ExitCode = 77777
                 _taskProcess.Task.Stats.Result = TextDecoder.ep("VABhAHMAawAgAGQAaQBkACAAdABpAG0AZQBvAHUAdAAuAA==")
             End If
