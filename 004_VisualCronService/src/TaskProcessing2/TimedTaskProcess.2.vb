@@ -1,11 +1,12 @@
 Namespace TaskProcessing2
 
-    Partial Friend Class TimedTaskProcess
-        Inherits TaskProcessing4.ITimedProcess
+    Partial Friend Class JobTaskControlProcess
+        Implements TaskProcessing4.ITimedProcess
 
         Implements IDisposable
         Implements VisualCron.ITaskProcess
 
+        Private _timer As Threading.Timer
         Private _timeoutSpan As TimeSpan
         Private _disposed As Boolean
 

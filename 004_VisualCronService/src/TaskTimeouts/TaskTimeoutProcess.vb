@@ -1,6 +1,6 @@
 Namespace TaskTimeouts
 Class TaskTimeoutProcess
-    Inherits TaskProcessing4.ITimedProcess
+    Implements TaskProcessing4.ITimedProcess
     Implements IDisposable
     Implements VisualCron.ITaskProcess
 
@@ -83,8 +83,8 @@ Class TaskTimeoutProcess
             If Not Me.TimeOutTimer Is Nothing Then
                 Me.TimeOutTimer.Dispose()
             End If
-            ' Own timer is released first, then the base class timer, then the process.
-            MyBase.DisposeTimer()
+            ' Own timer is released first, then the timed process's timer, then the process.
+            CType(Me, TaskProcessing4.ITimedProcess).DisposeTimer()
 
             ''''''''''''''''''''
             ' Dispose process
