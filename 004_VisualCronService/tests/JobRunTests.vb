@@ -113,8 +113,9 @@ Public Class JobRunTests
     <Fact>
     Public Sub TimerThreadsRunDueJobsOnceHonourRunOnceAndRemoveAfterExecutionAndSave()
         JobAPI.Jobs.Clear()
-        Dim once As Job = NewJob(JobAPI.Types.Kill, "once")
-        once.ProcessToKill = "vc5-no-such-process"
+        Dim once As Job = NewJob(JobAPI.Types.Execute, "once")
+        once.CmdLine = "/bin/sleep"
+        once.Arguments = "2"
         once.RunOnce = True
         Dim removed As Job = NewJob(JobAPI.Types.Kill, "removed")
         removed.ProcessToKill = "vc5-no-such-process"

@@ -390,6 +390,8 @@ Public Class clsTimePicker
             For Each j As Job In JobAPI.Jobs.Values
                 If j.Active AndAlso j.DateNextExecution <> Date.MinValue AndAlso j.DateNextExecution <= lastTick Then
                     j.DateNextExecution = CalcNextExecution(t.DateTime, j)
+                    ' A job that runs once is not picked again while that run still goes on.
+                    If j.RunOnce OrElse j.RemoveAfterExecution Then j.Active = False
                     SyncLock Main.TimePutter.SyncRoot
                         Main.TimePutter.Enqueue(j)
                     End SyncLock
